@@ -1,0 +1,50 @@
+Namespace Pricing
+Public Class CustomerOrder
+    Implements ICustomerOrderPricingInterface, IDisposable
+
+    Private _typConnection As DBStructure.clsConnectionVars
+
+    Public Sub New(ByVal typConnection As DBStructure.clsConnectionVars)
+        _typConnection = typConnection
+
+    End Sub
+
+    ''' <summary>
+    ''' Builds a new warehouse pricing engine for each call and passes the order ByRef so the engine
+    ''' can update it. Returns False when the engine returns False or throws, and the error is
+    ''' reported through the handler.
+    ''' </summary>
+    Public Function Calculate(ByRef typCustomerOrder As DBStructure.cls_CustomerOrder) As Boolean Implements ICustomerOrderPricingInterface.Calculate
+        Dim bRet = False
+        Try
+            ''WMS
+            bRet = (New clsWarehouseMainPricing(_typConnection).Calculate(typCustomerOrder))
+        Catch ex As Exception
+            _typConnection.chlHandler.Err_Handler(System.Reflection.MethodInfo.GetCurrentMethod.Name, ex, MsgBoxStyle.Critical)
+        End Try
+        Return bRet
+    End Function
+
+    ' IDisposable
+    Protected Overridable Sub Dispose(ByVal disposing As Boolean)
+        ' No resources are held, so disposing only sets the flag. Repeat calls do nothing.
+        If Not Me.disposedValue Then
+            If disposing Then
+            End If
+        End If
+        Me.disposedValue = True
+    End Sub
+
+#Region " IDisposable Support "
+    ' Do not change this code.  Put cleanup code in Dispose(ByVal disposing As Boolean) above.
+    Private disposedValue As Boolean ' To detect redundant calls
+
+    Public Sub Dispose() Implements IDisposable.Dispose
+        ' Do not change this code.  Put cleanup code in Dispose(ByVal disposing As Boolean) above.
+        Dispose(True)
+        GC.SuppressFinalize(Me)
+    End Sub
+#End Region
+
+End Class
+End Namespace
