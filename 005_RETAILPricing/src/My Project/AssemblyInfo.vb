@@ -1,0 +1,5 @@
+Imports System.Reflection
+
+<Assembly: AssemblyTitle("RETAILPricing")>
+<Assembly: AssemblyProduct("RETAILPricing")>
+<Assembly: AssemblyVersion("1.0.0.0")>

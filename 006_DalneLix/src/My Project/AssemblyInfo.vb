@@ -1,0 +1,5 @@
+Imports System.Reflection
+
+<Assembly: AssemblyTitle("DalneLix")>
+<Assembly: AssemblyProduct("DalneLix")>
+<Assembly: AssemblyVersion("1.0.0.0")>
