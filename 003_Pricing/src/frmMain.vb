@@ -7,7 +7,7 @@ Namespace Pricing
         Inherits Form
         Implements CentralHandlerLibrary.IApplicationObject
 
-        Private ReadOnly _chlHandler As CentralHandlerLibrary.Handler
+        Public ReadOnly Property Handler As CentralHandlerLibrary.Handler
         Private ReadOnly _cmlFunction As CommonLibrary.CommonFunctions
         Private ReadOnly _prmParameters As ManageParameters.clsManageParameters
         Private ReadOnly _mnuPricing As New ToolStripMenuItem("&Pricing")
@@ -16,12 +16,13 @@ Namespace Pricing
         Public Shared ReadOnly MenuScreens As String(,) = New String(-1, 1) {}
 
         Public Sub New(ByVal chlHandler As CentralHandlerLibrary.Handler, ByVal cmlFunction As CommonLibrary.CommonFunctions, ByVal prmParameters As ManageParameters.clsManageParameters)
-            _chlHandler = chlHandler
+            Handler = chlHandler
             _cmlFunction = cmlFunction
             _prmParameters = prmParameters
 
             Text = "Pricing"
             IsMdiContainer = True
+            Size = New Size(1024, 720)
             WindowState = FormWindowState.Maximized
             Dim mnsMain As New MenuStrip
             mnsMain.Items.Add(_mnuPricing)
