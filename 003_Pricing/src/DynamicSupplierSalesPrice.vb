@@ -314,8 +314,8 @@ Public Class SupplierProductPricing
                 'Which paramater is it
                 If clsPricingCode.Numfield(intCount + 1) > 0 And intCount <> 9 Then
                     'If its not a parameter then skip it.
-                    lTableName = clsParamVar.GetNumericValue(_typConnection, "PRICING_TABLE", ManageParameters.ReturnTypes.Codes_Only, clsPricingCode.Numfield(intCount + 1), ManageParameters.ReturnTypes.ID_Only)
-                    iTableType = clsParamVar.GetEnum(_typConnection, "PRICING_TABLE_TYPE_ENUM", lTableName, ManageParameters.ReturnTypes.ID_Only)
+                    lTableName = clsParamVar.GetNumericValue(_typConnection, "PRICING_TABLE", ManageParameters.ReturnTypes.ID, clsPricingCode.Numfield(intCount + 1), ManageParameters.ReturnTypes.NumField1)
+                    iTableType = clsParamVar.GetEnum(_typConnection, "PRICING_TABLE_TYPE_ENUM", lTableName, ManageParameters.ReturnTypes.ID)
                     lstPricingFields.Add(iTableType)
                 Else
                     lstPricingFields.Add(0)

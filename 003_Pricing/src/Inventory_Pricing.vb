@@ -13,7 +13,7 @@ Namespace Pricing
 Public Class Inventory_Pricing
 
     Private _lPriceLevelID_ListPrice As Long
-    Private _typProductPricing As DBStructure.ProductPricing
+    Private _typProductPricing As Pricing.ProductPricing
 
     Private Const _sOrderByField As String = "###ORDERBYFIELD###"
     Public _typPricingPriority() As cls_PricingMethodPriority
@@ -41,14 +41,14 @@ Public Class Inventory_Pricing
                 _typDefaultVar_ProdPriceLevel = New clsDefaultValueVar(_typConnection, "PRODUCT_PRICE_LEVELS")
             End If
 
-            _typProductPricing = New DBStructure.ProductPricing(_typConnection)
+            _typProductPricing = New Pricing.ProductPricing(_typConnection)
 
             _lPriceLevelID_ListPrice = clsPriceLevel.GetListPrice(_typConnection).ID
 
             _typPricingPriority = clsPricingMethodPriority.GetPricingMethodPrioritys(_typConnection)
 
             ' Val yields 0 for text that does not start with a number.
-            _iNoOfDecimal_ProdPriceLevel = Val(_typDefaultVar_ProdPriceLevel.GetValue("PRECISIONS_FOR_RESULT", clsDefaultValueVar.EnumReturnValue.Prefered))
+            _iNoOfDecimal_ProdPriceLevel = Val(_typDefaultVar_ProdPriceLevel.GetValue("PRECISIONS_FOR_RESULT", clsDefaultValueVar.EnumReturnValue.Value))
 
         Catch ex As Exception
             ' Errors are reported and swallowed, so an instance can be left half set up, for
@@ -148,7 +148,7 @@ lblExit:
                         .Qty = typPriceDetail.Qty
                         .UOMID = typPriceDetail.UnitOfMeasureID
                     End With
-                    Dim typResult_ListPrice As DBStructure.ProductPriceResult = _typProductPricing.GetPrice(typPricingDetail)
+                    Dim typResult_ListPrice As Pricing.ProductPriceResult = _typProductPricing.GetPrice(typPricingDetail)
 
                     If typResult_ListPrice.PriceFound Then
                         .TaxAmount = 0
@@ -222,13 +222,13 @@ lblExit:
                     ' The conversion gives the stock-on-hand unit, quantity and conversion value
                     ' used for both the cost and the cost-plus search.
                     typConver = clsProdAltUOM_Conversion.GetProdAltUOM_Conversion(typPriceDetail.Qty, lProdAltUOMID, .ProductID, .UnitOfMeasureID, _typConnection)
-                    typCustomerProductCost = CustomerProductCosting.clsCustomerProductCost.GetCustomerProductCost(.PricingDate, .CustomerID, .ProductID, _typConnection)
+                    typCustomerProductCost = Pricing.clsCustomerProductCost.GetCustomerProductCost(.PricingDate, .CustomerID, .ProductID, _typConnection)
                     ' The parent's cost is tried only when the customer has no cost row of its
                     ' own, a parent exists, and the USE_PARENTS_UNIT_PRICE setting matches the
                     ' clsYesNoVar value for No_Yes.
                     If typCustomerProductCost.ID < 1 AndAlso .ParentID > 0 _
-                        AndAlso CLng(_typDefaultVar_Pricing.GetValue("USE_PARENTS_UNIT_PRICE", clsDefaultValueVar.EnumReturnValue.Prefered)) = CDbl(clsYesNoVar.GetValue(_typConnection, YesNoType.No_Yes, ReturnTypes.ReturnValue)) Then
-                        typCustomerProductCost = CustomerProductCosting.clsCustomerProductCost.GetCustomerProductCost(.PricingDate, .ParentID, .ProductID, _typConnection)
+                        AndAlso CLng(_typDefaultVar_Pricing.GetValue("USE_PARENTS_UNIT_PRICE", clsDefaultValueVar.EnumReturnValue.ID)) = CDbl(clsYesNoVar.GetValue(_typConnection, YesNoType.No_Yes, ReturnTypes.ID)) Then
+                        typCustomerProductCost = Pricing.clsCustomerProductCost.GetCustomerProductCost(.PricingDate, .ParentID, .ProductID, _typConnection)
                         If typCustomerProductCost.ID > 0 Then
                             blnExtraMsg = True
                         End If
@@ -337,7 +337,7 @@ lblExit:
             Dim typResult_PricingEff As cls_PricingEffectiveDate = clsPricingEffectiveDate.GetPricingEffectiveDate(typDebtorSearch, _typConnection)
             ' Falls back to the parent debtor only when the customer has no effective-date row and
             ' the same USE_PARENTS_UNIT_PRICE condition as cost-plus pricing holds.
-            If typResult_PricingEff.ID = 0 AndAlso CLng(_typDefaultVar_Pricing.GetValue("USE_PARENTS_UNIT_PRICE", clsDefaultValueVar.EnumReturnValue.Prefered)) = CDbl(clsYesNoVar.GetValue(_typConnection, YesNoType.No_Yes, ReturnTypes.ReturnValue)) Then
+            If typResult_PricingEff.ID = 0 AndAlso CLng(_typDefaultVar_Pricing.GetValue("USE_PARENTS_UNIT_PRICE", clsDefaultValueVar.EnumReturnValue.ID)) = CDbl(clsYesNoVar.GetValue(_typConnection, YesNoType.No_Yes, ReturnTypes.ID)) Then
                 Dim lParentID As Long
                 With clsDebtor.GetDebtor(lDebtorID, _typConnection, True, False)
                     lParentID = .ParentID
@@ -636,7 +636,7 @@ lblExit:
                         .Qty = typDetail.Qty
                         .UOMID = typDetail.UnitOfMeasureID
                     End With
-                    Dim typResult_ListPrice As DBStructure.ProductPriceResult = _typProductPricing.GetPrice(typPricingDetail)
+                    Dim typResult_ListPrice As Pricing.ProductPriceResult = _typProductPricing.GetPrice(typPricingDetail)
                     typReturn.Message = typResult_ListPrice.Message
                     typReturn.UnitPrice = typResult_ListPrice.UnitPrice
                     typReturn.UnitPriceFound = typResult_ListPrice.PriceFound
@@ -668,7 +668,7 @@ lblExit:
                         .Qty = typDetail.Qty
                         .UOMID = typDetail.UnitOfMeasureID
                     End With
-                    Dim typResult_ListPrice As DBStructure.ProductPriceResult = _typProductPricing.GetPrice(typPricingDetail)
+                    Dim typResult_ListPrice As Pricing.ProductPriceResult = _typProductPricing.GetPrice(typPricingDetail)
                     typReturn.Message = typResult_ListPrice.Message
                     typReturn.UnitPrice = typResult_ListPrice.UnitPrice
                     typReturn.UnitPriceFound = typResult_ListPrice.PriceFound
@@ -1221,9 +1221,9 @@ lblExit:
 
             For i As Integer = 0 To iNoOfNumFields - 1
                 If prmParam.Numfield(i + 1) > 0 And i <> 9 Then
-                    lType = clsParamVar.GetNumericValue(_typConnection, "PRICING_TABLE", ReturnTypes.ReturnValue, prmParam.Numfield(i + 1), ReturnTypes.ReturnID, False, False)
+                    lType = clsParamVar.GetNumericValue(_typConnection, "PRICING_TABLE", ReturnTypes.ID, prmParam.Numfield(i + 1), ReturnTypes.NumField1, False, False)
 
-                    Select Case clsParamVar.GetEnum(_typConnection, "PRICING_TABLE_TYPE_ENUM", lType, ReturnTypes.ReturnID, False)
+                    Select Case clsParamVar.GetEnum(_typConnection, "PRICING_TABLE_TYPE_ENUM", lType, ReturnTypes.ID, False)
                         Case EnumPricingTableType.InventoryProduct
                             SetSearchField(typPricingSearch, "PricingTableID_" & i + 1, typPriceDetail.ProductID)
                         Case EnumPricingTableType.UnitOfMeasure
@@ -1232,7 +1232,7 @@ lblExit:
                             SetSearchField(typPricingSearch, "PricingTableID_" & i + 1, typPriceDetail.CustomerID)
                         Case EnumPricingTableType.ProductStyle
                             SetSearchField(typPricingSearch, "PricingTableID_" & i + 1, typPriceDetail.ProductStyleID)
-                        Case EnumPricingTableType.DebtorGroup
+                        Case EnumPricingTableType.CustomerGroup
                             SetSearchField(typPricingSearch, "PricingTableID_" & i + 1, typPriceDetail.CustomerGroupID)
                         Case EnumPricingTableType.PricingGroup
                             SetSearchField(typPricingSearch, "PricingTableID_" & i + 1, typPriceDetail.ProductGroupID)

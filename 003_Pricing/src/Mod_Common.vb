@@ -222,7 +222,7 @@ Public Class clsGetDetails
 			_sPricingName = sPricingName
 
 			' TextField5 must hold a query with no WHERE clause, because GetDetails appends one.
-			Dim clsPricingTable As cls_Param = clsParamVar.GetClass(typConnection, "PRICING_TABLE", ReturnTypes.String, sPricingName, False)
+			Dim clsPricingTable As cls_Param = clsParamVar.GetClass(typConnection, "PRICING_TABLE", ReturnTypes.Code, sPricingName, False)
 
 			_sSQLGetDetails = clsPricingTable.TextField5
 

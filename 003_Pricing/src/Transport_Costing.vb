@@ -1,5 +1,5 @@
 Imports DBConnector
-Imports LANTAVIAGrid.clsGrid
+Imports ICSGrid.clsGrid
 Imports ManageParameters
 Imports DBStructure
 Imports CentralHandlerLibrary
@@ -48,21 +48,21 @@ Public Class Transport_Costing
             _typPricingCodeInfo = New PricingCodeInformation(typConnection.chlHandler, typConnection.prmParameters)
             ' Val turns any text that does not start with digits into 0, so a lookup that yields
             ' such text leaves its ID at 0.
-            _lShippingCostID = Val(_typPricingCodeInfo.GetData("SHIP_COST", ReturnTypes.CheckValueIDAndDescription).ToString)
-            _lSubcontractorCostID = Val(_typPricingCodeInfo.GetData("SUB_COST", ReturnTypes.CheckValueIDAndDescription).ToString)
-            _lSubCostHrID = Val(_typPricingCodeInfo.GetData("SUB_COST_HR", ReturnTypes.CheckValueIDAndDescription).ToString)
-            _lLineHaulCostID = Val(_typPricingCodeInfo.GetData("LH_COST", ReturnTypes.CheckValueIDAndDescription).ToString)
-            _lPickupDeliveryCostID = Val(_typPricingCodeInfo.GetData("PUD_COST", ReturnTypes.CheckValueIDAndDescription).ToString)
-            _lExtraCharge_AqisID = Val(_typPricingCodeInfo.GetData("AQIS_COST", ReturnTypes.CheckValueIDAndDescription).ToString)
-            _lExtraCharge_DemurrageID = Val(_typPricingCodeInfo.GetData("DEM_COST", ReturnTypes.CheckValueIDAndDescription).ToString)
-            _lOnforwardingCostID = Val(_typPricingCodeInfo.GetData("ONF_COST", ReturnTypes.CheckValueIDAndDescription).ToString)
-            _lShippingFuelSurchargeID = Val(_typPricingCodeInfo.GetData("FL_COST", ReturnTypes.CheckValueIDAndDescription).ToString)
+            _lShippingCostID = Val(_typPricingCodeInfo.GetData("SHIP_COST", ReturnTypes.ID).ToString)
+            _lSubcontractorCostID = Val(_typPricingCodeInfo.GetData("SUB_COST", ReturnTypes.ID).ToString)
+            _lSubCostHrID = Val(_typPricingCodeInfo.GetData("SUB_COST_HR", ReturnTypes.ID).ToString)
+            _lLineHaulCostID = Val(_typPricingCodeInfo.GetData("LH_COST", ReturnTypes.ID).ToString)
+            _lPickupDeliveryCostID = Val(_typPricingCodeInfo.GetData("PUD_COST", ReturnTypes.ID).ToString)
+            _lExtraCharge_AqisID = Val(_typPricingCodeInfo.GetData("AQIS_COST", ReturnTypes.ID).ToString)
+            _lExtraCharge_DemurrageID = Val(_typPricingCodeInfo.GetData("DEM_COST", ReturnTypes.ID).ToString)
+            _lOnforwardingCostID = Val(_typPricingCodeInfo.GetData("ONF_COST", ReturnTypes.ID).ToString)
+            _lShippingFuelSurchargeID = Val(_typPricingCodeInfo.GetData("FL_COST", ReturnTypes.ID).ToString)
 
-            _lPricingCodeID_Onforwarding_Cubic = Val(_typPricingCodeInfo.GetData("OCUB", ReturnTypes.CheckValueIDAndDescription).ToString)
-            _lPricingCodeID_Cubic = Val(_typPricingCodeInfo.GetData("CUBIC", ReturnTypes.CheckValueIDAndDescription).ToString)
+            _lPricingCodeID_Onforwarding_Cubic = Val(_typPricingCodeInfo.GetData("OCUB", ReturnTypes.ID).ToString)
+            _lPricingCodeID_Cubic = Val(_typPricingCodeInfo.GetData("CUBIC", ReturnTypes.ID).ToString)
 
-            _lShippingCost_LinearMetreID = Val(_typPricingCodeInfo.GetData("SHIP_LM_COST", ReturnTypes.CheckValueIDAndDescription).ToString)
-            _lShippingCost_SquareMetreID = Val(_typPricingCodeInfo.GetData("SHIP_SM_COST", ReturnTypes.CheckValueIDAndDescription).ToString)
+            _lShippingCost_LinearMetreID = Val(_typPricingCodeInfo.GetData("SHIP_LM_COST", ReturnTypes.ID).ToString)
+            _lShippingCost_SquareMetreID = Val(_typPricingCodeInfo.GetData("SHIP_SM_COST", ReturnTypes.ID).ToString)
         Catch ex As Exception
             typConnection.chlHandler.Err_Handler(System.Reflection.MethodBase.GetCurrentMethod.Name, ex, MsgBoxStyle.Critical)
         End Try
@@ -127,7 +127,7 @@ Public Class Transport_Costing
                 .Rate = decRate
                 .Total = decTotal
                 .UOMID = typExtraCost.DefaultUOMID
-                ._UOMCode = DBStructure.clsUnitOfMeasureVar.GetValue(typExtraCost.DefaultUOMID, _typConnection, ReturnTypes.CheckValueIDReturnCode)
+                ._UOMCode = DBStructure.clsUnitOfMeasureVar.GetValue(typExtraCost.DefaultUOMID, _typConnection, ReturnTypes.Code)
 
                 ._PricingCodeID = lPricingCodeID
                 ._ApplyFuelLevy = typExtraCost.ApplyFuelLevy
@@ -379,8 +379,8 @@ Public Class Transport_Costing
                         ' Both clones start from the same exact search. eRetA holds the result of
                         ' typBackupSearchB (load type dropped) and eRetB holds the result of
                         ' typBackUpSearchA (vehicle type dropped).
-                        Dim typBackUpSearchA As DBStructure.cls_PricingSearch = typPricingSearch.Clone
-                        Dim typBackupSearchB As DBStructure.cls_PricingSearch = typPricingSearch.Clone
+                        Dim typBackUpSearchA As Pricing.cls_PricingSearch = typPricingSearch.Clone
+                        Dim typBackupSearchB As Pricing.cls_PricingSearch = typPricingSearch.Clone
 
                         typBackupSearchB.PricingTableID_4 = 0
 
@@ -845,8 +845,8 @@ Public Class Transport_Costing
                     If .PricingTableID_1 > 0 And .PricingTableID_2 > 0 Then
                         Dim eRetA As DBConnector.TrueFalseErrorType = DBConnector.TrueFalseErrorType.No
                         Dim eRetB As DBConnector.TrueFalseErrorType = DBConnector.TrueFalseErrorType.No
-                        Dim typBackUpSearchA As DBStructure.cls_PricingSearch = typPricingSearch.Clone
-                        Dim typBackupSearchB As DBStructure.cls_PricingSearch = typPricingSearch.Clone
+                        Dim typBackUpSearchA As Pricing.cls_PricingSearch = typPricingSearch.Clone
+                        Dim typBackupSearchB As Pricing.cls_PricingSearch = typPricingSearch.Clone
 
                         typBackupSearchB.PricingTableID_1 = 0
 
@@ -921,8 +921,8 @@ Public Class Transport_Costing
                     If .PricingTableID_3 > 0 And .PricingTableID_4 > 0 Then
                         Dim eRetA As DBConnector.TrueFalseErrorType = DBConnector.TrueFalseErrorType.No
                         Dim eRetB As DBConnector.TrueFalseErrorType = DBConnector.TrueFalseErrorType.No
-                        Dim typBackUpSearchA As DBStructure.cls_PricingSearch = typPricingSearch.Clone
-                        Dim typBackupSearchB As DBStructure.cls_PricingSearch = typPricingSearch.Clone
+                        Dim typBackUpSearchA As Pricing.cls_PricingSearch = typPricingSearch.Clone
+                        Dim typBackupSearchB As Pricing.cls_PricingSearch = typPricingSearch.Clone
 
                         typBackupSearchB.PricingTableID_3 = 0
 
@@ -1059,8 +1059,8 @@ Public Class Transport_Costing
                     If .PricingTableID_1 > 0 And .PricingTableID_3 > 0 Then
                         Dim eRetA As DBConnector.TrueFalseErrorType = DBConnector.TrueFalseErrorType.No
                         Dim eRetB As DBConnector.TrueFalseErrorType = DBConnector.TrueFalseErrorType.No
-                        Dim typBackUpSearchA As DBStructure.cls_PricingSearch = typPricingSearch.Clone
-                        Dim typBackupSearchB As DBStructure.cls_PricingSearch = typPricingSearch.Clone
+                        Dim typBackUpSearchA As Pricing.cls_PricingSearch = typPricingSearch.Clone
+                        Dim typBackupSearchB As Pricing.cls_PricingSearch = typPricingSearch.Clone
 
                         typBackupSearchB.PricingTableID_3 = 0
 
@@ -1135,8 +1135,8 @@ Public Class Transport_Costing
                     If .PricingTableID_1 > 0 And .PricingTableID_2 > 0 Then
                         Dim eRetA As DBConnector.TrueFalseErrorType = DBConnector.TrueFalseErrorType.No
                         Dim eRetB As DBConnector.TrueFalseErrorType = DBConnector.TrueFalseErrorType.No
-                        Dim typBackUpSearchA As DBStructure.cls_PricingSearch = typPricingSearch.Clone
-                        Dim typBackupSearchB As DBStructure.cls_PricingSearch = typPricingSearch.Clone
+                        Dim typBackUpSearchA As Pricing.cls_PricingSearch = typPricingSearch.Clone
+                        Dim typBackupSearchB As Pricing.cls_PricingSearch = typPricingSearch.Clone
 
                         typBackupSearchB.PricingTableID_1 = 0
 
@@ -1198,11 +1198,11 @@ Public Class Transport_Costing
                 If bOnForwardPreForward Then
                     ' Onforward Pricing
                     .PricingCodeID = _lPricingCodeID_Onforwarding_Cubic
-                    .IsQuantityBreak = Val(_typPricingCodeInfo.GetData("OCUB", ReturnTypes.CheckValueIDAndAccess))
+                    .IsQuantityBreak = Val(_typPricingCodeInfo.GetData("OCUB", ReturnTypes.FlagField1))
                 Else
                     ' Goods Received Pricing
                     .PricingCodeID = _lPricingCodeID_Cubic
-                    .IsQuantityBreak = Val(_typPricingCodeInfo.GetData("CUBIC", ReturnTypes.CheckValueIDAndAccess))
+                    .IsQuantityBreak = Val(_typPricingCodeInfo.GetData("CUBIC", ReturnTypes.FlagField1))
                 End If
 
                 .PricingTableID_1 = lDebtorID

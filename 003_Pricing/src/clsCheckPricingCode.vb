@@ -113,7 +113,7 @@ Public Class clsCheckPricingCode
 
     Private Function LoadPricingCodeDetails()
         Try
-            _typPricingCodeParam = _typConnection.prmParameters.GetParamClass("PRICING_CODE", SearchParam_SortByTypes.Param_ID, _lPricingCodeID.ToString)
+            _typPricingCodeParam = _typConnection.prmParameters.GetParamClass("PRICING_CODE", _lPricingCodeID)
             ' An ID of 0 or less means the lookup found no pricing code. The early return leaves
             ' _bIsQtyBreak at its previous value.
             If _typPricingCodeParam.ID <= 0 Then

@@ -25,7 +25,7 @@ Public Class clsCommodityFunction
             ' zero or names itself as its own parent.
             While bReturn = True
                 ' Val turns a non-numeric or empty parent value into 0, which ends the walk.
-                lCommodity_Parent = Val(typCommodityVar.GetCommodity(lCommodity_Temp, ManageParameters.ReturnTypes.PARENTCOMMODITYID).ToString())
+                lCommodity_Parent = Val(typCommodityVar.GetCommodity(lCommodity_Temp, ManageParameters.ReturnTypes.NumField3).ToString())
                 If lCommodity_Parent > 0 Then
                     bReturn = True
                     If lCommodity_Temp = lCommodity_Parent Then
@@ -41,12 +41,12 @@ Public Class clsCommodityFunction
             ' looked up fresh. sCommodityCode is left untouched in that case.
             If Not lCommodityID = lCommodity_Temp Then
                 typCommodityChargeDetail.ChargeableCommodityID = lCommodity_Temp
-                typCommodityChargeDetail.ChargeableCommodityCode = typCommodityVar.GetCommodity(lCommodity_Temp, ManageParameters.ReturnTypes.CODE)
+                typCommodityChargeDetail.ChargeableCommodityCode = typCommodityVar.GetCommodity(lCommodity_Temp, ManageParameters.ReturnTypes.Code)
             Else
                 typCommodityChargeDetail.ChargeableCommodityID = lCommodityID
 
                 If sCommodityCode = "" Then
-                    sCommodityCode = typCommodityVar.GetCommodity(lCommodity_Temp, ManageParameters.ReturnTypes.CODE)
+                    sCommodityCode = typCommodityVar.GetCommodity(lCommodity_Temp, ManageParameters.ReturnTypes.Code)
                 End If
 
                 typCommodityChargeDetail.ChargeableCommodityCode = sCommodityCode

@@ -647,7 +647,7 @@ Public Class clsGetPromoPrice
             If typPriceDetails.IsSalesOrder Then
                 sWhere &= " AND PriceType = " & ePromotionPriceType.SalesOrder
             Else
-                sWhere &= " AND PriceType = " & ePromotionPriceType.Creditor
+                sWhere &= " AND PriceType = " & ePromotionPriceType.PurchaseOrder
             End If
 
             'Loop thru all 6 promo types. (Cust/Prod, Cust / ProdGrp, Cust/All, Cust Grp /Prod, CustGrp/ ProdGrp, CustGroup/ All , All/ Prod , All / ProdGrp, All/ All
@@ -932,7 +932,7 @@ Public Class clsGetPromoPrice
             For Each iLine In typResult.NewLines
                 GetTotalDiscount += (iLine.Qty * iLine.UnitPrice)
                 ' The TAX parameter value is used as a percentage of each line value.
-                decTax += RoundNumber((iLine.Qty * iLine.UnitPrice) * (DBStructure.clsParamVar.GetEnum(typConnection, "TAX", iLine.TaxID, ReturnTypes.Compact, False) / 100), -1)
+                decTax += RoundNumber((iLine.Qty * iLine.UnitPrice) * (DBStructure.clsParamVar.GetEnum(typConnection, "TAX", iLine.TaxID, ReturnTypes.NumField1, False) / 100), -1)
             Next
 
             If typPromoPrice.PriceType = ePromotionPriceType.SalesOrder Then
@@ -1013,9 +1013,9 @@ Public Class clsGetPromoPrice
                 typPromoPrice._SufficientQty = True
                 'Loop through the applicable items and apply the promotion to it.
 
-                Select Case clsParamVar.GetEnum(typConnection, "PROMOTION_TYPE", typPromoPrice.PromotionTypeID, ReturnTypes.Compact, False)
+                Select Case clsParamVar.GetEnum(typConnection, "PROMOTION_TYPE", typPromoPrice.PromotionTypeID, ReturnTypes.NumField1, False)
 
-                    Case ePromotionType.Quantity
+                    Case ePromotionType.SupplyFree
                         'Get the Free quantity
 
                         If iPromoQtyFound < typPromoPrice.Qty + typPromoPrice.FreeQty Then
@@ -1081,7 +1081,7 @@ Public Class clsGetPromoPrice
                         ProcessPromoPrice = True
                         Exit Function
 
-                    Case ePromotionType.Percentage
+                    Case ePromotionType.Discount
                         'Need to add the value across the lines.
                         datLineResult = New cls_GetPromoPriceResultLine
 
@@ -1131,7 +1131,7 @@ Public Class clsGetPromoPrice
                                 datLineResult.UnitPrice += (typPromoPrice.Qty * (iLineValue * ((typPromoPrice.Discount / 100) * tmpLine.UnitPrice)))
 
                                 'Add tax
-                                Dim decTax As Decimal = clsParamVar.GetNumericValue(typConnection, "TAX", ReturnTypes.ID, tmpLine.TaxID, ReturnTypes.Compact, False, False)
+                                Dim decTax As Decimal = clsParamVar.GetNumericValue(typConnection, "TAX", ReturnTypes.ID, tmpLine.TaxID, ReturnTypes.NumField1, False, False)
                                 datLineResult.UnitPrice = RoundNumber(datLineResult.UnitPrice * (1 + (decTax / 100)), 2)
 
                             Else
@@ -1156,7 +1156,7 @@ Public Class clsGetPromoPrice
 
                         ProcessPromoPrice = True
                         Exit Function
-                    Case ePromotionType.ProductMix
+                    Case ePromotionType.SupplyAltProduct
                         ' Handled to process SUPPLY_ALT condition
 
                     Case Else
@@ -1495,7 +1495,7 @@ Public Class clsGetPromoPrice
             ' PromotionTypeID holds a parameter ID, so the enum is turned into that ID before
             ' comparing. ProductMix lines use the alternate UOM, and callers fill a 0 UOM from the
             ' source line.
-            If typPromo.PromotionTypeID = DBStructure.clsParamVar.GetID(typConnection, "PROMOTION_TYPE", ePromotionType.ProductMix, ReturnTypes.Compact, False) Then
+            If typPromo.PromotionTypeID = DBStructure.clsParamVar.GetID(typConnection, "PROMOTION_TYPE", ePromotionType.SupplyAltProduct, ReturnTypes.NumField1, False) Then
                 GetPromoResultLine.Param_UOMID = typPromo.SupplyAltUOMID
             Else
 
@@ -1526,7 +1526,7 @@ Public Class clsGetPromoPrice
             sSQLProductHistory &= "  ,(SELECT Max(SalesOrder.OrderDate) FROM SalesOrderLine " & vbNewLine
             sSQLProductHistory &= " INNER JOIN SalesOrder ON SalesOrder.ID = SalesOrderLine.SalesOrderID " & vbNewLine
             sSQLProductHistory &= " INNER JOIN Product ON Product.ID = SalesOrderLine.ProductID " & vbNewLine
-            sSQLProductHistory &= " WHERE SalesOrder.OperationalStatusID <> " & clsParamVar.GetID(typConnection, "SALES_ORDER_PHYSICAL_STATUS", ePhysicalState.Cancelled, ReturnTypes.Compact, False)
+            sSQLProductHistory &= " WHERE SalesOrder.OperationalStatusID <> " & clsParamVar.GetID(typConnection, "SALES_ORDER_PHYSICAL_STATUS", ePhysicalState.Cancelled, ReturnTypes.NumField1, False)
             sSQLProductHistory &= " AND SalesOrder.ID <> " & lExceptID & vbNewLine
             sSQLProductHistory &= " AND SalesOrder.CustomerID = " & lCustomerID & vbNewLine
             sSQLProductHistory &= " AND ((Lines.ProductGroupID > 0 AND Product.ProductGroupID  = Lines.ProductGroupID) " & vbNewLine

@@ -570,7 +570,7 @@ Public Class clsManagePrintRates
             ' If no form is returned, nothing opens and no message is shown.
             If Not IsNothing(frmPricing) Then
                 frmPricing.PricingType = _typMainCode.MainPricingType
-                frmPricing.Mode = ICS_Enums.enumFormOpeningMode.enumEdit
+                frmPricing.Mode = ICS_Enums.enumFormOpeningMode.Edit
                 frmPricing.PricingHeader = typPricingHeader
                 frmPricing.Show()
             End If

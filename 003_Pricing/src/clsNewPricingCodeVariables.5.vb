@@ -1,4 +1,4 @@
-Imports LANTAVIA_Enums
+Imports ICS_Enums
 Imports Pricing.clsNewPricingCodeVariables
 Imports CentralHandlerLibrary.dbData_ST
 Imports CentralHandlerLibrary.dbData
@@ -343,10 +343,10 @@ Partial Public Class clsNewPricingCodeVariables
             For Each lKey As enumPricingTableType In _dicAllTableValues.Keys.ToList
                 'Every search is based on the debtorID and chargedate:
                 Select Case lKey
-                    Case clsNewPricingCodeVariables.enumPricingTableType.Debtor : _dicAllTableValues(lKey) = typServiceCharge.DebtorID
-                    Case clsNewPricingCodeVariables.enumPricingTableType.FromZone : _dicAllTableValues(lKey) = 0        'At the moment method of charging based on zone for warehouse is not used
-                    Case clsNewPricingCodeVariables.enumPricingTableType.ToZone : _dicAllTableValues(lKey) = 0          'At the moment method of charging based on zone for warehouse is not used
-                    Case clsNewPricingCodeVariables.enumPricingTableType.ChargeZone
+                    Case enumPricingTableType.Debtor : _dicAllTableValues(lKey) = typServiceCharge.DebtorID
+                    Case enumPricingTableType.FromZone : _dicAllTableValues(lKey) = 0        'At the moment method of charging based on zone for warehouse is not used
+                    Case enumPricingTableType.ToZone : _dicAllTableValues(lKey) = 0          'At the moment method of charging based on zone for warehouse is not used
+                    Case enumPricingTableType.ChargeZone
                         ' A positive lOrderLineIndex is used without a bounds check. An index past
                         ' the end throws, and the exception stops the whole key loop, so later
                         ' keys keep their earlier values. When there are no lines, the zone keeps
@@ -357,26 +357,26 @@ Partial Public Class clsNewPricingCodeVariables
                             'Should only have 1 zone per service charge
                             _dicAllTableValues(lKey) = typServiceCharge.ServiceChargeLines(0).ChargeZoneID
                         End If
-                    Case clsNewPricingCodeVariables.enumPricingTableType.Product : _dicAllTableValues(lKey) = 0        'CAN'T CHARGE PER MOVEMENT - SPECIFIC PRODUCT CODE
-                    Case clsNewPricingCodeVariables.enumPricingTableType.Receiver : _dicAllTableValues(lKey) = 0       'CAN'T CHARGE PER MOVEMENT - SPECIFIC RECEIVER ACCOUNT
-                    Case clsNewPricingCodeVariables.enumPricingTableType.Driver : _dicAllTableValues(lKey) = 0       'At the moment method of charging based on driver for warehouse is not used
-                    Case clsNewPricingCodeVariables.enumPricingTableType.Principal : _dicAllTableValues(lKey) = typServiceCharge.PrincipalID               'VITAL FOR STORAGE CHARGES
+                    Case enumPricingTableType.Product : _dicAllTableValues(lKey) = 0        'CAN'T CHARGE PER MOVEMENT - SPECIFIC PRODUCT CODE
+                    Case enumPricingTableType.Receiver : _dicAllTableValues(lKey) = 0       'CAN'T CHARGE PER MOVEMENT - SPECIFIC RECEIVER ACCOUNT
+                    Case enumPricingTableType.Driver : _dicAllTableValues(lKey) = 0       'At the moment method of charging based on driver for warehouse is not used
+                    Case enumPricingTableType.Principal : _dicAllTableValues(lKey) = typServiceCharge.PrincipalID               'VITAL FOR STORAGE CHARGES
                     ' The warehouse key takes the charge's own warehouse, and the parent warehouse
                     ' ID is passed on separately.
-                    Case clsNewPricingCodeVariables.enumPricingTableType.Warehouse : _dicAllTableValues(lKey) = typServiceCharge.WarehouseID : Call AssignParentTableValue(lKey, typServiceCharge._ParentWarehouseID)
-                    Case clsNewPricingCodeVariables.enumPricingTableType.TotalCubicRange : _dicAllTableValues(lKey) = 0
-                    Case clsNewPricingCodeVariables.enumPricingTableType.TotalItemRange : _dicAllTableValues(lKey) = 0
-                    Case clsNewPricingCodeVariables.enumPricingTableType.ChargeType : _dicAllTableValues(lKey) = 0
-                    Case clsNewPricingCodeVariables.enumPricingTableType.ServiceCode
+                    Case enumPricingTableType.Warehouse : _dicAllTableValues(lKey) = typServiceCharge.WarehouseID : Call AssignParentTableValue(lKey, typServiceCharge._ParentWarehouseID)
+                    Case enumPricingTableType.TotalCubicRange : _dicAllTableValues(lKey) = 0
+                    Case enumPricingTableType.TotalItemRange : _dicAllTableValues(lKey) = 0
+                    Case enumPricingTableType.ChargeType : _dicAllTableValues(lKey) = 0
+                    Case enumPricingTableType.ServiceCode
                         'This has the same value in Orders Screen for each Order Line - LinearView so we will only pick up the value for the Base Charge Lines
                         If Not typServiceCharge.ServiceChargeLines Is Nothing AndAlso lOrderLineIndex < typServiceCharge.ServiceChargeLines.Count Then
                             _dicAllTableValues(lKey) = typServiceCharge.ServiceChargeLines(lOrderLineIndex).ChargeTypeID
                         End If
-                    Case clsNewPricingCodeVariables.enumPricingTableType.ProductGroup
+                    Case enumPricingTableType.ProductGroup
                         If Not typServiceCharge.ServiceChargeLines Is Nothing AndAlso lOrderLineIndex < typServiceCharge.ServiceChargeLines.Count Then
                             _dicAllTableValues(lKey) = typServiceCharge.ServiceChargeLines(lOrderLineIndex).ProductGroupID
                         End If
-                    Case clsNewPricingCodeVariables.enumPricingTableType.UnitOfMeasure
+                    Case enumPricingTableType.UnitOfMeasure
                         If Not typServiceCharge.ServiceChargeLines Is Nothing AndAlso lOrderLineIndex < typServiceCharge.ServiceChargeLines.Count Then
                             _dicAllTableValues(lKey) = typServiceCharge.ServiceChargeLines(lOrderLineIndex).UOMID
                         End If

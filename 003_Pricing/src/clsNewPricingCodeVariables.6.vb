@@ -44,8 +44,8 @@ Partial Public Class clsNewPricingCodeVariables
                                                      Where x.TableTypeID > 0
                                                      Select x.TableTypeID).FirstOrDefault
 
-            Dim lMainCriteriaTable As Long = CLng(Val(GetValue(_typConnection, "PRICING_TABLE", ReturnTypes.ID, lMainCriteriaTableTypeID, ReturnTypes.Param, False, False)))
-            Dim ePricingTableTypeEnum As enumPricingTableType = CType(CInt(Val(GetValue(_typConnection, "PRICING_TABLE_TYPE_ENUM", ReturnTypes.ID, lMainCriteriaTable, ReturnTypes.Param, False, False))), enumPricingTableType)
+            Dim lMainCriteriaTable As Long = CLng(Val(GetValue(_typConnection, "PRICING_TABLE", ReturnTypes.ID, lMainCriteriaTableTypeID, ReturnTypes.NumField1, False, False)))
+            Dim ePricingTableTypeEnum As enumPricingTableType = CType(CInt(Val(GetValue(_typConnection, "PRICING_TABLE_TYPE_ENUM", ReturnTypes.ID, lMainCriteriaTable, ReturnTypes.NumField1, False, False))), enumPricingTableType)
 
             Dim lRelatedTableID As Long = 0
             Dim lRelatedValueID As Long = 0
@@ -57,14 +57,14 @@ Partial Public Class clsNewPricingCodeVariables
 
                 Case enumPricingTableType.Debtor
 
-                    Dim lPrincipalTypeID As Long = CLng(Val(GetValue(_typConnection, "PRICING_TABLE_TYPE_ENUM", ReturnTypes.Param, enumPricingTableType.Principal, ReturnTypes.ID, False, False)))
-                    lRelatedTableID = CLng(Val(GetValue(_typConnection, "PRICING_TABLE", ReturnTypes.Param, lPrincipalTypeID, ReturnTypes.ID, False, False)))
+                    Dim lPrincipalTypeID As Long = CLng(Val(GetValue(_typConnection, "PRICING_TABLE_TYPE_ENUM", ReturnTypes.NumField1, enumPricingTableType.Principal, ReturnTypes.ID, False, False)))
+                    lRelatedTableID = CLng(Val(GetValue(_typConnection, "PRICING_TABLE", ReturnTypes.NumField1, lPrincipalTypeID, ReturnTypes.ID, False, False)))
                     lRelatedValueID = clsPrincipal.GetPrincipalID(lMainCriteriaID, _typConnection)
 
                 Case enumPricingTableType.Principal
 
-                    Dim lDebtorTypeID As Long = CLng(Val(GetValue(_typConnection, "PRICING_TABLE_TYPE_ENUM", ReturnTypes.Param, enumPricingTableType.Debtor, ReturnTypes.ID, False, False)))
-                    lRelatedTableID = CLng(Val(GetValue(_typConnection, "PRICING_TABLE", ReturnTypes.Param, lDebtorTypeID, ReturnTypes.ID, False, False)))
+                    Dim lDebtorTypeID As Long = CLng(Val(GetValue(_typConnection, "PRICING_TABLE_TYPE_ENUM", ReturnTypes.NumField1, enumPricingTableType.Debtor, ReturnTypes.ID, False, False)))
+                    lRelatedTableID = CLng(Val(GetValue(_typConnection, "PRICING_TABLE", ReturnTypes.NumField1, lDebtorTypeID, ReturnTypes.ID, False, False)))
                     lRelatedValueID = clsPrincipal.GetDebtorID(lMainCriteriaID, _typConnection)
 
             End Select
@@ -268,7 +268,7 @@ Partial Public Class clsNewPricingCodeVariables
                     'SET calc method as plain derived calc method value
                     Dim tableTyp = pricingTable.TableTypeEnum
                     Select Case tableTyp
-                        Case enumPricingTableType.Weight_Or_Cubic And bUseWeightOrCubic
+                        Case enumPricingTableType.CalculationMethod And bUseWeightOrCubic
                             ' Settings are indexed by line number minus one, because line numbers
                             ' start at 1.
                             TableSearchSettings(pricingTable.PricingTableLineNumber - 1) = clsPricingEffectiveDate.EnumSearchSettings.SearchMultipleValuesAlways
@@ -277,9 +277,9 @@ Partial Public Class clsNewPricingCodeVariables
                             If Not typPricingSearch.MultiplePricingValues.ContainsKey(pricingTable.PricingTableLineNumber - 1) Then
                                 typPricingSearch.MultiplePricingValues.Add(pricingTable.PricingTableLineNumber - 1, New List(Of Long))
                                 With typPricingSearch.MultiplePricingValues(pricingTable.PricingTableLineNumber - 1)
-                                    .Add(GetID(_typConnection, "PRICING_CALC_METHOD", 4, ReturnTypes.Param, False))
-                                    .Add(GetID(_typConnection, "PRICING_CALC_METHOD", 1, ReturnTypes.Param, False))
-                                    .Add(GetID(_typConnection, "PRICING_CALC_METHOD", 5, ReturnTypes.Param, False))
+                                    .Add(GetID(_typConnection, "PRICING_CALC_METHOD", 4, ReturnTypes.NumField1, False))
+                                    .Add(GetID(_typConnection, "PRICING_CALC_METHOD", 1, ReturnTypes.NumField1, False))
+                                    .Add(GetID(_typConnection, "PRICING_CALC_METHOD", 5, ReturnTypes.NumField1, False))
                                 End With
                             End If
 
@@ -427,7 +427,7 @@ Partial Public Class clsNewPricingCodeVariables
                     ' The nested call runs without reciprocal retries.
                     SetPricingTableID(kvp.Key, kvp.Value.ValueID)
                     _bInRecursiveSearch = True
-                    AssignToPricingSearch(searchCopy, Nothing)
+                    AssignToPricingSearch(searchCopy, enumPricingTableType.None)
                     kvp.Value.SearchAttempted = True
                     ' Each parent search overwrites the return value, so the last parent attempted
                     ' decides what is returned.

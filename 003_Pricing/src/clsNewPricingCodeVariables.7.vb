@@ -5,7 +5,7 @@ Imports CentralHandlerLibrary
 Imports System.Windows.Forms
 Imports DevExpress.XtraGrid.Columns
 Imports Multilingual
-Imports PrintPreview
+Imports Print_Preview
 Imports ManageParameters
 Imports ICSGrid
 Imports AdvancedTextBox
@@ -123,7 +123,7 @@ Partial Public Class clsNewPricingCodeVariables
             typPricingSearch.IsQuantityBreak = prmPricingCode.FlagField1
             typPricingSearch.PricingCodeID = prmPricingCode.ID
 
-            AssignToPricingSearch(typPricingSearch, Nothing)
+            AssignToPricingSearch(typPricingSearch, enumPricingTableType.None)
 
         Catch ex As Exception
             _typConnection.chlHandler.Err_Handler(Reflection.MethodInfo.GetCurrentMethod.Name, ex, MsgBoxStyle.Critical)
@@ -405,7 +405,7 @@ Partial Public Class clsNewPricingCodeVariables
 
         Public Sub SetGridColInfo(ByVal ColWidth As Integer, ByVal typConnection As clsConnectionVars,
                                   Optional ByVal ColAlignment As HorizontalAlignment = HorizontalAlignment.Left,
-                                  Optional ByVal ColType As FieldTypeEnum = FieldTypeEnum.String,
+                                  Optional ByVal ColType As FieldTypeEnum = FieldTypeEnum.Text,
                                   Optional ByVal Format As String = "")
             Try
                 With GridInfo

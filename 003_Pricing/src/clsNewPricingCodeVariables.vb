@@ -520,7 +520,7 @@ Partial Public Class clsNewPricingCodeVariables
 		DescribePricingTableEnum = String.Empty
 
 		Try
-			Dim prmTableType As cls_Param = clsParamVar.GetClass(_typConnection, "PRICING_TABLE_TYPE_ENUM", ReturnTypes.EnumValue, enumPricingTableType, False)
+			Dim prmTableType As cls_Param = clsParamVar.GetClass(_typConnection, "PRICING_TABLE_TYPE_ENUM", ReturnTypes.NumField1, enumPricingTableType, False)
 
 			' Returns an empty string when the parameter or its TextField5 is missing. Only super
 			' users see the error. It is raised here and passed to the error handler, and the

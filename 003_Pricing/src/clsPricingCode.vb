@@ -72,7 +72,7 @@ Public Class clsPricingCode
         Try
 
 
-            Dim typPricingCodeParam As ManageParameters.cls_Param = DBStructure.clsParamVar.GetClass(typConnection, "PRICINGCODE_TYPE", ManageParameters.ReturnTypes.Select_to_Value, eType, True)
+            Dim typPricingCodeParam As ManageParameters.cls_Param = DBStructure.clsParamVar.GetClass(typConnection, "PRICINGCODE_TYPE", ManageParameters.ReturnTypes.NumField1, eType, True)
 
             If Not typPricingCodeParam Is Nothing Then Return typPricingCodeParam.NumField2
 
@@ -91,7 +91,7 @@ Public Class clsPricingCode
         Try
 
             ' Looks up the PRICING_CODE parameter by code. The result is 0 on error.
-            lReturn = typConnection.prmParameters.GetParamID("PRICING_CODE", ManageParameters.SearchParam_Types.SearchParam_Codes, sPricingCode)
+            lReturn = typConnection.prmParameters.GetParamID("PRICING_CODE", ManageParameters.SearchParam_Types.Code, sPricingCode)
         Catch AnyExc As Exception
             'Handle Exception
             typConnection.chlHandler.Err_Handler(System.Reflection.MethodBase.GetCurrentMethod().Name.ToString, AnyExc, Microsoft.VisualBasic.MsgBoxStyle.Critical)
@@ -110,8 +110,8 @@ Public Class clsPricingCode
 
         Dim lReturn As Long = 0
         Try
-            Dim lPricingCodeTypeParamID As Long = DBStructure.clsParamVar.GetID(typConnection, "INTERNAL_PRICING_CODE", CInt(eInternalPricingCode), ManageParameters.ReturnTypes.Select_to_Value)
-            lReturn = DBStructure.clsParamVar.GetID(typConnection, "PRICING_CODE", CInt(lPricingCodeTypeParamID), ManageParameters.ReturnTypes.Select_to_Num_Field1)
+            Dim lPricingCodeTypeParamID As Long = DBStructure.clsParamVar.GetID(typConnection, "INTERNAL_PRICING_CODE", CInt(eInternalPricingCode), ManageParameters.ReturnTypes.NumField1)
+            lReturn = DBStructure.clsParamVar.GetID(typConnection, "PRICING_CODE", CInt(lPricingCodeTypeParamID), ManageParameters.ReturnTypes.NumField1)
         Catch AnyExc As Exception
             'Handle Exception
             typConnection.chlHandler.Err_Handler(System.Reflection.MethodBase.GetCurrentMethod().Name.ToString, AnyExc, Microsoft.VisualBasic.MsgBoxStyle.Critical)
@@ -221,9 +221,9 @@ Public Class clsPricingCode
             Dim strParamVarValue As String = ""
             Select Case eFeatureFlag
                 Case Pricing.clsPricingCode.enumPricingTableFeature.AllowBlanks
-                    strParamVarValue = DBStructure.clsParamVar.GetValue(typConnection, "PRICING_CODE_TABLE_FEATURES", strRecordLike, ManageParameters.ReturnTypes.Select_to_AdditionalValueData)
+                    strParamVarValue = DBStructure.clsParamVar.GetValue(typConnection, "PRICING_CODE_TABLE_FEATURES", strRecordLike, ManageParameters.ReturnTypes.TextField1)
                 Case Pricing.clsPricingCode.enumPricingTableFeature.HideInactive
-                    strParamVarValue = DBStructure.clsParamVar.GetValue(typConnection, "PRICING_CODE_TABLE_FEATURES", strRecordLike, ManageParameters.ReturnTypes.Select_to_AdditionalValueDesc)
+                    strParamVarValue = DBStructure.clsParamVar.GetValue(typConnection, "PRICING_CODE_TABLE_FEATURES", strRecordLike, ManageParameters.ReturnTypes.Description)
             End Select
             ' Any value that Val reads as positive sets the flag: "1" or "2x" gives True, while
             ' "0", "" or text gives False. Unknown leaves the string empty, so the flag is False.
@@ -247,9 +247,9 @@ Public Class clsPricingCode
         Try
             If lPricingCodeID < 1 Then Return eReturn
             ' 1. Define the PricingCodeTypeParamID
-            Dim lPricingCodeTypeParamID As Long = Val(DBStructure.clsParamVar.GetValue(typConnection, "PRICING_CODE", CType(6, ManageParameters.ReturnTypes), lPricingCodeID, ManageParameters.ReturnTypes.Select_to_Num_Field1))
+            Dim lPricingCodeTypeParamID As Long = Val(DBStructure.clsParamVar.GetValue(typConnection, "PRICING_CODE", CType(6, ManageParameters.ReturnTypes), lPricingCodeID, ManageParameters.ReturnTypes.NumField1))
             ' 2. Get the Internal Code from PricingCodeTypeParamID
-            eReturn = Val(DBStructure.clsParamVar.GetValue(typConnection, "INTERNAL_PRICING_CODE", CType(6, ManageParameters.ReturnTypes), lPricingCodeTypeParamID, ManageParameters.ReturnTypes.Select_to_Value))
+            eReturn = Val(DBStructure.clsParamVar.GetValue(typConnection, "INTERNAL_PRICING_CODE", CType(6, ManageParameters.ReturnTypes), lPricingCodeTypeParamID, ManageParameters.ReturnTypes.NumField1))
         Catch AnyExc As Exception
             'Handle Exception
             typConnection.chlHandler.Err_Handler(System.Reflection.MethodBase.GetCurrentMethod().Name.ToString, AnyExc, Microsoft.VisualBasic.MsgBoxStyle.Critical)

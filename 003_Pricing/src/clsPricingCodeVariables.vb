@@ -19,6 +19,11 @@ Public Class clsPricingCodeVariables
   Friend Const sCHARGE_ITEM_HALFPALLETS As String = "HALFPAL"
   Friend Const sCHARGE_ITEM_CARTON As String = "CART"
   Friend Const sCHARGE_ITEM_LITRES As String = "LTS"
+  Friend Const sCHARGE_ITEM_COMMODITY As String = "COM"
+  Friend Const sDemurrage As String = "DEM"
+  Friend Const sEXPRESS_CHARGES As String = "EXP"
+  Friend Const sONFORWARDING_PALLET_RATE As String = "OPL"
+  Friend Const sAQIS As String = "AQIS"
 
   Friend Const sCONSIGNMENT_FEE As String = "CF"
   Friend Const sFUEL_LEVY As String = "FL"
@@ -58,6 +63,10 @@ Public Class clsPricingCodeVariables
   Public prmLineHaulCharge As New cls_Param
   Public prmCommodity As New cls_Param
   Public prmCubic As New cls_Param
+  Public prmDemurrage As New cls_Param
+  Public prmExpressCharges As New cls_Param
+  Public prmOnforwardingPalletRate As New cls_Param
+  Public prmAQIS As New cls_Param
 
   Public prmOnForwardingConsignmentFee As New cls_Param
   Public prmOnforwardingMinimumInvoiceValue As New cls_Param
@@ -76,15 +85,16 @@ Public Class clsPricingCodeVariables
   Public lChargeItem_HalfPallet As Long
   Public lChargeItem_Carton As Long
   Public lChargeItem_Litres As Long
+  Public lChargeItem_Commodity As Long
 
   ''' <summary>
   ''' These are Shared, so a call to Initialise on any instance overwrites the values seen by all
   ''' instances.
   ''' </summary>
-  Friend Shared lPricingCodeID_Cubic As Long
-  Friend Shared lPricingCodeID_LineHaulCharge As Long
+  Public Shared lPricingCodeID_Cubic As Long
+  Public Shared lPricingCodeID_LineHaulCharge As Long
 
-  Friend Shared lPricingCodeID_Onforwarding_Cubic As Long
+  Public Shared lPricingCodeID_Onforwarding_Cubic As Long
   Friend Shared lPricingCodeID_Onforwarding_LineHaulCharge As Long
 
   ''' <summary>
@@ -121,6 +131,10 @@ Public Class clsPricingCodeVariables
           Case sLINE_HAUL_CHARGE : prmLineHaulCharge = typConnection.prmParameters.PopulateParam(dstData, intCount)
             lPricingCodeID_LineHaulCharge = prmLineHaulCharge.ID ' We now use this PricingCode ID as a check (see Calculate Charge Combination)
           Case sCOMMODITY : prmCommodity = typConnection.prmParameters.PopulateParam(dstData, intCount)
+          Case sDemurrage : prmDemurrage = typConnection.prmParameters.PopulateParam(dstData, intCount)
+          Case sEXPRESS_CHARGES : prmExpressCharges = typConnection.prmParameters.PopulateParam(dstData, intCount)
+          Case sONFORWARDING_PALLET_RATE : prmOnforwardingPalletRate = typConnection.prmParameters.PopulateParam(dstData, intCount)
+          Case sAQIS : prmAQIS = typConnection.prmParameters.PopulateParam(dstData, intCount)
           Case sCUBIC_ALLOWANCE : prmCubic = typConnection.prmParameters.PopulateParam(dstData, intCount)
             ' CLng throws on a null ID. The outer Catch then ends the whole load, so later rows
             ' and all charge item IDs stay unset.
@@ -154,6 +168,7 @@ Public Class clsPricingCodeVariables
           Case sCHARGE_ITEM_HALFPALLETS : lChargeItem_HalfPallet = CLng(dstData.Tables(0).Rows(intCount).Item("ID"))
           Case sCHARGE_ITEM_CARTON : lChargeItem_Carton = CLng(dstData.Tables(0).Rows(intCount).Item("ID"))
           Case sCHARGE_ITEM_LITRES : lChargeItem_Litres = CLng(dstData.Tables(0).Rows(intCount).Item("ID"))
+          Case sCHARGE_ITEM_COMMODITY : lChargeItem_Commodity = CLng(dstData.Tables(0).Rows(intCount).Item("ID"))
         End Select
       Next intCount
 

@@ -465,7 +465,7 @@ Friend Class clsPricingMethodPriority
             For iCount As Integer = 0 To dtvDataview.Count - 1
 
                 ReDim Preserve GetPricingMethodPrioritys(iCount)
-                GetPricingMethodPrioritys(iCount) = Populate_PricingMethodPriority(dtvDataview.Table, typConnection, iCount)
+                GetPricingMethodPrioritys.SetValue(Populate_PricingMethodPriority(dtvDataview.Table, typConnection, iCount), iCount)
 
             Next
 
@@ -510,7 +510,7 @@ Friend Class clsPricingMethodPriority
                         ReDim Preserve GetPricingMethodPrioritys(iCount)
                         ' The rows are read in the order the query returned them, so the array
                         ' keeps the Priority order.
-                        GetPricingMethodPrioritys(iCount) = Populate_PricingMethodPriority(dtsDataset, typConnection, iCount)
+                        GetPricingMethodPrioritys.SetValue(Populate_PricingMethodPriority(dtsDataset, typConnection, iCount), iCount)
 
                     Next
 

@@ -1,6 +1,6 @@
 Imports System.Windows.Forms
 Imports CentralHandlerLibrary.Handler
-Imports LANTAVIAGrid.LANTAVIA_Grid
+Imports ICSGrid.LANTAVIA_Grid
 
 Namespace Pricing
 ''' <summary>
@@ -582,7 +582,7 @@ Public Class clsPricingQuantityBreak
     ''' <param name="bShowQtyTo">The bool value to determine whether the "To" of the Qty break will be shown</param>
     ''' <param name="typConnection">DB Connection Variables</param>
     ''' <remarks></remarks>
-    Friend Shared Sub SetTableStyle(ByVal grdGrid As LANTAVIAGrid.XtraDBGrid _
+    Friend Shared Sub SetTableStyle(ByVal grdGrid As ICSGrid.XtraDBGrid _
                                   , ByVal typPricing As cls_Pricing _
                                   , ByVal bShowQtyTo As Boolean _
                                   , ByVal typConnection As DBStructure.clsConnectionVars)
@@ -676,7 +676,7 @@ Public Class clsPricingQuantityBreak
     ''' <param name="bShowQtyTo">The bool value to determine whether the "To" of the Qty break will be shown</param>
     ''' <param name="typConnection">DB Connection Variables</param>
     ''' <remarks></remarks>
-    Friend Shared Sub SetGrid(ByRef grdQtyBreak As LANTAVIAGrid.XtraDBGrid _
+    Friend Shared Sub SetGrid(ByRef grdQtyBreak As ICSGrid.XtraDBGrid _
                             , ByVal lEffectiveDateID As Long _
                             , ByVal typPricing As cls_Pricing _
                             , ByVal bShowQtyTo As Boolean _
@@ -727,7 +727,7 @@ Public Class clsPricingQuantityBreak
                 .SQL_Statement = GetSQL_PricingQuantityBreak(typConnection, sWhereClause)
                 ' Column titles come from the pricing code, so the same tier query is labelled per
                 ' code.
-                .GridColumnInfo = typPricingCode.GetGridColumnInfo(enumPricingTableType.SellChrg, eGridContents, 50)
+                .GridColumnInfo = typPricingCode.GetGridColumnInfo(enumPricingTableType.None, eGridContents, 50)
                 ' Auto fill is switched off so the grid keeps the column info from the pricing
                 ' code instead of deriving columns from the query.
                 .AutoFillGridColumnInfo = False

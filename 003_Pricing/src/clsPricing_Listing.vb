@@ -1,4 +1,4 @@
-Imports LANTAVIAGrid
+Imports ICSGrid
 Imports DevExpress.XtraGrid.Columns
 Imports DevExpress.XtraGrid.Views.Base
 Imports DevExpress.XtraGrid.Views.Grid

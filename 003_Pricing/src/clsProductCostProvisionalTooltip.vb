@@ -1,4 +1,4 @@
-Imports LANTAVIAGrid
+Imports ICSGrid
 Imports DevExpress.XtraGrid.Views.Grid.ViewInfo
 Imports DevExpress.XtraGrid.Views.Grid
 Imports DevExpress.XtraGrid

@@ -1,6 +1,6 @@
 Imports DBConnector
 Imports System.Reflection
-Imports CentralHandlerLibrary.LANTAVIA_Enums
+Imports CentralHandlerLibrary.ICS_Enums
 Imports CentralHandlerLibrary
 Imports DBStructure
 

@@ -262,7 +262,7 @@ Public Class clsRounding
                         ReDim GetRounding(tblTable.Rows.Count - 1)
 
                         For Row = 0 To tblTable.Rows.Count - 1
-                            GetRounding(Row) = Populate_Rounding(dstDataset, Row)
+                            GetRounding.SetValue(Populate_Rounding(dstDataset, Row), Row)
                         Next
                     End With
             End Select

@@ -127,7 +127,7 @@ Public Class clsTransportCostingCommon
             ' The DESP_WAREHOUSE_AREA default is compared with the Yes value as text. When it
             ' matches, the sender area comes from the warehouse suburb and postcode, otherwise
             ' from the depot-flagged area of the warehouse's depot.
-            bUseWarehouseArea = (typSalesOrderDef.GetValue_DefaultValue("DESP_WAREHOUSE_AREA") = clsYesNoVar.GetValue(typConnection, YesNoType.Yes, ReturnTypes.cString))
+            bUseWarehouseArea = (typSalesOrderDef.GetValue_DefaultValue("DESP_WAREHOUSE_AREA") = clsYesNoVar.GetValue(typConnection, YesNoType.Yes, ReturnTypes.ID))
 
             typWarehouse = clsWarehouse.GetWarehouse(typConnection, typSalesOrder.SalesOrderLines(0).WarehouseID, True, False)
 
@@ -147,7 +147,7 @@ Public Class clsTransportCostingCommon
             ' CN_CHARGE_ZONE default is used. If that default is missing or 0, ChargeZoneID stays
             ' 0.
             If typChargeZone.ID = 0 Then
-                lChargeZoneID = Val(typConsignmentDef.GetValue("CN_CHARGE_ZONE", clsDefaultValueVar.EnumReturnValue.OrigUnnumberedListvalue))
+                lChargeZoneID = Val(typConsignmentDef.GetValue("CN_CHARGE_ZONE", clsDefaultValueVar.EnumReturnValue.ID))
                 If lChargeZoneID > 0 Then typChargeZone = clsChargeZone.GetChargeZone(lChargeZoneID, typConnection)
             End If
 
@@ -179,7 +179,7 @@ Public Class clsTransportCostingCommon
                 .ReceiverAreaID = typSalesOrder.DestinationAreaID
                 clsConsignment.PopulateReceiverArea(typNewConsignment, typConnection)
 
-                .FinancialStatusID = Val(clsConsignmentFinancialStatusVar.GetValue(eConsignFinStatus.Uninvoiced, ReturnTypes.cString, typConnection))
+                .FinancialStatusID = Val(clsConsignmentFinancialStatusVar.GetValue(eConsignFinStatus.Uninvoiced, ReturnTypes.ID, typConnection))
                 .Instructions = typSalesOrder.Instructions
 
                 .ChargeZoneID = typChargeZone.ID
@@ -210,7 +210,7 @@ Public Class clsTransportCostingCommon
                 .DeliveryTimeFrom = typSalesOrder.DeliveryTimeFrom
                 .DeliveryTimeTo = typSalesOrder.DeliveryTimeTo
                 .TransportModeID = typSalesOrder.TransportModeID
-                .FreightTypeID = Val(typConsignmentDef.GetValue("FREIGHT_TYPE", clsDefaultValueVar.EnumReturnValue.OrigUnnumberedListvalue))
+                .FreightTypeID = Val(typConsignmentDef.GetValue("FREIGHT_TYPE", clsDefaultValueVar.EnumReturnValue.ID))
                 .SubcontractorID = typSalesOrder.SubcontractorID
                 'calculate status
 
@@ -220,7 +220,7 @@ Public Class clsTransportCostingCommon
                     eStatus = eConsignOperStatus.eBooked
                 End If
 
-                .PhysicalStatusID = Val(clsConsignmentStatusVar.GetValue(eStatus, ReturnTypes.cString, typConnection))
+                .PhysicalStatusID = Val(clsConsignmentStatusVar.GetValue(eStatus, ReturnTypes.ID, typConnection))
                 ' The status ID and the internal status value are set together from the same
                 ' eStatus so they cannot disagree.
                 ._PhysicalStatusValue = eStatus
@@ -327,9 +327,9 @@ Public Class clsTransportCostingCommon
             If _lSOExtraChargeID = 0 Then
                 Dim strCostCode As String = String.Empty
                 'check type
-                strCostCode = clsParamVar.GetValue(typConnection, "CHARGE_OR_COST_TYPE", ReturnTypes.cCode, "1", ReturnTypes.cString, False, False)
+                strCostCode = clsParamVar.GetValue(typConnection, "CHARGE_OR_COST_TYPE", ReturnTypes.Code, "1", ReturnTypes.ID, False, False)
                 'check id
-                strCostCode = clsParamVar.GetValue(typConnection, "SALES_EXTRA_CHARGES", ReturnTypes.cInt, strCostCode, ReturnTypes.cString, False, False)
+                strCostCode = clsParamVar.GetValue(typConnection, "SALES_EXTRA_CHARGES", ReturnTypes.Code, strCostCode, ReturnTypes.ID, False, False)
                 _lSOExtraChargeID = Val(strCostCode)
             End If
         Catch ex As Exception
@@ -395,7 +395,7 @@ Public Class clsTransportCostingCommon
                 ' The sales order defaults are loaded once and shared across calls, so later
                 ' changes to TAX_DECIMALS are not seen until the process restarts.
                 If _typSalesOrderDef Is Nothing Then _typSalesOrderDef = New clsDefaultValueVar(typConnection, "SALES_ORDER")
-                nSODecimals = Val(_typSalesOrderDef.GetValue("TAX_DECIMALS", clsDefaultValueVar.EnumReturnValue.OrigUnnumberedListvalue))
+                nSODecimals = Val(_typSalesOrderDef.GetValue("TAX_DECIMALS", clsDefaultValueVar.EnumReturnValue.Value))
                 ' A missing or zero TAX_DECIMALS setting falls back to 2 decimal places.
                 If nSODecimals = 0 Then nSODecimals = 2
                 'for performance, store rates in a Hashtable.
@@ -405,7 +405,7 @@ Public Class clsTransportCostingCommon
                 ' parameters once per process. A tax ID of 0 or less means no tax.
                 If typExtraCharge.NumField1 > 0 Then
                     If _hstTaxRates(typExtraCharge.NumField1) Is Nothing Then
-                        decTaxRate = Val(clsParamVar.GetValue(typConnection, "TAX", ReturnTypes.cString, typExtraCharge.NumField1, ReturnTypes.cDecimal, False, False))
+                        decTaxRate = Val(clsParamVar.GetValue(typConnection, "TAX", ReturnTypes.ID, typExtraCharge.NumField1, ReturnTypes.NumField1, False, False))
                         _hstTaxRates(typExtraCharge.NumField1) = decTaxRate
                     Else
                         decTaxRate = _hstTaxRates(typExtraCharge.NumField1)

@@ -158,10 +158,10 @@ Public Class clsTransportCosting_GeneralFreight
             If arrConsignments.Count > 0 Then lCalcMethodPID = arrConsignments.First._CostCalculationMethodPID
 
             'we no longer get this indivually per line but per subcontractor
-            If lCalcMethodPID <> CDbl(DBStructure.clsParamVar.GetValue(_typConnection, "SUBCON_COST_CALC_METHOD", ManageParameters.ReturnTypes.rt_Enum, eSubcontractorCostCalculationMethod.FlatRate, , False, False)) Then
-                If lCalcMethodPID = CDbl(DBStructure.clsParamVar.GetValue(_typConnection, "SUBCON_COST_CALC_METHOD", ManageParameters.ReturnTypes.rt_Enum, eSubcontractorCostCalculationMethod.Weightbased, , False, False)) Then
+            If lCalcMethodPID <> CDbl(DBStructure.clsParamVar.GetValue(_typConnection, "SUBCON_COST_CALC_METHOD", ManageParameters.ReturnTypes.NumField1, eSubcontractorCostCalculationMethod.FlatRate, , False, False)) Then
+                If lCalcMethodPID = CDbl(DBStructure.clsParamVar.GetValue(_typConnection, "SUBCON_COST_CALC_METHOD", ManageParameters.ReturnTypes.NumField1, eSubcontractorCostCalculationMethod.Weightbased, , False, False)) Then
                     bUseChargeZoneBasedPricing = True
-                ElseIf lCalcMethodPID = CDbl(DBStructure.clsParamVar.GetValue(_typConnection, "SUBCON_COST_CALC_METHOD", ManageParameters.ReturnTypes.rt_Enum, eSubcontractorCostCalculationMethod.ProportionOfCost, , False, False)) Then
+                ElseIf lCalcMethodPID = CDbl(DBStructure.clsParamVar.GetValue(_typConnection, "SUBCON_COST_CALC_METHOD", ManageParameters.ReturnTypes.NumField1, eSubcontractorCostCalculationMethod.ProportionOfCost, , False, False)) Then
                     bUseComission = True
                 End If
             End If

@@ -52,7 +52,7 @@ Public Class clsTransportMainPricing
             Dim typPricing As IConsignmentPricingInterface = Nothing
             ' When DISABLE_TMS_PRICING equals the numeric value of Yes, nothing is priced and the
             ' call reports success.
-            If Val(_typPricingDefaults.GetValue("DISABLE_TMS_PRICING", clsDefaultValueVar.EnumReturnValue.VALUE)) = Val(clsYesNoVar.GetValue(_typConnection, DBConnector.YesNoType.YES, ManageParameters.ReturnTypes.NUMFIELD1)) Then
+            If Val(_typPricingDefaults.GetValue("DISABLE_TMS_PRICING", clsDefaultValueVar.EnumReturnValue.VALUE)) = Val(clsYesNoVar.GetValue(_typConnection, DBConnector.YesNoType.YES, ManageParameters.ReturnTypes.NumField1)) Then
                 bReturn = True
             Else
                 ' Highest, zone and distance codes have no case here. A sales order under them
@@ -86,11 +86,11 @@ Public Class clsTransportMainPricing
 
             ' A Nothing consignment returns False.
             If (typConsignment IsNot Nothing) Then
-                If Val(_typPricingDefaults.GetValue("DISABLE_TMS_PRICING", clsDefaultValueVar.EnumReturnValue.VALUE)) = Val(clsYesNoVar.GetValue(_typConnection, DBConnector.YesNoType.YES, ManageParameters.ReturnTypes.NUMFIELD1)) Then
+                If Val(_typPricingDefaults.GetValue("DISABLE_TMS_PRICING", clsDefaultValueVar.EnumReturnValue.VALUE)) = Val(clsYesNoVar.GetValue(_typConnection, DBConnector.YesNoType.YES, ManageParameters.ReturnTypes.NumField1)) Then
                     bReturn = True
                 Else
 
-                    Dim eConsignmentStatus = CType(DBStructure.clsParamVar.GetEnum(_typConnection, "CONSIGN_FIN_STATUS", typConsignment.FinancialStatusID, ManageParameters.ReturnTypes.ENUMVALUE, False), eConsignFinStatus)
+                    Dim eConsignmentStatus = CType(DBStructure.clsParamVar.GetEnum(_typConnection, "CONSIGN_FIN_STATUS", typConsignment.FinancialStatusID, ManageParameters.ReturnTypes.NumField1, False), eConsignFinStatus)
 
                     ' Invoiced, credited and paid consignments are left unchanged and return True.
                     If (eConsignmentStatus <> eConsignFinStatus.Invoiced AndAlso eConsignmentStatus <> eConsignFinStatus.Credit AndAlso eConsignmentStatus <> eConsignFinStatus.Paid) Then
@@ -106,9 +106,7 @@ Public Class clsTransportMainPricing
                         typConsignment.TotalItems = dItems
 
                         Select Case _eMasterPricingInUse
-                            Case enumInternalPricingCode.Transport_Main_GeneralFreight, enumInternalPricingCode.Transport_Main_Pricing_Flexible,
-                                 enumInternalPricingCode.Transport_Main_Pricing_HighestPricing, enumInternalPricingCode.Transport_Main_Pricing_Zone,
-                                 enumInternalPricingCode.Transport_Main_Pricing_Distance
+                            Case enumInternalPricingCode.Transport_Main_GeneralFreight, enumInternalPricingCode.Transport_Main_Pricing_Flexible
                                 typPricing = New clsTransportPricing_GeneralFreight(_lMainPricingCodeID, _typConnection)
                             Case enumInternalPricingCode.Transport_Main_Pricing_ValueAddedCost
                                 typPricing = New clsTransportPricing_ValueAddedCost(_lMainPricingCodeID, _typConnection)
@@ -160,7 +158,7 @@ Public Class clsTransportMainPricing
                             If typLine.CostWeight = 0 And typLine.CommodityID > 0 Then
 
                                 lCommodityID_Temp = clsCommodityFunction.GetChargeableCommodity(typLine.CommodityID, _typConnection, typCommodityVar)
-                                typLine.CostWeight = DBStructure.clsParamVar.GetNumericValue(_typConnection, "COMMODITY", ManageParameters.ReturnTypes.COSTWEIGHT, lCommodityID_Temp, ManageParameters.ReturnTypes.ID, False, False)
+                                typLine.CostWeight = DBStructure.clsParamVar.GetNumericValue(_typConnection, "COMMODITY", ManageParameters.ReturnTypes.ID, lCommodityID_Temp, ManageParameters.ReturnTypes.NumField2, False, False)
                             End If
 
                             ' Second fallback, used only if still zero: the line's Cubic times

@@ -53,7 +53,7 @@ Namespace Pricing
 
                     Dim lPricingCodeID = 0L
 
-                    lPricingCodeID = Convert.ToInt64(clsParamVar.GetNumericValue(_typConnection, "PRICING_CODE", ReturnTypes.LookupID, key.ToString, ReturnTypes.Code, False, False))
+                    lPricingCodeID = Convert.ToInt64(clsParamVar.GetNumericValue(_typConnection, "PRICING_CODE", ReturnTypes.Code, key.ToString, ReturnTypes.ID, False, False))
 
 
                     'Process revenue using line totals (NOT from rated results)
@@ -122,9 +122,9 @@ Namespace Pricing
 
                         .ConsignmentID = lConsignmentID
 
-                        .LineTypeID = CLng(clsParamVar.GetValue(_typConnection, "REVENUE_TYPE", ReturnTypes.Enum, i, ReturnTypes.LookupID, False, False))
+                        .LineTypeID = CLng(clsParamVar.GetValue(_typConnection, "REVENUE_TYPE", ReturnTypes.NumField1, i, ReturnTypes.ID, False, False))
                         ._LineTypeEnum = i
-                        ._LineTypeDesc = clsParamVar.GetValue(_typConnection, "REVENUE_TYPE", ReturnTypes.Enum, i, ReturnTypes.Desc, False, False)
+                        ._LineTypeDesc = clsParamVar.GetValue(_typConnection, "REVENUE_TYPE", ReturnTypes.NumField1, i, ReturnTypes.Description, False, False)
 
                         .DepotID = 0
                         ._DepotDesc = ""
@@ -160,7 +160,7 @@ Namespace Pricing
 
             Try
 
-                Dim eInternalPricingCode = CType(clsParamVar.GetEnum(_typConnection, "INTERNAL_PRICING_CODE", lInternalPricingCodeID, ReturnTypes.Enum, False), enumInternalPricingCode)
+                Dim eInternalPricingCode = CType(clsParamVar.GetEnum(_typConnection, "INTERNAL_PRICING_CODE", lInternalPricingCodeID, ReturnTypes.NumField1, False), enumInternalPricingCode)
 
                 Select Case eInternalPricingCode
 
@@ -173,14 +173,14 @@ Namespace Pricing
                             .LineTypeID = GetConsignmentRevenueTypeID(eInternalPricingCode)
                             ' The enum is read back from the looked-up ID so that it lines up with
                             ' the template line's _LineTypeEnum.
-                            ._LineTypeEnum = CLng(clsParamVar.GetValue(_typConnection, "REVENUE_TYPE", ReturnTypes.LookupID, .LineTypeID, ReturnTypes.Enum, False, False))
-                            ._LineTypeDesc = clsParamVar.GetValue(_typConnection, "REVENUE_TYPE", ReturnTypes.LookupID, .LineTypeID, ReturnTypes.Desc, False, False)
+                            ._LineTypeEnum = CLng(clsParamVar.GetValue(_typConnection, "REVENUE_TYPE", ReturnTypes.ID, .LineTypeID, ReturnTypes.NumField1, False, False))
+                            ._LineTypeDesc = clsParamVar.GetValue(_typConnection, "REVENUE_TYPE", ReturnTypes.ID, .LineTypeID, ReturnTypes.Description, False, False)
 
                             .DepotID = GetConsignmentRevenueDepotID(typConsignment, eInternalPricingCode)
                             ._DepotDesc = clsTMS_Depot.GetTMS_Depot(.DepotID, _typConnection, True).Name
 
                             .RevenueClassificationID = GetConsignmentRevenueClassificationID(typConsignment, eInternalPricingCode)
-                            ._RevenueClassificationDesc = clsParamVar.GetValue(_typConnection, "REVENUE_CLASSIFICATION", ReturnTypes.LookupID, .RevenueClassificationID, ReturnTypes.Desc, False, False)
+                            ._RevenueClassificationDesc = clsParamVar.GetValue(_typConnection, "REVENUE_CLASSIFICATION", ReturnTypes.ID, .RevenueClassificationID, ReturnTypes.Description, False, False)
 
                             .Amount = decAmount
 
@@ -240,7 +240,7 @@ Namespace Pricing
                 End Select
 
                 ' Codes not handled above look up the Unknown classification.
-                Dim lRevenueClassification = Convert.ToInt64(clsParamVar.GetNumericValue(_typConnection, "REVENUE_CLASSIFICATION", ReturnTypes.Enum, CStr(eRevenueClassification), ReturnTypes.LookupID, False, False))
+                Dim lRevenueClassification = Convert.ToInt64(clsParamVar.GetNumericValue(_typConnection, "REVENUE_CLASSIFICATION", ReturnTypes.NumField1, CStr(eRevenueClassification), ReturnTypes.ID, False, False))
                 Return lRevenueClassification
 
 
@@ -287,11 +287,11 @@ Namespace Pricing
 
                     Case enumInternalPricingCode.Transport_Con_PickupFee
                         ' Any other code returns 0, which matches no revenue type line.
-                        lRevenueType = Convert.ToInt64(clsParamVar.GetNumericValue(_typConnection, "REVENUE_TYPE", ReturnTypes.Enum, CStr(enumRevenueType.Pickup), ReturnTypes.LookupID, False, False))
+                        lRevenueType = Convert.ToInt64(clsParamVar.GetNumericValue(_typConnection, "REVENUE_TYPE", ReturnTypes.NumField1, CStr(enumRevenueType.Pickup), ReturnTypes.ID, False, False))
                     Case enumInternalPricingCode.Transport_Con_DeliveryFee
-                        lRevenueType = Convert.ToInt64(clsParamVar.GetNumericValue(_typConnection, "REVENUE_TYPE", ReturnTypes.Enum, CStr(enumRevenueType.Delivery), ReturnTypes.LookupID, False, False))
+                        lRevenueType = Convert.ToInt64(clsParamVar.GetNumericValue(_typConnection, "REVENUE_TYPE", ReturnTypes.NumField1, CStr(enumRevenueType.Delivery), ReturnTypes.ID, False, False))
                     Case enumInternalPricingCode.Transport_Con_LineHaul
-                        lRevenueType = Convert.ToInt64(clsParamVar.GetNumericValue(_typConnection, "REVENUE_TYPE", ReturnTypes.Enum, CStr(enumRevenueType.LineHaul), ReturnTypes.LookupID, False, False))
+                        lRevenueType = Convert.ToInt64(clsParamVar.GetNumericValue(_typConnection, "REVENUE_TYPE", ReturnTypes.NumField1, CStr(enumRevenueType.LineHaul), ReturnTypes.ID, False, False))
 
                 End Select
 

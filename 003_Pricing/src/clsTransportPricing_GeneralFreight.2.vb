@@ -284,7 +284,7 @@ Partial Public Class clsTransportPricing_GeneralFreight
             ' zero nothing changes.
             If decActual > 0 AndAlso decDeclared = 0 Then
                 typLine._CalculateUsingDeclared = False
-            ElseIf decOffBy <> 0 AndAlso ((decOffBy / decDeclared) * 100) > DBStructure.clsParamVar.GetNumericValue(_typConnection, "FREIGHT_DIMENSION_ALLOWED_VARIANCE", ManageParameters.ReturnTypes.Code, DBStructure.clsParamVar.GetID(_typConnection, "FREIGHT_DIMENSION_TYPE", eFieldType), ManageParameters.ReturnTypes.Numeric) Then
+            ElseIf decOffBy <> 0 AndAlso ((decOffBy / decDeclared) * 100) > DBStructure.clsParamVar.GetNumericValue(_typConnection, "FREIGHT_DIMENSION_ALLOWED_VARIANCE", ManageParameters.ReturnTypes.Code, DBStructure.clsParamVar.GetID(_typConnection, "FREIGHT_DIMENSION_TYPE", eFieldType), ManageParameters.ReturnTypes.NumField1) Then
                 typLine._CalculateUsingDeclared = False
             End If
         Catch ex As Exception

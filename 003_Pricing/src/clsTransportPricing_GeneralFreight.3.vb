@@ -164,9 +164,9 @@ Partial Public Class clsTransportPricing_GeneralFreight : Implements IConsignmen
 
                     ' The header's financial status is copied only when both this consignment's
                     ' and the header's status resolve to 0 or 1.
-                    Select Case clsParamVar.GetEnum(_typConnection, "CONSIGN_FIN_STATUS", typConsignmentRate.FinancialStatusID, ReturnTypes._enum, False)
+                    Select Case clsParamVar.GetEnum(_typConnection, "CONSIGN_FIN_STATUS", typConsignmentRate.FinancialStatusID, ReturnTypes.NumField1, False)
                         Case 0, 1
-                            Select Case clsParamVar.GetEnum(_typConnection, "CONSIGN_FIN_STATUS", typConsignment.FinancialStatusID, ReturnTypes._enum, False)
+                            Select Case clsParamVar.GetEnum(_typConnection, "CONSIGN_FIN_STATUS", typConsignment.FinancialStatusID, ReturnTypes.NumField1, False)
                                 Case 0, 1
                                     typConsignmentRate.FinancialStatusID = typConsignment.FinancialStatusID
                             End Select

@@ -6,7 +6,7 @@ Imports ICS_DX_Controls
 Imports ICS_Enums
 Imports ICSGrid
 Imports Mod_Common
-Imports PrintPreview
+Imports Print_Preview
 Imports AdvancedSearch
 
 Namespace Pricing
@@ -89,7 +89,7 @@ Implements IConsignmentPricingInterface
       eOverallWeightMode = GetOverallWeightType(typConsignment, typMainPricingCode)
       iMethod = typPricingCode.GetFeedBackEnum(enumPricingTableType.CalculationMethod)
       ' Lines with no calculation method are priced by item count.
-      If iMethod = ePricingCalculationMethod.Not_Defined Then
+      If iMethod = ePricingCalculationMethod.Undefined Then
         iMethod = ePricingCalculationMethod.ItemBased
       End If
 
@@ -276,7 +276,7 @@ Implements IConsignmentPricingInterface
 
 
               ' Lines without a method are treated as item based and so add only cubic.
-              If iMethod2 = ePricingCalculationMethod.Not_Defined Then
+              If iMethod2 = ePricingCalculationMethod.Undefined Then
                 iMethod2 = ePricingCalculationMethod.ItemBased
               End If
 
@@ -434,7 +434,7 @@ Implements IConsignmentPricingInterface
 
         'If costing is by commodity, then don't process pallets
         If (From CommodityDetail In typLineChargeDetail._CommodityDetail Where CommodityDetail.Value.ChargeableCommodityID > 0 _
-              And CommodityDetail.Value.conline = iIndex).ToList.Count > 0 Then
+              And CommodityDetail.Key = iIndex).ToList.Count > 0 Then
           Continue For
         End If
 
@@ -453,7 +453,7 @@ Implements IConsignmentPricingInterface
 
             pSearch = typMainPricingCode.AssignValuesToPricingCode(typConsignment, iIndex)
 
-            If _typCalc.AutoPricingChargeItem AndAlso typMainPricingCode.bTableUsed(enumPricingTableType.ChargeItem) _
+            If _typCalc.AutoPricingChargeItem AndAlso typMainPricingCode.Contains(enumPricingTableType.ChargeItem) _
                 AndAlso typMainPricingCode.GetPricingTableID(enumPricingTableType.ChargeItem, lPricingItem) Then
 
               typMainPricingCode.SetPricingTableID(enumPricingTableType.ChargeItem, clsTransportPricingCommon.GetPricingItemFromUOMType(eUOMType, _typConnection))

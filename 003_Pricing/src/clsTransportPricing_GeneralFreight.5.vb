@@ -61,15 +61,15 @@ Partial Public Class clsTransportPricing_GeneralFreight
                         ' it can replace the line's commodity before the chargeable commodity is
                         ' resolved.
                         Dim lForeignCommodityID As Long = GetProdAltUOM(.ProdAltUOMID, _typConnection).CommodityID
-                        If lForeignCommodityID > 0 AndAlso .CommodityID <> CDec(GetNumericValue(_typConnection, "COMMODITY", ReturnTypes.CurrentValue, CStr(lForeignCommodityID), ReturnTypes.ForeignField, False, False)) Then
+                        If lForeignCommodityID > 0 AndAlso .CommodityID <> CDec(GetNumericValue(_typConnection, "COMMODITY", ReturnTypes.NumField9, CStr(lForeignCommodityID), ReturnTypes.ID, False, False)) Then
                             .CommodityID = lForeignCommodityID
                         End If
-                        typCommodityDetail = GetChargeableCommodity(.CommodityID, ._CommodityCode, _typConnection, _typCommodityVar)
+                        typCommodityDetail = clsCommodityFunction.GetChargeableCommodity(.CommodityID, ._CommodityCode, _typConnection, _typCommodityVar)
 
                         ' Lines whose exceeded dimensions count as an exception get no pricing
                         ' descriptions.
                         If Not (_bExceedDimensionsCausesException And ._DimensionsExceeded = YesNoType.Yes) Then _
-                                InitialisePricingLineDescriptions(typConsignment, iLineCount, _typCommodityVar, _typConnection)
+                                clsTransportPricingCommon.InitialisePricingLineDescriptions(typConsignment, iLineCount, _typCommodityVar, _typConnection)
 
                         ' Dangerous-goods totals build up whether or not a chargeable commodity is
                         ' found.
@@ -171,7 +171,7 @@ Partial Public Class clsTransportPricing_GeneralFreight
                                         ' Lines below index ExtraChargeLines by
                                         ' lExtraChargeLineRowIndex, which nothing else in this
                                         ' method assigns.
-                                        If EnsureExtraChargeAdded(_typConnection,
+                                        If clsTransportPricingCommon.EnsureExtraChargeAdded(_typConnection,
                                             typConsignment,
                                             typPricingCode_BreakLine,
                                             typPricingSearchDefault,
@@ -242,7 +242,7 @@ Partial Public Class clsTransportPricing_GeneralFreight
                     End With
                     ' Defaults are checked after pricing. A failure flags both the line and the
                     ' consignment.
-                    If SenderReceiverDefaultsCheck(_typSRDefaults, .ConsignmentLines(iLineCount), _typConnection) = False Then
+                    If clsTransportPricingCommon.SenderReceiverDefaultsCheck(_typSRDefaults, .ConsignmentLines(iLineCount), _typConnection) = False Then
                         .PricedOK = YesNoType.No
                         typConsignment.PricedOK = YesNoType.No
                     End If

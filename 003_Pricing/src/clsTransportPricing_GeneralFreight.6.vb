@@ -293,7 +293,7 @@ Partial Public Class clsTransportPricing_GeneralFreight
                             dtVolumeTotal += conLine.Metrics.Cubic
                             _bAnyWeightBasedItems = True
                             typMainPricingCode.AssignValuesToPricingCode(typConsignment, ind)
-                            typMainPricingCode.SetPricingTableID(enumPricingTableType.CalculationMethod, DBStructure.clsParamVar.GetID(_typConnection, "PRICING_CALC_METHOD", 1, ManageParameters.ReturnTypes.iLookupID, False))
+                            typMainPricingCode.SetPricingTableID(enumPricingTableType.CalculationMethod, DBStructure.clsParamVar.GetID(_typConnection, "PRICING_CALC_METHOD", 1, ManageParameters.ReturnTypes.NumField1, False))
                             bExecuted = True 'This calculation has had at least one attempt at a price
                         End If
 
@@ -343,7 +343,7 @@ Partial Public Class clsTransportPricing_GeneralFreight
                     If Not _prcCode Is typMainPricingCode Then
                         'Regards all other charges than the main one
                         _prcCode.AssignValuesToPricingCode(typConsignment, 0)
-                        _prcCode.SetPricingTableID(enumPricingTableType.CalculationMethod, DBStructure.clsParamVar.GetID(_typConnection, "PRICING_CALC_METHOD", 1, ManageParameters.ReturnTypes.iLookupID, False)) 'Same as case above
+                        _prcCode.SetPricingTableID(enumPricingTableType.CalculationMethod, DBStructure.clsParamVar.GetID(_typConnection, "PRICING_CALC_METHOD", 1, ManageParameters.ReturnTypes.NumField1, False)) 'Same as case above
                     End If
 
                     ' A fresh search object is used for each pricing code, so quantities and

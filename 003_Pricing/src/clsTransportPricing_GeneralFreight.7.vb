@@ -37,7 +37,7 @@ Partial Public Class clsTransportPricing_GeneralFreight
                 ' A line counts as priced when any commodity detail points at its index. Only the
                 ' remaining lines are marked as failed.
                 If (From X In typLineChargeDetail._CommodityDetail
-                    Where X.Value._ChargeableLineIndex = iIndex).ToList.Count > 0 Then
+                    Where X.Key = iIndex).ToList.Count > 0 Then
                     Continue For
                 End If
                 If sFailureMessage = "" Then
@@ -96,7 +96,7 @@ Partial Public Class clsTransportPricing_GeneralFreight
 
         Try
             'Use consignment weight for LTL. CalcConsignmentMetrics has already done this.
-            Dim lChargeMethodID = Val(_typCommodityVar.GetCommodity(typLineDetail.ChargeableCommodityID, ManageParameters.ReturnTypes.Code))
+            Dim lChargeMethodID = Val(_typCommodityVar.GetCommodity(typLineDetail.ChargeableCommodityID, ManageParameters.ReturnTypes.NumField1))
 
             If lChargeMethodID = _typCommodityChargeMethod.lChargeMethodID_Cubic Then
                 'Use cubic from consignment

@@ -207,7 +207,7 @@ Namespace Pricing
 
                                     If typUsePricingCodeVars.GetPricingTableID(enumPricingTableType.TotalCubicRange, lPricingTableID) Then
 
-                                        sWork = clsParamVar.GetValue(_typConnection, "TOTAL_CUBIC_RANGE", ReturnTypes.SqlString, lPricingTableID, ReturnTypes.SqlLong, False, False)
+                                        sWork = clsParamVar.GetValue(_typConnection, "TOTAL_CUBIC_RANGE", ReturnTypes.ID, lPricingTableID, ReturnTypes.Code, False, False)
 
                                         ' The cubic range text is added only when the parameter
                                         ' has a value and the table ID is positive. It only

@@ -287,7 +287,7 @@ Partial Public Class clsTransportPricing_GeneralFreight
                                     Dim typException = New cls_TMS_CNImportExceptions
                                     typException.LogWhen = Now
                                     typException.ErrorMessage = sMessage
-                                    typException.ConsignmentImportExceptionTypeID = DBStructure.clsParamVar.GetNumericValue(_typConnection, "CONSIGNMENT_IMPORT_EXCEPTION_TYPE", ManageParameters.ReturnTypes.Parameter, "EXCEED_MAX_DIMENSIONS_EXCEPTION", ManageParameters.ReturnTypes.ID, False, False)
+                                    typException.ConsignmentImportExceptionTypeID = DBStructure.clsParamVar.GetNumericValue(_typConnection, "CONSIGNMENT_IMPORT_EXCEPTION_TYPE", ManageParameters.ReturnTypes.Code, "EXCEED_MAX_DIMENSIONS_EXCEPTION", ManageParameters.ReturnTypes.ID, False, False)
                                     typConsignment.ConsignmentExceptions.Add(typException)
                                 Case Else
                                     'nothing need be changed - we'll leave it for QC to see and process.

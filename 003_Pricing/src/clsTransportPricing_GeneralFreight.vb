@@ -232,7 +232,7 @@ Namespace Pricing
 
                     Dim lMaxDimensionExceptionTypeID As Long
 
-                    lMaxDimensionExceptionTypeID = clsParamVar.GetNumericValue(_typConnection, "CONSIGNMENT_IMPORT_EXCEPTION_TYPE", ReturnTypes.New_ID, "EXCEED_MAX_DIMENSIONS_EXCEPTION", ReturnTypes.M_ID)
+                    lMaxDimensionExceptionTypeID = clsParamVar.GetNumericValue(_typConnection, "CONSIGNMENT_IMPORT_EXCEPTION_TYPE", ReturnTypes.Code, "EXCEED_MAX_DIMENSIONS_EXCEPTION", ReturnTypes.ID)
 
                     ' Only the first matching max-dimension exception is removed from the original
                     ' consignment before dimensions are checked again. Exit For stops the loop
@@ -381,7 +381,7 @@ Namespace Pricing
                                 typSummaryLine.CalcDescription.Append(lineResult.CalcDescription)
                                 ' A code's name heading is written only when that code produced
                                 ' more than one character of detail.
-                                If lineResult.CommodityDetailDesc.Length > 1 Then typSummaryLine.CommodityDetailDesc.AppendLine(clsParamVar.GetValue(_typConnection, "PRICING_CODE", ReturnTypes.M_ID, lKey) & ":")
+                                If lineResult.CommodityDetailDesc.Length > 1 Then typSummaryLine.CommodityDetailDesc.AppendLine(clsParamVar.GetValue(_typConnection, "PRICING_CODE", ReturnTypes.ID, lKey) & ":")
                                 typSummaryLine.CommodityDetailDesc.Append(lineResult.CommodityDetailDesc)
 
                                 If lineResult.PricedOK = YesNoType.No Then

@@ -31,8 +31,8 @@ Public Class WMS_ServiceRate_Pricing
             Me._typPricingCodeInfo = New PricingCodeInformation(typConnection.chlHandler, typConnection.prmParameters)
             Me._typServiceCodeType = New clsServiceCodeTypeVar(typConnection)
             ' Val turns a non-numeric lookup result into 0 instead of failing.
-            Me._lPricingCodeID_ServiceCharge = Val(Me._typPricingCodeInfo.GetData("SR", ManageParameters.ReturnTypes.id).ToString)
-            Me._lPricingCodeID_TransportServiceCharge = Val(Me._typPricingCodeInfo.GetData("TSR", ManageParameters.ReturnTypes.id).ToString)
+            Me._lPricingCodeID_ServiceCharge = Val(Me._typPricingCodeInfo.GetData("SR", ManageParameters.ReturnTypes.ID).ToString)
+            Me._lPricingCodeID_TransportServiceCharge = Val(Me._typPricingCodeInfo.GetData("TSR", ManageParameters.ReturnTypes.ID).ToString)
 
             Me._typMainServiceCharge = clsPricingCode.GetPricingCodeVars(Me._lPricingCodeID_ServiceCharge, _typConnection.chlHandler, _typConnection.prmParameters, False)
             Me._typTMSServiceCharge = clsPricingCode.GetPricingCodeVars(Me._lPricingCodeID_TransportServiceCharge, _typConnection.chlHandler, _typConnection.prmParameters, False)
@@ -54,8 +54,8 @@ Public Class WMS_ServiceRate_Pricing
     Private Function GetChargingServiceType(ByVal lServiceCodeID As Long) As enumWMS_ServicePricingType
         Dim eReturnValue As enumWMS_ServicePricingType = enumWMS_ServicePricingType.Warehouse_Services
         Try
-            Dim lServiceType As Long = Val(clsParamVar.GetValue(Me._typConnection, "SERVICE_CODE", ManageParameters.ReturnTypes.id,
-                                                                lServiceCodeID, ManageParameters.ReturnTypes.parent_id, False, False).ToString)
+            Dim lServiceType As Long = Val(clsParamVar.GetValue(Me._typConnection, "SERVICE_CODE", ManageParameters.ReturnTypes.ID,
+                                                                lServiceCodeID, ManageParameters.ReturnTypes.NumField3, False, False).ToString)
 
             If lServiceType = Me._typServiceCodeType.lTransportServices Then
                 eReturnValue = enumWMS_ServicePricingType.Transport_Services
@@ -89,10 +89,10 @@ Public Class WMS_ServiceRate_Pricing
             ' Takes the unit of measure whose parent UOM type has internal id 1. The pricing
             ' search needs a unit of measure to match.
             Dim lUOMType As Long = clsParamVar.GetID(typConnection, "UOM_TYPE", 1,
-                                                     ManageParameters.ReturnTypes.internal_id, False)
+                                                     ManageParameters.ReturnTypes.NumField1, False)
 
             typPricingDetail.UnitOfMeasureID = clsParamVar.GetID(typConnection, "UNIT_OF_MEASURE", lUOMType,
-                                                                 ManageParameters.ReturnTypes.internal_id, False)
+                                                                 ManageParameters.ReturnTypes.NumField1, False)
 
 
             Dim typPricingResults As WMS_PricingResult = Me.Calculate(typPricingDetail)
@@ -133,8 +133,8 @@ Public Class WMS_ServiceRate_Pricing
 
             ' A pricing code set on the service code itself overrides the warehouse or transport
             ' default chosen above.
-            Dim lServiceWMSPricingCodePricingCodeID As Long = Val(clsParamVar.GetValue(Me._typConnection, "SERVICE_CODE", ManageParameters.ReturnTypes.id,
-                                                                                       typPricingDetail.ServiceCodeID, ManageParameters.ReturnTypes.pricing_code_id, False, False))
+            Dim lServiceWMSPricingCodePricingCodeID As Long = Val(clsParamVar.GetValue(Me._typConnection, "SERVICE_CODE", ManageParameters.ReturnTypes.ID,
+                                                                                       typPricingDetail.ServiceCodeID, ManageParameters.ReturnTypes.NumField1, False, False))
             If lServiceWMSPricingCodePricingCodeID > 0 Then
                 typPricingCodeToUse = clsPricingCode.GetPricingCodeVars(lServiceWMSPricingCodePricingCodeID,
                                                                          Me._typConnection.chlHandler,
@@ -295,7 +295,7 @@ Public Class WMS_ServiceRate_Pricing
                                 Dim lMatchedUOM As Long = 0
                                 If typPricingCodeToUse.GetMatchedTableID(enumPricingTableType.UnitOfMeasure, typPrimarySearchResult, lMatchedUOM) Then
                                     .ChargeUOMID = lMatchedUOM
-                                    .ChargeUOMCode = clsParamVar.GetValue(Me._typConnection, "UNIT_OF_MEASURE", ManageParameters.ReturnTypes.id, lMatchedUOM, ManageParameters.ReturnTypes.name, False, False)
+                                    .ChargeUOMCode = clsParamVar.GetValue(Me._typConnection, "UNIT_OF_MEASURE", ManageParameters.ReturnTypes.ID, lMatchedUOM, ManageParameters.ReturnTypes.Code, False, False)
                                 End If
                             End If
 
@@ -394,7 +394,7 @@ Public Class WMS_ServiceRate_Pricing
 
             For Each typChargeLine As cls_WMS_ServiceChargeLine In lstExtraChargeLines
                 typChargeLine._ApplyFuelLevy = clsParamVar.GetFlag(Me._typConnection, "SERVICE_CODE",
-                                                                   ReturnTypes.id, typChargeLine.ChargeTypeID, ReturnTypes.WMS_Service_Apply_Fuel_Levy, False)
+                                                                   ReturnTypes.ID, typChargeLine.ChargeTypeID, ReturnTypes.FlagField2, False)
                 If typChargeLine._ApplyFuelLevy Then
                     decTotalChargeAmount = decTotalChargeAmount + typChargeLine.LineTotal
                 End If
@@ -402,7 +402,7 @@ Public Class WMS_ServiceRate_Pricing
 
             Dim typFuelLevySearchResult As cls_PricingSearch = New cls_PricingSearch
             typFuelLevySearchResult = typCodeToUse.AssignValuesToPricingCode(typServiceCharge, 0)
-            typCodeToUse.AssignToPricingSearch(typFuelLevySearchResult, typServiceCharge.ChargeDate, enumPricingTableType.Undefined)
+            typCodeToUse.AssignToPricingSearch(typFuelLevySearchResult, typServiceCharge.ChargeDate, enumPricingTableType.None)
             ' The money total is used as the search quantity, so the levy rate is looked up
             ' against the charge amount.
             typFuelLevySearchResult.SearchQuantity = decTotalChargeAmount
@@ -411,7 +411,7 @@ Public Class WMS_ServiceRate_Pricing
 
                 Dim typWMSServiceChargeLine As New cls_WMS_ServiceChargeLine
                 Dim typParam As cls_Param = clsParamVar.GetClass(Me._typConnection, "SERVICE_CODE",
-                                                                 ReturnTypes.id, Me._lFuelLevyChargeID, False)
+                                                                 ReturnTypes.ID, Me._lFuelLevyChargeID, False)
 
 
                 With typWMSServiceChargeLine
@@ -509,6 +509,7 @@ Public Enum eFD_DeliveryCondition
 End Enum
 
 Friend Enum ePricingCalculationMethod
+    Undefined = 0
     WeightBased = 1
     ItemBased = 2
     ItemWeightBreak = 3

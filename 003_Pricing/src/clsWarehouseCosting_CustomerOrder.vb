@@ -111,7 +111,7 @@ Public Class clsWarehouseCosting_CustomerOrder
             Dim bFound As Boolean = False
 
             ' Only service codes flagged as outwards charges are handled. Others return at once.
-            If Not DBStructure.clsParamVar.GetFlag(_typConnection, "SERVICE_CODE", ReturnTypes.ID, lServiceCodeID, ReturnTypes.Outwards_Service_Charge, False) Then Return bSuccess
+            If Not DBStructure.clsParamVar.GetFlag(_typConnection, "SERVICE_CODE", ReturnTypes.ID, lServiceCodeID, ReturnTypes.FlagField3, False) Then Return bSuccess
             If bAdd Then
                 ' A duplicate guard: if a line with this ChargeID exists, nothing is added.
                 For Each typCustomerOrderExtraChargeSearch In typCustomerOrder.CustomerOrderExtraCharges
@@ -201,7 +201,7 @@ Public Class clsWarehouseCosting_CustomerOrder
 
             ' This maps the linehaul enum to its parameter ID, which is used to tell linehaul
             ' lines from other charges.
-            Dim lServiceCodeLinehaul As Int64 = CType(DBStructure.clsParamVar.GetValue(_typConnection, "SERVICE_CODE_TYPE", ReturnTypes.Value, eServiceCodeType.Linehaul, ReturnTypes.ID, False, False), Int64)
+            Dim lServiceCodeLinehaul As Int64 = CType(DBStructure.clsParamVar.GetValue(_typConnection, "SERVICE_CODE_TYPE", ReturnTypes.NumField1, eServiceCodeType.Linehaul, ReturnTypes.ID, False, False), Int64)
 
             '======================
             ' Check the entry point
@@ -285,10 +285,10 @@ Public Class clsWarehouseCosting_CustomerOrder
             lCostCalcMethodPID = typCustomerOrder._Subcontractor.CostCalculationMethodPID
 
 
-            If lCostCalcMethodPID = DBStructure.clsParamVar.GetValue(_typConnection, "SUBCON_COST_CALC_METHOD", ReturnTypes.Value, eSubcontractorCostCalculationMethod.CostVariantByInWardsCalcMethod, ReturnTypes.ID, False, False) Then
+            If lCostCalcMethodPID = DBStructure.clsParamVar.GetValue(_typConnection, "SUBCON_COST_CALC_METHOD", ReturnTypes.NumField1, eSubcontractorCostCalculationMethod.CostVariantByInWardsCalcMethod, ReturnTypes.ID, False, False) Then
                 ' Do nothing because in wards is set in the price code
-            ElseIf lCostCalcMethodPID = DBStructure.clsParamVar.GetValue(_typConnection, "SUBCON_COST_CALC_METHOD", ReturnTypes.Value, eSubcontractorCostCalculationMethod.CostVariantByTariffClass, ReturnTypes.ID, False, False) Then
-            ElseIf lCostCalcMethodPID = DBStructure.clsParamVar.GetValue(_typConnection, "SUBCON_COST_CALC_METHOD", ReturnTypes.Value, eSubcontractorCostCalculationMethod.CostVariantBySubcontractorZone, ReturnTypes.ID, False, False) Then
+            ElseIf lCostCalcMethodPID = DBStructure.clsParamVar.GetValue(_typConnection, "SUBCON_COST_CALC_METHOD", ReturnTypes.NumField1, eSubcontractorCostCalculationMethod.CostVariantByTariffClass, ReturnTypes.ID, False, False) Then
+            ElseIf lCostCalcMethodPID = DBStructure.clsParamVar.GetValue(_typConnection, "SUBCON_COST_CALC_METHOD", ReturnTypes.NumField1, eSubcontractorCostCalculationMethod.CostVariantBySubcontractorZone, ReturnTypes.ID, False, False) Then
                 ' Only the subcontractor-zone method sets this flag, and the flag enables the
                 ' per-commodity linehaul block at 294. For inwards and tariff methods no linehaul
                 ' lines are built here, so only the manual ones survive.
@@ -316,7 +316,7 @@ Public Class clsWarehouseCosting_CustomerOrder
 
                 ' Set the handling type to delivery and lookup the product id rate for the consignment destination address
                 typPricingSubCon.SetPricingTableID(enumPricingTableType.Product, typChargeableCommodity.ChargeableCommodityID)
-                typPricingSubCon.AssignToPricingSearch(typPricingSearch, dtPricingDate, enumPricingTableType.Undefined)
+                typPricingSubCon.AssignToPricingSearch(typPricingSearch, dtPricingDate, enumPricingTableType.None)
                 eFeedback = typPricingSubCon.SearchPricingValues(typPricingSearch, True, True, False)
                 If eFeedback = TrueFalseErrorType.True Then
                     eReturn = TrueFalseErrorType.True
@@ -333,7 +333,7 @@ Public Class clsWarehouseCosting_CustomerOrder
             If bRateSetOnPricing Then
                 typPricingBasic.SetPricingTableID(enumPricingTableType.TransportContractor, typCustomerOrder.SubcontractorID)
                 typPricingBasic.SetPricingTableID(enumPricingTableType.SubContractorZone, typCustomerOrder._SubcontractorZoneID)
-                typPricingBasic.AssignToPricingSearch(typPricingSearchSubCon, dtPricingDate, enumPricingTableType.Undefined)
+                typPricingBasic.AssignToPricingSearch(typPricingSearchSubCon, dtPricingDate, enumPricingTableType.None)
                 eFeedback = typPricingBasic.SearchPricingValues(typPricingSearchSubCon, True, True, False)
                 If eFeedback = TrueFalseErrorType.True Then
                     eReturn = TrueFalseErrorType.True
@@ -347,7 +347,7 @@ Public Class clsWarehouseCosting_CustomerOrder
                 ' The linehaul service code is the one linked to the rate pricing code, found
                 ' through the search's PricingCodeID.
                 Dim typServiceCodeLinehaul As ManageParameters.cls_Param
-                typServiceCodeLinehaul = DBStructure.clsParamVar.GetClass(_typConnection, "SERVICE_CODE", ReturnTypes.OtherFields, typPricingSearch.PricingCodeID, True)
+                typServiceCodeLinehaul = DBStructure.clsParamVar.GetClass(_typConnection, "SERVICE_CODE", ReturnTypes.NumField1, typPricingSearch.PricingCodeID, True)
                 ' Every line with the linehaul service code is removed before the per-line
                 ' rebuild, including manual overrides kept above. The rate pricing code's service
                 ' code decides which lines go.
@@ -366,7 +366,7 @@ Public Class clsWarehouseCosting_CustomerOrder
                     ' The quantity is the shipment line quantity. The earlier searches used 1.
                     typPricingSearch.SearchQuantity = typShipmentDetail.Qty
 
-                    typPricingSubCon.AssignToPricingSearch(typPricingSearch, dtPricingDate, enumPricingTableType.Undefined)
+                    typPricingSubCon.AssignToPricingSearch(typPricingSearch, dtPricingDate, enumPricingTableType.None)
                     eFeedback = typPricingSubCon.SearchPricingValues(typPricingSearch, True, True, False)
 
                     If eFeedback = TrueFalseErrorType.True Then
@@ -430,7 +430,7 @@ Public Class clsWarehouseCosting_CustomerOrder
                 '      RECHARGING THE SUBCONTRACTOR BASIC CUSTOMER
                 typPricingBasic.SetPricingTableID(enumPricingTableType.SubContractorZone, DBStructure.clsTMS_SubcontractorZone.GetSubcontractorZone(typCustomerOrder.SubcontractorID, typCustomerOrder.DestinationAddressID, _typConnection).ID)
                 typPricingBasic.SetPricingTableID(enumPricingTableType.SubcontractorChargeAccount, lSubcontractorChargeAccountID)
-                typPricingBasic.AssignToPricingSearch(typPricingSearchContractorBasic, dtPricingDate, enumPricingTableType.Undefined)
+                typPricingBasic.AssignToPricingSearch(typPricingSearchContractorBasic, dtPricingDate, enumPricingTableType.None)
                 ' The basic charge is one flat FixedValue. It replaces any line with that service
                 ' code, manual or not.
                 typPricingSearchContractorBasic.SearchQuantity = 1
@@ -439,7 +439,7 @@ Public Class clsWarehouseCosting_CustomerOrder
                     eReturn = TrueFalseErrorType.True
 
                     typExtraChargeContractorBasic = New DBStructure.cls_CustomerOrderExtraCharges
-                    tem2 = DBStructure.clsParamVar.GetClass(_typConnection, "SERVICE_CODE", ReturnTypes.OtherFields, typPricingSearchContractorBasic.PricingCodeID, True)
+                    tem2 = DBStructure.clsParamVar.GetClass(_typConnection, "SERVICE_CODE", ReturnTypes.NumField1, typPricingSearchContractorBasic.PricingCodeID, True)
                     typExtraChargeContractorBasic.ChargeID = tem2.ID
                     typExtraChargeContractorBasic.ChargeRate = CType(typPricingSearchContractorBasic.FixedValue, Decimal)
                     typExtraChargeContractorBasic.ChargeTotal = CType(typPricingSearchContractorBasic.FixedValue, Decimal)
@@ -470,7 +470,7 @@ Public Class clsWarehouseCosting_CustomerOrder
                 typPricingMin.SetPricingTableID(enumPricingTableType.TransportContractor, typCustomerOrder.SubcontractorID)
                 typPricingMin.SetPricingTableID(enumPricingTableType.SubcontractorChargeAccount, lSubcontractorChargeAccountID)
                 typPricingMin.SetPricingTableID(enumPricingTableType.SubContractorZone, DBStructure.clsTMS_SubcontractorZone.GetSubcontractorZone(typCustomerOrder.SubcontractorID, typCustomerOrder.DestinationAddressID, _typConnection).ID)
-                typPricingMin.AssignToPricingSearch(typPricingSearchContractorMin, dtPricingDate, enumPricingTableType.Undefined)
+                typPricingMin.AssignToPricingSearch(typPricingSearchContractorMin, dtPricingDate, enumPricingTableType.None)
                 typPricingSearchContractorMin.SearchQuantity = 1
                 If typPricingMin.SearchPricingValues(typPricingSearchContractorMin, True, True, False) = TrueFalseErrorType.True Then
                     Dim tem3 As ManageParameters.cls_Param
@@ -479,7 +479,7 @@ Public Class clsWarehouseCosting_CustomerOrder
                     ' The minimum only tops up what the linehaul lines fall short by. Example:
                     ' minimum 50, linehaul sum 35, one line of 15. This must run after the
                     ' linehaul lines are built and before fuel, which reads the same sum.
-                    tem3 = DBStructure.clsParamVar.GetClass(_typConnection, "SERVICE_CODE", ReturnTypes.OtherFields, typPricingSearchContractorMin.PricingCodeID, True)
+                    tem3 = DBStructure.clsParamVar.GetClass(_typConnection, "SERVICE_CODE", ReturnTypes.NumField1, typPricingSearchContractorMin.PricingCodeID, True)
 
                     ' If the linehaul total is less than the minimum, charge the difference only
                     If typPricingSearchContractorMin.FixedValue > _typCustomerOrderExtraCharges.Where(Function(f) f._ServiceCodeTypeID = lServiceCodeLinehaul).Sum(Function(f) f.ChargeTotal) Then
@@ -516,7 +516,7 @@ Public Class clsWarehouseCosting_CustomerOrder
                 typPricingSearchFL = typPricingFuel.AssignValuesToPricingCode(typCustomerOrder, 0)
                 typPricingFuel.SetPricingTableID(enumPricingTableType.TransportContractor, typCustomerOrder.SubcontractorID)
                 typPricingFuel.SetPricingTableID(enumPricingTableType.SubcontractorChargeAccount, lSubcontractorChargeAccountID)
-                typPricingFuel.AssignToPricingSearch(typPricingSearchFL, dtPricingDate, enumPricingTableType.Undefined)
+                typPricingFuel.AssignToPricingSearch(typPricingSearchFL, dtPricingDate, enumPricingTableType.None)
                 ' The fuel base counts only lines whose service code type is linehaul, so the
                 ' minimum top-up is included only if its own code type is linehaul.
                 typPricingSearchFL.SearchQuantity = _typCustomerOrderExtraCharges.Where(Function(f) f._ServiceCodeTypeID = lServiceCodeLinehaul).Sum(Function(f) f.ChargeTotal)
@@ -527,7 +527,7 @@ Public Class clsWarehouseCosting_CustomerOrder
                     eReturn = TrueFalseErrorType.True
 
                     typExtraChargeFL = New DBStructure.cls_CustomerOrderExtraCharges
-                    tem2FL = DBStructure.clsParamVar.GetClass(_typConnection, "SERVICE_CODE", ReturnTypes.OtherFields, typPricingSearchFL.PricingCodeID, True)
+                    tem2FL = DBStructure.clsParamVar.GetClass(_typConnection, "SERVICE_CODE", ReturnTypes.NumField1, typPricingSearchFL.PricingCodeID, True)
                     typExtraChargeFL.ChargeID = tem2FL.ID
                     ' VariableValue is a percentage of the linehaul sum. Example: 200 × 12.5 /
                     ' 100, charge 25.
@@ -561,13 +561,13 @@ Public Class clsWarehouseCosting_CustomerOrder
                 ' linehaul sum as its base.
                 typPricingValueAdd.SetPricingTableID(enumPricingTableType.Debtor, typCustomerOrder.CustomerID)
 
-                typPricingValueAdd.AssignToPricingSearch(typPricingSearchValueAdd, dtPricingDate, enumPricingTableType.Undefined)
+                typPricingValueAdd.AssignToPricingSearch(typPricingSearchValueAdd, dtPricingDate, enumPricingTableType.None)
                 typPricingSearchValueAdd.SearchQuantity = _typCustomerOrderExtraCharges.Where(Function(f) f._ServiceCodeTypeID = lServiceCodeLinehaul).Sum(Function(f) f.ChargeTotal)
                 Dim eFeedbackValueAdd As TrueFalseErrorType = typPricingValueAdd.SearchPricingValues(typPricingSearchValueAdd, True, True, False)
 
                 ' The service code is looked up before the result is checked, so the Else branch
                 ' can remove a stale value-add line.
-                typSCValueAdd = DBStructure.clsParamVar.GetClass(_typConnection, "SERVICE_CODE", ReturnTypes.OtherFields, typPricingSearchValueAdd.PricingCodeID, True)
+                typSCValueAdd = DBStructure.clsParamVar.GetClass(_typConnection, "SERVICE_CODE", ReturnTypes.NumField1, typPricingSearchValueAdd.PricingCodeID, True)
 
                 If eFeedbackValueAdd = TrueFalseErrorType.True Then
 
@@ -671,7 +671,7 @@ Public Class clsWarehouseCosting_CustomerOrder
             For Each typExtraCharge In _typCustomerOrderExtraCharges
                 ' The type is re-read from Column5 of the service code, replacing the NumField2
                 ' value set earlier. Linehaul lines are left out of TotalExtraCharges.
-                typExtraCharge._ServiceCodeTypeID = CType(Val(clsParamVar.GetValue(_typConnection, "SERVICE_CODE", ReturnTypes.ID, typExtraCharge.ChargeID, ReturnTypes.Column5, False, False)), Int64)
+                typExtraCharge._ServiceCodeTypeID = CType(Val(clsParamVar.GetValue(_typConnection, "SERVICE_CODE", ReturnTypes.ID, typExtraCharge.ChargeID, ReturnTypes.NumField3, False, False)), Int64)
                 If typExtraCharge._ServiceCodeTypeID = lServiceCodeLinehaul Then
                 Else
                     decTotalExtraCharges = decTotalExtraCharges + typExtraCharge.ChargeTotal

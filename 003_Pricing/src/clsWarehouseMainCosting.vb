@@ -21,7 +21,7 @@ Public Class clsWarehouseMainCosting
 			_typConnection = typConnection
 			' Val turns a non-numeric or empty parameter value into 0, so a bad setting gives
 			' pricing code 0 instead of an error.
-			_lMainPricingCodeID = Val(clsParamVar.GetValue(typConnection, "PRICING_CODE", ReturnTypes.STRING_TYPE, "TSR").ToString)
+			_lMainPricingCodeID = Val(clsParamVar.GetValue(typConnection, "PRICING_CODE", ReturnTypes.Code, "TSR").ToString)
 			_typPricingDefaults = New clsDefaultValueVar(_typConnection, "PRICING")
 
 		Catch ex As Exception

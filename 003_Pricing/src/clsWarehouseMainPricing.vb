@@ -21,7 +21,7 @@ Public Class clsWarehouseMainPricing
 			_typConnection = typConnection
 			' Val turns a non-numeric or empty parameter value into 0, so a bad setting gives
 			' pricing code 0 instead of an error.
-			_lMainPricingCodeID = Val(clsParamVar.GetValue(typConnection, "PRICING_CODE", ReturnTypes.STRING_TYPE, "SR").ToString)
+			_lMainPricingCodeID = Val(clsParamVar.GetValue(typConnection, "PRICING_CODE", ReturnTypes.Code, "SR").ToString)
 			_typPricingDefaults = New clsDefaultValueVar(_typConnection, "PRICING")
 
 		Catch ex As Exception

@@ -88,8 +88,8 @@ Public Class clsWarehousePricing_CustomerOrder
                 Dim lstPriceKitComponentLines As List(Of cls_CustomerOrderLine) = Nothing
                 Dim decCoalescedQty As Decimal = 0
                 Dim bTypePricing As Boolean = False
-                If typPricing.GetPopulatedTable(enumPricingTableType.ChargeType) Then
-                    bTypePricing = clsParamVar.GetFlag(_typConnection, "CHARGE_TYPE_FEATURES", ReturnTypes.Name, typCustomerOrder.ChargeTypeID, ReturnTypes.Apply_To_Whole_Order)
+                If typPricing.Contains(enumPricingTableType.ChargeType) Then
+                    bTypePricing = clsParamVar.GetFlag(_typConnection, "CHARGE_TYPE_FEATURES", ReturnTypes.NumField1, typCustomerOrder.ChargeTypeID, ReturnTypes.FlagField1)
                 End If
                 Dim dctProducts As New Dictionary(Of Int64, cls_Product)
                 Dim typKitPick As cls_Product
@@ -475,7 +475,7 @@ Public Class clsWarehousePricing_CustomerOrder
             For Each typExtraCharge As cls_CustomerOrderExtraCharges In lstExtraCharges.ToList
                 ' Sets _ApplyFuelLevy on every charge from its service code, and sums the totals
                 ' of those flagged. These totals already include the repricing just done.
-                typExtraCharge._ApplyFuelLevy = clsParamVar.GetFlag(_typConnection, "SERVICE_CODE", ReturnTypes.ID, typExtraCharge.ChargeID, ReturnTypes.Apply_Fuel_Levy)
+                typExtraCharge._ApplyFuelLevy = clsParamVar.GetFlag(_typConnection, "SERVICE_CODE", ReturnTypes.ID, typExtraCharge.ChargeID, ReturnTypes.FlagField2)
                 If typExtraCharge._ApplyFuelLevy Then decTotalCharges += typExtraCharge.ChargeTotal
             Next
             ' A Date that was never set is year 1, so the delivery date is used if set, then the
@@ -551,7 +551,7 @@ Public Class clsWarehousePricing_CustomerOrder
         Try
             Dim bFound As Boolean = False
             ' Service codes not flagged for customer order charge-type pricing are skipped.
-            If Not clsParamVar.GetFlag(_typConnection, "SERVICE_CODE", ReturnTypes.ID, lServiceCodeID, ReturnTypes.CO_Charge_Type_Pricing) Then Exit Function
+            If Not clsParamVar.GetFlag(_typConnection, "SERVICE_CODE", ReturnTypes.ID, lServiceCodeID, ReturnTypes.FlagField4) Then Exit Function
             If bAdd Then
                 ' check it doesn't already exist
                 For Each typOutwardsExtraCharge As cls_CustomerOrderExtraCharges In typCustomerOrder.CustomerOrderExtraCharges
@@ -592,7 +592,7 @@ Public Class clsWarehousePricing_CustomerOrder
             If typCustomerOrder.Customer.RequireEPGFlag <> YesNoType.Yes Then Return True
             Dim bFound As Boolean = False
             Dim lEPGExtrachargeID As Long = _typCustomerOrderDefaults.GetValue_DefaultValue("EPG_EXTRA_CHARGE")
-            Dim lFirstUOM As Long = CLng(clsParamVar.GetNumericValue(_typConnection, "SERVICE_CODE", ReturnTypes.ID, CStr(lEPGExtrachargeID), ReturnTypes.WMS_Chargeable_Via, False, False))
+            Dim lFirstUOM As Long = CLng(clsParamVar.GetNumericValue(_typConnection, "SERVICE_CODE", ReturnTypes.ID, CStr(lEPGExtrachargeID), ReturnTypes.NumField2, False, False))
             If lEPGExtrachargeID = 0 Then Return True
             For Each typExtraCharge As cls_CustomerOrderExtraCharges In typCustomerOrder.CustomerOrderExtraCharges
                 If typExtraCharge.ChargeID = lEPGExtrachargeID Then

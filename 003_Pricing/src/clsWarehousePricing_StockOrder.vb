@@ -65,11 +65,11 @@ Public Class clsWarehousePricing_StockOrder
             ' Orders in any of these financial statuses are never repriced. The attempt is logged
             ' with a stack trace and returns False.
             If (New List(Of Long) From {
-                clsParamVar.GetID(_typConnection, "STOCK_ORDER_FIN_STATUS", 6, ReturnTypes.Value, False),
-                clsParamVar.GetID(_typConnection, "STOCK_ORDER_FIN_STATUS", 5, ReturnTypes.Value, False),
-                clsParamVar.GetID(_typConnection, "STOCK_ORDER_FIN_STATUS", 3, ReturnTypes.Value, False),
-                clsParamVar.GetID(_typConnection, "STOCK_ORDER_FIN_STATUS", 4, ReturnTypes.Value, False),
-                clsParamVar.GetID(_typConnection, "STOCK_ORDER_FIN_STATUS", 7, ReturnTypes.Value, False)
+                clsParamVar.GetID(_typConnection, "STOCK_ORDER_FIN_STATUS", 6, ReturnTypes.NumField1, False),
+                clsParamVar.GetID(_typConnection, "STOCK_ORDER_FIN_STATUS", 5, ReturnTypes.NumField1, False),
+                clsParamVar.GetID(_typConnection, "STOCK_ORDER_FIN_STATUS", 3, ReturnTypes.NumField1, False),
+                clsParamVar.GetID(_typConnection, "STOCK_ORDER_FIN_STATUS", 4, ReturnTypes.NumField1, False),
+                clsParamVar.GetID(_typConnection, "STOCK_ORDER_FIN_STATUS", 7, ReturnTypes.NumField1, False)
                 }.Contains(typStockOrder.FinancialStatusID)) Then
 
                 Dim strError As String = _typConnection.chlHandler.GetMLMessage("clsWarehousePricing_StockOrder_1", {})
@@ -104,7 +104,7 @@ Public Class clsWarehousePricing_StockOrder
             Dim bApplyChargeTypeToWholeOrder As Boolean = False
 
             If typNewPricing(enumPricingTableType.ChargeType) = True Then
-                bApplyChargeTypeToWholeOrder = clsParamVar.GetFlag(_typConnection, "CHARGE_TYPE_FEATURES", ReturnTypes.Value, typStockOrder.ChargeTypeID, ReturnTypes.ApplyToCharges, False)
+                bApplyChargeTypeToWholeOrder = clsParamVar.GetFlag(_typConnection, "CHARGE_TYPE_FEATURES", ReturnTypes.NumField1, typStockOrder.ChargeTypeID, ReturnTypes.FlagField1, False)
             End If
 
             ' Whole-order charge type pricing is dropped when the charge type matches any product
@@ -156,7 +156,7 @@ Public Class clsWarehousePricing_StockOrder
 
                         'Update Quantities 
                         Select Case typLine._ServiceUOMType
-                            Case eUOMType.VolumetricUOM
+                            Case eUOMType.Volume
                                 If typStockOrder.StatusQuantity(_typConnection, -1) = "QtyOrdered" Then
                                     ' The quantity is recalculated only while it still equals the
                                     ' raw quantity or is zero, so a volume already worked out is
@@ -196,7 +196,7 @@ Public Class clsWarehousePricing_StockOrder
 
                         ' A pricing code set on the service takes priority over the order's
                         ' pricing code.
-                        Dim lServicePriceCode As Long = Val(clsParamVar.GetValue(_typConnection, "SERVICE_CODE", ReturnTypes.ID, typLine.ServiceID, ReturnTypes.Pricing, False, False))
+                        Dim lServicePriceCode As Long = Val(clsParamVar.GetValue(_typConnection, "SERVICE_CODE", ReturnTypes.ID, typLine.ServiceID, ReturnTypes.NumField1, False, False))
 
                         If lServicePriceCode > 0 Then
                             Dim typServicePricingVars As clsNewPricingCodeVariables = clsPricingCode.GetPricingCodeVars(lServicePriceCode, _typConnection.chlHandler, _typConnection.prmParameters, False)
@@ -295,7 +295,7 @@ Public Class clsWarehousePricing_StockOrder
                 Dim typExtraCharges As cls_StockOrderExtraCharges = typStockOrder.StockOrderExtraCharges(i)
                 If typExtraCharges.ManualOverride <> YesNoType.Yes Then
                     '1959
-                    Dim lExtraChargesPriceCode As Long = Val(clsParamVar.GetValue(_typConnection, "SERVICE_CODE", ReturnTypes.ID, typExtraCharges.ChargeID, ReturnTypes.Pricing, False, False))
+                    Dim lExtraChargesPriceCode As Long = Val(clsParamVar.GetValue(_typConnection, "SERVICE_CODE", ReturnTypes.ID, typExtraCharges.ChargeID, ReturnTypes.NumField1, False, False))
                     Dim typNextPricing As clsNewPricingCodeVariables
                     If lExtraChargesPriceCode > 0 Then
                         Dim typServicePricingVars As clsNewPricingCodeVariables = clsPricingCode.GetPricingCodeVars(lExtraChargesPriceCode, _typConnection.chlHandler, _typConnection.prmParameters, False)
@@ -346,18 +346,18 @@ Public Class clsWarehousePricing_StockOrder
                                     ' other UOM type keeps the charge quantity that was searched
                                     ' with.
                                     Select Case clsCommonFunctions.GetUOMType(_typConnection, lTimeUOMMatchID)
-                                        Case eUOMType.WeightUOM
+                                        Case eUOMType.Weight
                                             typPricingSearch.SearchQuantity = typStockOrder.GetTotalWeight(_typConnection)
                                             typPricingSearch.SearchChangedQty(_typConnection)
                                             typNextPricing.LastPricingSearch = typPricingSearch.Clone
 
-                                        Case eUOMType.VolumetricUOM
+                                        Case eUOMType.Volume
                                             'We're basing the search on total cubic from the stock order itself.
                                             typPricingSearch.SearchQuantity = typStockOrder.GetTotalCubic(_typConnection)
                                             typPricingSearch.SearchChangedQty(_typConnection)
                                             typNextPricing.LastPricingSearch = typPricingSearch.Clone
 
-                                        Case eUOMType.UnitsUOM
+                                        Case eUOMType.Quantity
                                             'Pick up quantity available.
                                             typPricingSearch.SearchQuantity = typExtraCharges.ChargeQuantity
                                             typPricingSearch.SearchChangedQty(_typConnection)
@@ -453,7 +453,7 @@ Public Class clsWarehousePricing_StockOrder
         Try
             Dim bFound As Boolean = False
             ' Service codes without the ApplyToCharges flag are never added automatically.
-            If clsParamVar.GetFlag(_typConnection, "SERVICE_CODE", ReturnTypes.ID, lServiceCodeID, ReturnTypes.ApplyToCharges, False) = False Then Exit Try
+            If clsParamVar.GetFlag(_typConnection, "SERVICE_CODE", ReturnTypes.ID, lServiceCodeID, ReturnTypes.FlagField1, False) = False Then Exit Try
 
             If bAdd = True Then
 
@@ -509,7 +509,7 @@ Public Class clsWarehousePricing_StockOrder
             For Each orderExtraCharge In lstReturn
                 ' Only extra charges whose service code carries the ApplyToInvoices flag count
                 ' toward the levy base.
-                orderExtraCharge._ApplyFuelLevy = clsParamVar.GetFlag(_typConnection, "SERVICE_CODE", ReturnTypes.ID, orderExtraCharge.ChargeID, ReturnTypes.ApplyToInvoices, False)
+                orderExtraCharge._ApplyFuelLevy = clsParamVar.GetFlag(_typConnection, "SERVICE_CODE", ReturnTypes.ID, orderExtraCharge.ChargeID, ReturnTypes.FlagField2, False)
                 If orderExtraCharge._ApplyFuelLevy Then
                     decTotalForFuelLevy += orderExtraCharge.ChargeTotal
                 End If

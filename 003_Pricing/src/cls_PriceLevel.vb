@@ -6,7 +6,7 @@ Namespace Pricing
 ''' Maps the class to the PriceLevel table and enables synchronisation through
 ''' daldeRel.cls_Sync.
 ''' </summary>
-<Table("PriceLevel", IsSync:=True, SyncType:="daldeRel.cls_Sync")> Public Class cls_PriceLevel
+<daldeRel.cls_Sync.Table("PriceLevel", IsSync:=True, SyncType:="daldeRel.cls_Sync")> Public Class cls_PriceLevel
     Inherits daldeRel.cls_Sync
 
     ''' <summary>

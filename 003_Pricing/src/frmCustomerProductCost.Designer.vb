@@ -151,7 +151,7 @@ Partial Class frmCustomerProductCost
         Me.txtProductGroup.MaxLength = 20
         Me.txtProductGroup.MenuName = ""
         Me.txtProductGroup.MinLength = 0
-        Me.txtProductGroup.Mode = ICS_DX_Controls.DisplayMode.CodeOnly
+        Me.txtProductGroup.Mode = ICS_DX_Controls.DisplayMode.Code
         Me.txtProductGroup.Name = "txtProductGroup"
         Me.txtProductGroup.NumericValue = 0R
         Me.txtProductGroup.ParamName = "PRODUCT_GROUP"
@@ -188,7 +188,7 @@ Partial Class frmCustomerProductCost
         Me.txtProduct.MaxLength = 20
         Me.txtProduct.MenuName = "mnuIMS_Product_Listbox"
         Me.txtProduct.MinLength = 0
-        Me.txtProduct.Mode = ICS_DX_Controls.DisplayMode.CodeOnly
+        Me.txtProduct.Mode = ICS_DX_Controls.DisplayMode.Code
         Me.txtProduct.Name = "txtProduct"
         Me.txtProduct.NumericValue = 0R
         Me.txtProduct.ParamName = ""
@@ -413,7 +413,7 @@ Partial Class frmCustomerProductCost
         Me.txtCustomer.MaxLength = 20
         Me.txtCustomer.MenuName = "mnuDebtor_Listbox"
         Me.txtCustomer.MinLength = 0
-        Me.txtCustomer.Mode = ICS_DX_Controls.DisplayMode.CodeOnly
+        Me.txtCustomer.Mode = ICS_DX_Controls.DisplayMode.Code
         Me.txtCustomer.Name = "txtCustomer"
         Me.txtCustomer.NumericValue = 0R
         Me.txtCustomer.ParamName = ""

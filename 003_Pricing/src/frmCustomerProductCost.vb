@@ -211,7 +211,7 @@ Public Class frmCustomerProductCost
             End If
 
             'Ensure that the customer has been filled in.
-            If Not clsCommonFunctions.ValidateAdvText(txtCustomer, lblCustomer.Text, ICS_Enums.eValAdvText.eNonEmpty, _
+            If Not clsCommonFunctions.ValidateAdvText(txtCustomer, lblCustomer.Text, ICS_Enums.eValAdvText.cAVT_ID, _
                                                       _typConnection, False) Then
                 Exit Sub
             End If
@@ -323,7 +323,7 @@ Public Class frmCustomerProductCost
 
     Private Sub btnExport_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnExport.Click
         Try
-            clsExportClass.ExportFile(grdProductCost, Me.Text, False)
+            AdvancedSearch.clsExportClass.ExportFile(grdProductCost, Me.Text, False)
         Catch ex As Exception
             _typConnection.chlHandler.Err_Handler(System.Reflection.MethodInfo.GetCurrentMethod.Name, ex, MsgBoxStyle.Critical)
         End Try
@@ -333,7 +333,7 @@ Public Class frmCustomerProductCost
         Try
             'Handles the printing of the grid.
             If _iPrintObject IsNot Nothing Then
-                _iPrintObject.Print(Me, grdProductCost, ICS_Enums.enumPaperLayoutType.ePaperLandscape, _
+                _iPrintObject.Print(Me, grdProductCost, ICS_Enums.enumPaperLayoutType.Landscape, _
                                     _typConnection.chlHandler, "", Nothing)
             Else
                 ' Thrown so the shared handler reports the missing print object.
@@ -424,7 +424,7 @@ Public Class frmCustomerProductCost
 
             ' Clamped so the combo index matches: a value of 0 or less becomes 3, and anything
             ' above 6 becomes 6. The combo lists "0" to "6", so the index equals the digit count.
-            intNumDigitsRounding = Val(_typDefaultValueVar.GetValue("COST_PRECISION_RESULT", clsDefaultValueVar.EnumReturnValue.eValue))
+            intNumDigitsRounding = Val(_typDefaultValueVar.GetValue("COST_PRECISION_RESULT", clsDefaultValueVar.EnumReturnValue.Value))
 
             Select Case intNumDigitsRounding
                 Case Is <= 0

@@ -44,7 +44,7 @@ Partial Class frmCustomerRatePrinting
         Me.txtCustomer.Location = New System.Drawing.Point(117, 20)
         Me.txtCustomer.MaxLength = 20
         Me.txtCustomer.MenuName = "mnudebtor_listbox"
-        Me.txtCustomer.Mode = ICS_DX_Controls.DisplayMode.Coded
+        Me.txtCustomer.Mode = ICS_DX_Controls.DisplayMode.Code
         Me.txtCustomer.Name = "txtCustomer"
         Me.txtCustomer.NumericValue = 0.0R
         Me.txtCustomer.ParamName = ""

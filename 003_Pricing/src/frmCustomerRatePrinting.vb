@@ -68,7 +68,7 @@ Public Class frmCustomerRatePrinting
         Try
             ' The customer must be filled in. If not, the form stays open and Print is left
             ' unchanged.
-            If DBStructure.clsCommonFunctions.ValidateAdvText(txtCustomer, lblCustomer.Text, ICS_Enums.eValAdvText.MustPopulated, _typConnection, False) = False Then
+            If DBStructure.clsCommonFunctions.ValidateAdvText(txtCustomer, lblCustomer.Text, ICS_Enums.eValAdvText.cAVT_ID, _typConnection, False) = False Then
                 Exit Sub
             End If
 

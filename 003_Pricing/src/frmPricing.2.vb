@@ -27,7 +27,7 @@ Partial Public Class frmPricing
                 Case Else
                     strFormNameSuffix = "_Entry"
             End Select
-            Dim PricingCodeType As ManageParameters.cls_Param = DBStructure.clsParamVar.GetClass(_typConnection, "PRICINGCODE_TYPE", ManageParameters.ReturnTypes.Literal, _ePricingType, False)
+            Dim PricingCodeType As ManageParameters.cls_Param = DBStructure.clsParamVar.GetClass(_typConnection, "PRICINGCODE_TYPE", ManageParameters.ReturnTypes.NumField1, _ePricingType, False)
             If PricingCodeType IsNot Nothing Then
                 Me.Text = PricingCodeType.Description
             End If

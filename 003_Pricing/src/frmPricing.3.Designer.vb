@@ -505,7 +505,7 @@ Partial Class frmPricing
         Me.txtPricingTable_12.MaxLength = 20
         Me.txtPricingTable_12.MenuName = ""
         Me.txtPricingTable_12.MinLength = 0
-        Me.txtPricingTable_12.Mode = ICS_DX_Controls.DisplayMode.ReadWrite
+        Me.txtPricingTable_12.Mode = ICS_DX_Controls.DisplayMode.Code
         Me.txtPricingTable_12.Name = "txtPricingTable_12"
         Me.txtPricingTable_12.NumericValue = 0.0R
         Me.txtPricingTable_12.ParamName = ""
@@ -593,7 +593,7 @@ Partial Class frmPricing
         Me.txtPricingTable_11.MaxLength = 20
         Me.txtPricingTable_11.MenuName = ""
         Me.txtPricingTable_11.MinLength = 0
-        Me.txtPricingTable_11.Mode = ICS_DX_Controls.DisplayMode.ReadWrite
+        Me.txtPricingTable_11.Mode = ICS_DX_Controls.DisplayMode.Code
         Me.txtPricingTable_11.Name = "txtPricingTable_11"
         Me.txtPricingTable_11.NumericValue = 0.0R
         Me.txtPricingTable_11.ParamName = ""
@@ -681,7 +681,7 @@ Partial Class frmPricing
         Me.txtPricingTable_10.MaxLength = 20
         Me.txtPricingTable_10.MenuName = ""
         Me.txtPricingTable_10.MinLength = 0
-        Me.txtPricingTable_10.Mode = ICS_DX_Controls.DisplayMode.ReadWrite
+        Me.txtPricingTable_10.Mode = ICS_DX_Controls.DisplayMode.Code
         Me.txtPricingTable_10.Name = "txtPricingTable_10"
         Me.txtPricingTable_10.NumericValue = 0.0R
         Me.txtPricingTable_10.ParamName = ""
@@ -842,7 +842,7 @@ Partial Class frmPricing
         Me.txtMaximumQty.MaxLength = 20
         Me.txtMaximumQty.MenuName = ""
         Me.txtMaximumQty.MinLength = 0
-        Me.txtMaximumQty.Mode = ICS_DX_Controls.DisplayMode.ReadWrite
+        Me.txtMaximumQty.Mode = ICS_DX_Controls.DisplayMode.Code
         Me.txtMaximumQty.Name = "txtMaximumQty"
         Me.txtMaximumQty.NumericValue = 0.0R
         Me.txtMaximumQty.ParamName = ""
@@ -1093,7 +1093,7 @@ Partial Class frmPricing
         Me.txtPricingTable_7.MaxLength = 20
         Me.txtPricingTable_7.MenuName = ""
         Me.txtPricingTable_7.MinLength = 0
-        Me.txtPricingTable_7.Mode = ICS_DX_Controls.DisplayMode.ReadWrite
+        Me.txtPricingTable_7.Mode = ICS_DX_Controls.DisplayMode.Code
         Me.txtPricingTable_7.Name = "txtPricingTable_7"
         Me.txtPricingTable_7.NumericValue = 0.0R
         Me.txtPricingTable_7.ParamName = ""
@@ -1130,7 +1130,7 @@ Partial Class frmPricing
         Me.txtPricingTable_8.MaxLength = 20
         Me.txtPricingTable_8.MenuName = ""
         Me.txtPricingTable_8.MinLength = 0
-        Me.txtPricingTable_8.Mode = ICS_DX_Controls.DisplayMode.ReadWrite
+        Me.txtPricingTable_8.Mode = ICS_DX_Controls.DisplayMode.Code
         Me.txtPricingTable_8.Name = "txtPricingTable_8"
         Me.txtPricingTable_8.NumericValue = 0.0R
         Me.txtPricingTable_8.ParamName = ""
@@ -1167,7 +1167,7 @@ Partial Class frmPricing
         Me.txtPricingTable_9.MaxLength = 20
         Me.txtPricingTable_9.MenuName = ""
         Me.txtPricingTable_9.MinLength = 0
-        Me.txtPricingTable_9.Mode = ICS_DX_Controls.DisplayMode.ReadWrite
+        Me.txtPricingTable_9.Mode = ICS_DX_Controls.DisplayMode.Code
         Me.txtPricingTable_9.Name = "txtPricingTable_9"
         Me.txtPricingTable_9.NumericValue = 0.0R
         Me.txtPricingTable_9.ParamName = ""
@@ -1204,7 +1204,7 @@ Partial Class frmPricing
         Me.txtPricingTable_6.MaxLength = 20
         Me.txtPricingTable_6.MenuName = ""
         Me.txtPricingTable_6.MinLength = 0
-        Me.txtPricingTable_6.Mode = ICS_DX_Controls.DisplayMode.ReadWrite
+        Me.txtPricingTable_6.Mode = ICS_DX_Controls.DisplayMode.Code
         Me.txtPricingTable_6.Name = "txtPricingTable_6"
         Me.txtPricingTable_6.NumericValue = 0.0R
         Me.txtPricingTable_6.ParamName = ""
@@ -1598,7 +1598,7 @@ Partial Class frmPricing
         Me.txtPricingTable_3.MaxLength = 20
         Me.txtPricingTable_3.MenuName = ""
         Me.txtPricingTable_3.MinLength = 0
-        Me.txtPricingTable_3.Mode = ICS_DX_Controls.DisplayMode.ReadWrite
+        Me.txtPricingTable_3.Mode = ICS_DX_Controls.DisplayMode.Code
         Me.txtPricingTable_3.Name = "txtPricingTable_3"
         Me.txtPricingTable_3.NumericValue = 0.0R
         Me.txtPricingTable_3.ParamName = ""
@@ -1635,7 +1635,7 @@ Partial Class frmPricing
         Me.txtPricingTable_4.MaxLength = 20
         Me.txtPricingTable_4.MenuName = ""
         Me.txtPricingTable_4.MinLength = 0
-        Me.txtPricingTable_4.Mode = ICS_DX_Controls.DisplayMode.ReadWrite
+        Me.txtPricingTable_4.Mode = ICS_DX_Controls.DisplayMode.Code
         Me.txtPricingTable_4.Name = "txtPricingTable_4"
         Me.txtPricingTable_4.NumericValue = 0.0R
         Me.txtPricingTable_4.ParamName = ""
@@ -1672,7 +1672,7 @@ Partial Class frmPricing
         Me.txtPricingTable_5.MaxLength = 20
         Me.txtPricingTable_5.MenuName = ""
         Me.txtPricingTable_5.MinLength = 0
-        Me.txtPricingTable_5.Mode = ICS_DX_Controls.DisplayMode.ReadWrite
+        Me.txtPricingTable_5.Mode = ICS_DX_Controls.DisplayMode.Code
         Me.txtPricingTable_5.Name = "txtPricingTable_5"
         Me.txtPricingTable_5.NumericValue = 0.0R
         Me.txtPricingTable_5.ParamName = ""
@@ -1709,7 +1709,7 @@ Partial Class frmPricing
         Me.txtPricingTable_2.MaxLength = 20
         Me.txtPricingTable_2.MenuName = ""
         Me.txtPricingTable_2.MinLength = 0
-        Me.txtPricingTable_2.Mode = ICS_DX_Controls.DisplayMode.ReadWrite
+        Me.txtPricingTable_2.Mode = ICS_DX_Controls.DisplayMode.Code
         Me.txtPricingTable_2.Name = "txtPricingTable_2"
         Me.txtPricingTable_2.NumericValue = 0.0R
         Me.txtPricingTable_2.ParamName = ""
@@ -1746,7 +1746,7 @@ Partial Class frmPricing
         Me.txtPricingTable_1.MaxLength = 20
         Me.txtPricingTable_1.MenuName = "mnudebtor_listbox"
         Me.txtPricingTable_1.MinLength = 0
-        Me.txtPricingTable_1.Mode = ICS_DX_Controls.DisplayMode.ReadWrite
+        Me.txtPricingTable_1.Mode = ICS_DX_Controls.DisplayMode.Code
         Me.txtPricingTable_1.Name = "txtPricingTable_1"
         Me.txtPricingTable_1.NumericValue = 0.0R
         Me.txtPricingTable_1.ParamName = ""
@@ -1782,7 +1782,7 @@ Partial Class frmPricing
         Me.txtPricingCode.MaxLength = 20
         Me.txtPricingCode.MenuName = ""
         Me.txtPricingCode.MinLength = 0
-        Me.txtPricingCode.Mode = ICS_DX_Controls.DisplayMode.ReadWrite
+        Me.txtPricingCode.Mode = ICS_DX_Controls.DisplayMode.Code
         Me.txtPricingCode.Name = "txtPricingCode"
         Me.txtPricingCode.NumericValue = 0.0R
         Me.txtPricingCode.ParamName = "PRICING_CODE"
@@ -2081,7 +2081,7 @@ Partial Class frmPricing
         Me.txtSupplier.MaxLength = 20
         Me.txtSupplier.MenuName = "mnuCreditor_Listbox"
         Me.txtSupplier.MinLength = 0
-        Me.txtSupplier.Mode = ICS_DX_Controls.DisplayMode.ReadWrite
+        Me.txtSupplier.Mode = ICS_DX_Controls.DisplayMode.Code
         Me.txtSupplier.Name = "txtSupplier"
         Me.txtSupplier.NumericValue = 0.0R
         Me.txtSupplier.ParamName = ""

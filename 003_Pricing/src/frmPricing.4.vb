@@ -1,6 +1,6 @@
 Imports System.Reflection
 Imports System.Web.UI
-Imports Common_Library
+Imports CommonLibrary
 Imports ICS_DX_Controls
 Imports Enums
 Imports DevExpress.XtraEditors

@@ -133,7 +133,7 @@ Partial Public Class frmPricing
 
                 ' The stored MaximumQtyTypeEnum is matched against NumField6 to find the parameter
                 ' ID the lookup box needs.
-                txtMaximumQtyType.ID = clsParamVar.GetValue(_typConnection, "PRICING_MAX_VALUE_TYPE", ManageParameters.ReturnTypes.ID_Value, .MaximumQtyTypeEnum, ManageParameters.ReturnTypes.NumField6)
+                txtMaximumQtyType.ID = clsParamVar.GetValue(_typConnection, "PRICING_MAX_VALUE_TYPE", ManageParameters.ReturnTypes.NumField1, .MaximumQtyTypeEnum, ManageParameters.ReturnTypes.NumField6)
 
                 txtMaximumQtyType.PopulateDetails()
 
@@ -159,7 +159,7 @@ Partial Public Class frmPricing
             End With
 
             clsPricingAuditLog.SetGrid(_typConnection, grdPricingAuditLog)
-            clsPricingAuditLog.RefreshGridData(_typConnection, grdPricingAuditLog, _typPricing.Pricing.ID)
+            clsPricingAuditLog.RefreshGridData(_typConnection, grdPricingAuditLog, _typPricing.Pricing.ID, True)
 
             Me.lblPricingAuditLog.Visible = Me.grdPricingAuditLog.Visible
 
@@ -197,7 +197,7 @@ Partial Public Class frmPricing
             If Me.gdvQtyBreak.RowCount = 1 Then
                 ' This is the reverse lookup: from the parameter ID to its Code, which the grid
                 ' shows in QtyToDesc.
-                strValue = clsParamVar.GetValue(_typConnection, "PRICING_MAX_VALUE_TYPE", ManageParameters.ReturnTypes.ID_Value, Val(txtMaximumQtyType.NumericValue), ManageParameters.ReturnTypes.Code)
+                strValue = clsParamVar.GetValue(_typConnection, "PRICING_MAX_VALUE_TYPE", ManageParameters.ReturnTypes.NumField1, Val(txtMaximumQtyType.NumericValue), ManageParameters.ReturnTypes.Code)
 
                 Me.gdvQtyBreak.SetRowCellValue(0, "QtyToDesc", strValue)
                 Me.gdvQtyBreak.SetRowCellValue(0, "QtyFrom", 0)
@@ -415,7 +415,7 @@ Partial Public Class frmPricing
 
                         ' DELETE CRITERIA WITH CRITERIAMETHOD=2 AND NO CHARGECODES
                         If SavePricing Then
-                            SavePricing = clsPricing.DeletePricing(_typConnection)
+                            SavePricing = clsPricing.DeletePricing(_typConnection, Nothing)
                         End If
 
                         If SavePricing Then
@@ -574,7 +574,7 @@ Partial Public Class frmPricing
             ' The supplier and claim amount are only required when the supplier checkbox is
             ' ticked.
             If chkSupplierInit.Checked Then
-                If Not clsCommonFunctions.ValidateAdvText(txtSupplier, lblSupplier.Text, eValAdvText.Over0, _typConnection) Then Exit Function
+                If Not clsCommonFunctions.ValidateAdvText(txtSupplier, lblSupplier.Text, eValAdvText.cAVT_ID, _typConnection) Then Exit Function
                 If Not clsCommonFunctions.ValidateNumeric(txtClaimAmount, lblClaimAmount.Text, True, _typConnection) Then Exit Function
             End If
 

@@ -5,7 +5,7 @@ Imports System.Math
 
 Namespace Pricing
 Partial Public Class frmPricing
-    Inherits LANTAVIA_DX_Controls.LANTAVIA_DX_Form
+    Inherits ICS_DX_Controls.ICS_DX_Form
 
 #Region "  Private Class Variables  "
 

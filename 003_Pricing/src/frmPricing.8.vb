@@ -1,15 +1,15 @@
 Option Explicit On
 Option Strict On
 
-Imports LANTAVIA_DX_Controls
+Imports ICS_DX_Controls
 Imports CommonLibrary
 Imports DBStructure
 Imports DBConnector
-Imports LANTAVIA_Enums
+Imports ICS_Enums
 
 Namespace Pricing
 Partial Public Class frmPricing
-    Inherits LANTAVIA_DX_Controls.LANTAVIA_DX_Form
+    Inherits ICS_DX_Controls.ICS_DX_Form
 
 
 #Region "   Members"
@@ -68,8 +68,8 @@ Partial Public Class frmPricing
                 ' The type takes two lookups: the PRICING_TABLE record for the field's ID, then
                 ' the PRICING_TABLE_TYPE_ENUM record named by its NumField1, whose NumField1 is
                 ' the type number compared below.
-                typParam = clsParamVar.GetClass(_typConnection, "PRICING_TABLE", ManageParameters.ReturnTypes.ALL, iID_PricingTable, False)
-                iPricingTableType = clsParamVar.GetClass(_typConnection, "PRICING_TABLE_TYPE_ENUM", ManageParameters.ReturnTypes.ALL, typParam.NumField1, False).NumField1
+                typParam = clsParamVar.GetClass(_typConnection, "PRICING_TABLE", ManageParameters.ReturnTypes.ID, iID_PricingTable, False)
+                iPricingTableType = clsParamVar.GetClass(_typConnection, "PRICING_TABLE_TYPE_ENUM", ManageParameters.ReturnTypes.ID, typParam.NumField1, False).NumField1
 
                 ' A type 1 table is the source of the range; the ID currently selected in its
                 ' control becomes the filter value.
@@ -137,8 +137,8 @@ Partial Public Class frmPricing
                         iID_PricingTable = CLng(_typPricing.PricingCodeInfo.NumField13)
                 End Select
 
-                typParam = clsParamVar.GetClass(_typConnection, "PRICING_TABLE", ManageParameters.ReturnTypes.ALL, iID_PricingTable, False)
-                iPricingTableType = clsParamVar.GetClass(_typConnection, "PRICING_TABLE_TYPE_ENUM", ManageParameters.ReturnTypes.ALL, typParam.NumField1, False).NumField1
+                typParam = clsParamVar.GetClass(_typConnection, "PRICING_TABLE", ManageParameters.ReturnTypes.ID, iID_PricingTable, False)
+                iPricingTableType = clsParamVar.GetClass(_typConnection, "PRICING_TABLE_TYPE_ENUM", ManageParameters.ReturnTypes.ID, typParam.NumField1, False).NumField1
 
                 ' Second pass: the first table whose type is 39 gets a hidden condition that keeps
                 ' rows with Numfield10 either 0 or equal to the chosen cubic range. For example, a
@@ -230,8 +230,8 @@ Partial Public Class frmPricing
                         iID_PricingTable = CLng(_typPricing.PricingCodeInfo.NumField13)
                 End Select
 
-                typParam = clsParamVar.GetClass(_typConnection, "PRICING_TABLE", ManageParameters.ReturnTypes.ALL, iID_PricingTable, False)
-                iPricingTableType = clsParamVar.GetClass(_typConnection, "PRICING_TABLE_TYPE_ENUM", ManageParameters.ReturnTypes.ALL, typParam.NumField1, False).NumField1
+                typParam = clsParamVar.GetClass(_typConnection, "PRICING_TABLE", ManageParameters.ReturnTypes.ID, iID_PricingTable, False)
+                iPricingTableType = clsParamVar.GetClass(_typConnection, "PRICING_TABLE_TYPE_ENUM", ManageParameters.ReturnTypes.ID, typParam.NumField1, False).NumField1
 
                 If (iPricingTableType = 1) Then
                     Select Case i
@@ -295,8 +295,8 @@ Partial Public Class frmPricing
                         iID_PricingTable = CLng(_typPricing.PricingCodeInfo.NumField13)
                 End Select
 
-                typParam = clsParamVar.GetClass(_typConnection, "PRICING_TABLE", ManageParameters.ReturnTypes.ALL, iID_PricingTable, False)
-                iPricingTableType = clsParamVar.GetClass(_typConnection, "PRICING_TABLE_TYPE_ENUM", ManageParameters.ReturnTypes.ALL, typParam.NumField1, False).NumField1
+                typParam = clsParamVar.GetClass(_typConnection, "PRICING_TABLE", ManageParameters.ReturnTypes.ID, iID_PricingTable, False)
+                iPricingTableType = clsParamVar.GetClass(_typConnection, "PRICING_TABLE_TYPE_ENUM", ManageParameters.ReturnTypes.ID, typParam.NumField1, False).NumField1
 
                 ' Type 42 is the item range dependent table; the condition has the same form as
                 ' the cubic one, e.g. "Numfield10 = 0 OR Numfield10 = 57" for range 57.
@@ -382,8 +382,8 @@ Partial Public Class frmPricing
                         iID_PricingTable = CLng(_typPricing.PricingCodeInfo.NumField13)
                 End Select
 
-                typParam = clsParamVar.GetClass(_typConnection, "PRICING_TABLE", ManageParameters.ReturnTypes.ALL, iID_PricingTable, False)
-                iPricingTableType = clsParamVar.GetClass(_typConnection, "PRICING_TABLE_TYPE_ENUM", ManageParameters.ReturnTypes.ALL, typParam.NumField1, False).NumField1
+                typParam = clsParamVar.GetClass(_typConnection, "PRICING_TABLE", ManageParameters.ReturnTypes.ID, iID_PricingTable, False)
+                iPricingTableType = clsParamVar.GetClass(_typConnection, "PRICING_TABLE_TYPE_ENUM", ManageParameters.ReturnTypes.ID, typParam.NumField1, False).NumField1
                 ' A type 18 table is the source; its selected ID is the subcontractor zone used to
                 ' narrow the type 19 table.
                 If (iPricingTableType = 18) Then
@@ -448,8 +448,8 @@ Partial Public Class frmPricing
                         iID_PricingTable = CLng(_typPricing.PricingCodeInfo.NumField13)
                 End Select
 
-                typParam = clsParamVar.GetClass(_typConnection, "PRICING_TABLE", ManageParameters.ReturnTypes.ALL, iID_PricingTable, False)
-                iPricingTableType = clsParamVar.GetClass(_typConnection, "PRICING_TABLE_TYPE_ENUM", ManageParameters.ReturnTypes.ALL, typParam.NumField1, False).NumField1
+                typParam = clsParamVar.GetClass(_typConnection, "PRICING_TABLE", ManageParameters.ReturnTypes.ID, iID_PricingTable, False)
+                iPricingTableType = clsParamVar.GetClass(_typConnection, "PRICING_TABLE_TYPE_ENUM", ManageParameters.ReturnTypes.ID, typParam.NumField1, False).NumField1
 
                 ' The first type 19 table is narrowed by search field values rather than an
                 ' INNERSQL condition: the zone ID as text in field 1 and the fixed "LOCK
@@ -513,13 +513,13 @@ Partial Public Class frmPricing
             If (_bPricingCodeHasProductAndUOM = False) Then Exit Sub
 
             ' Add Hidden Filters on Pricing Table Controls
-            Dim pnl As LANTAVIA_DX_Panel = CType(Controls.Item("PanelMain"), LANTAVIA_DX_Panel)
+            Dim pnl As ICS_DX_Panel = CType(Controls.Item("PanelMain"), ICS_DX_Panel)
             ' Controls.Item looks only at the form's direct children, so PanelMain must sit
             ' directly on the form for this filter to apply.
             If (pnl Is Nothing) Then Exit Sub
 
-            Dim txtControl As LANTAVIA_DX_Textbox_Advanced
-            Dim txtControl_UOM As LANTAVIA_DX_Textbox_Advanced
+            Dim txtControl As ICS_DX_Textbox_Advanced
+            Dim txtControl_UOM As ICS_DX_Textbox_Advanced
             Dim ctlC As Control
             Dim strList As String = ""
 
@@ -527,9 +527,9 @@ Partial Public Class frmPricing
             ' by name inside PanelMain, e.g. field number 4 gives "txtPricingTable_4". A control
             ' of another type there makes CType throw, which the handler below reports.
             ctlC = pnl.Controls("txtPricingTable_" & _iProductFieldNum)
-            txtControl = CType(ctlC, LANTAVIA_DX_Textbox_Advanced)
+            txtControl = CType(ctlC, ICS_DX_Textbox_Advanced)
             ctlC = pnl.Controls("txtPricingTable_" & _iUOMFieldNum)
-            txtControl_UOM = CType(ctlC, LANTAVIA_DX_Textbox_Advanced)
+            txtControl_UOM = CType(ctlC, ICS_DX_Textbox_Advanced)
 
             ' If either control is not on the panel, the method returns without changing any
             ' filter.

@@ -1,10 +1,10 @@
-Imports LANTAVIA_Enums
+Imports ICS_Enums
 Imports DBStructure
 Imports ManageParameters
 
 Namespace Pricing
 Partial Public Class frmPricing
-    Inherits LANTAVIA_DX_Controls.LANTAVIA_DX_Form
+    Inherits ICS_DX_Controls.ICS_DX_Form
 
     Private Enum EnumSaveMode
         Save = 1
@@ -319,7 +319,7 @@ Partial Public Class frmPricing
     Private Sub gdvQtyBreak_CellValueChanged(sender As Object, e As DevExpress.XtraGrid.Views.Base.CellValueChangedEventArgs) Handles gdvQtyBreak.CellValueChanged
         Try
             If _bIsLoading = True Then Exit Sub
-            Dim myGridView As LANTAVIAGrid.XtraDBGridView = CType(sender, LANTAVIAGrid.XtraDBGridView)
+            Dim myGridView As ICSGrid.XtraDBGridView = CType(sender, ICSGrid.XtraDBGridView)
             ' Handles with no data source row give a negative index, and the check below leaves on
             ' those.
             Dim iRowIndex As Integer = myGridView.GetDataSourceRowIndex(myGridView.FocusedRowHandle)
@@ -344,7 +344,7 @@ Partial Public Class frmPricing
             'initialize the symbol
             Dim strSymbol As String
 
-            strSymbol = DBStructure.clsParamVar.GetValue(_typConnection, "PRICING_MAX_VALUE_TYPE", ReturnTypes.NumField, Val(txtMaximumQtyType.NumericValue), ReturnTypes.StringField, False, False)
+            strSymbol = DBStructure.clsParamVar.GetValue(_typConnection, "PRICING_MAX_VALUE_TYPE", ReturnTypes.NumField1, Val(txtMaximumQtyType.NumericValue), ReturnTypes.TextField1, False, False)
 
             'put the symbol on the last data row
             If myGridView.RowCount - iRowIndex <= 2 Then
@@ -366,7 +366,7 @@ Partial Public Class frmPricing
                 myGridView.FocusedRowHandle = iRowHandle
                 myGridView.FocusedColumn = myGridView.Columns("ValuePerUnit")
                 ' The editor is not opened when the form does not allow updates.
-                If Mode <> enumFormOpeningMode.NO_UPDATE_ALLOWED Then
+                If Mode <> enumFormOpeningMode.View Then
                     myGridView.ShowEditor()
                 End If
             End If
@@ -375,7 +375,7 @@ Partial Public Class frmPricing
             Dim iMaxType As clsPricingEffectiveDate.enumMaximumValueType = CType(CInt(txtMaximumQtyType.NumericValue), clsPricingEffectiveDate.enumMaximumValueType)
             ' For AMOUNT and QTY types, the max field mirrors the latest QtyFrom. Other types
             ' leave it unchanged.
-            If iMaxType = clsPricingEffectiveDate.enumMaximumValueType.AMOUNT Or iMaxType = clsPricingEffectiveDate.enumMaximumValueType.QTY Then
+            If iMaxType = clsPricingEffectiveDate.enumMaximumValueType.Capped Or iMaxType = clsPricingEffectiveDate.enumMaximumValueType.Limited Then
                 txtMaximumQty.Text = _typConnection.mlpProcessor.FormatNumber(QtyFrom, "Decimal")
             End If
 
@@ -442,8 +442,8 @@ Partial Public Class frmPricing
             Dim strSymbol As String
             Dim iMaxType As Integer
 
-            strSymbol = CType(DBStructure.clsParamVar.GetValue(_typConnection, "PRICING_MAX_VALUE_TYPE", ReturnTypes.ID, txtMaximumQtyType.ID, ReturnTypes.StringField, False, False), String)
-            iMaxType = CInt(DBStructure.clsParamVar.GetValue(_typConnection, "PRICING_MAX_VALUE_TYPE", ReturnTypes.ID, txtMaximumQtyType.ID, ReturnTypes.NumField, False, False))
+            strSymbol = CType(DBStructure.clsParamVar.GetValue(_typConnection, "PRICING_MAX_VALUE_TYPE", ReturnTypes.ID, txtMaximumQtyType.ID, ReturnTypes.TextField1, False, False), String)
+            iMaxType = CInt(DBStructure.clsParamVar.GetValue(_typConnection, "PRICING_MAX_VALUE_TYPE", ReturnTypes.ID, txtMaximumQtyType.ID, ReturnTypes.NumField1, False, False))
 
             'update the last cell
             gdvQtyBreak.SetRowCellValue(gdvQtyBreak.RowCount - 2, "QtyToDesc", strSymbol)

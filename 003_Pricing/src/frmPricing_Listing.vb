@@ -61,7 +61,7 @@ Public Class frmPricing_Listing
             Dim sListingFormNameSuffix As String = "_Listing"
             Dim formTitle As cls_Param = clsParamVar.GetClass(_typConnection,
                                                               "PRICINGCODE_TYPE",
-                                                              ReturnTypes.H_Class,
+                                                              ReturnTypes.NumField1,
                                                               _ePricingType,
                                                               False)
             If Not formTitle Is Nothing Then
@@ -683,9 +683,9 @@ Handles grdPricingCode.LostFocus
 
             'Get the Customer TableID
             _lCustomerTableID = _typConnection.prmParameters.GetParamID("PRICING_TABLE",
-                                                                        SearchParam_Types.H_Value,
+                                                                        SearchParam_Types.Code,
                                                                         "CUSTOMER",
-                                                                        SearchParam_SortByTypes.H_Default)
+                                                                        SearchParam_SortByTypes.SortByDefault)
 
             'List the pricing codes
             ListPricingCode()

@@ -208,7 +208,7 @@ Partial Class frmProductCost
         Me.txtProduct.MaxLength = 20
         Me.txtProduct.MenuName = "mnuIMS_Product_Listbox"
         Me.txtProduct.MinLength = 0
-        Me.txtProduct.Mode = ICS_DX_Controls.DisplayMode.Enquiry
+        Me.txtProduct.Mode = ICS_DX_Controls.DisplayMode.Text
         Me.txtProduct.Name = "txtProduct"
         Me.txtProduct.NumericValue = 0.0R
         Me.txtProduct.ParamName = ""
@@ -255,7 +255,7 @@ Partial Class frmProductCost
         Me.txtProductGroup.MaxLength = 20
         Me.txtProductGroup.MenuName = ""
         Me.txtProductGroup.MinLength = 0
-        Me.txtProductGroup.Mode = ICS_DX_Controls.DisplayMode.Enquiry
+        Me.txtProductGroup.Mode = ICS_DX_Controls.DisplayMode.Text
         Me.txtProductGroup.Name = "txtProductGroup"
         Me.txtProductGroup.NumericValue = 0.0R
         Me.txtProductGroup.ParamName = "PRODUCT_GROUP"
@@ -445,7 +445,7 @@ Partial Class frmProductCost
         Me.txtReportGroup.MaxLength = 20
         Me.txtReportGroup.MenuName = ""
         Me.txtReportGroup.MinLength = 0
-        Me.txtReportGroup.Mode = ICS_DX_Controls.DisplayMode.Enquiry
+        Me.txtReportGroup.Mode = ICS_DX_Controls.DisplayMode.Text
         Me.txtReportGroup.Name = "txtReportGroup"
         Me.txtReportGroup.NumericValue = 0.0R
         Me.txtReportGroup.ParamName = "PRODUCT_REPORTING_GROUP"

@@ -83,7 +83,7 @@ Partial Class frmProductCostListing
         Me.txtProduct.ID = CType(0, Long)
         Me.txtProduct.Location = New System.Drawing.Point(73, 66)
         Me.txtProduct.MenuName = "mnuIMS_Product_Listbox"
-        Me.txtProduct.Mode = ICS_DX_Controls.DisplayMode.TextEdit
+        Me.txtProduct.Mode = ICS_DX_Controls.DisplayMode.Text
         Me.txtProduct.Name = "txtProduct"
         Me.txtProduct.NumericValue = 0R
         Me.txtProduct.ParamName = ""

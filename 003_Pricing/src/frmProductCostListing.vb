@@ -29,10 +29,10 @@ Public Class frmProductCostListing
         Set(ByVal Value As ICS_Enums.enumFormOpeningMode)
             MyBase.Mode = Value
             Select Case Value
-                Case enumFormOpeningMode.enumListing
+                Case enumFormOpeningMode.Listing
                     Me.Name = "frmProductCostListing"
                     Me.Text = "Product Cost - Listing"
-                Case enumFormOpeningMode.enumReporting
+                Case enumFormOpeningMode.Listbox
                     Me.Name = "frmProductCostListbox"
                     Me.Text = "Product Cost"
             End Select

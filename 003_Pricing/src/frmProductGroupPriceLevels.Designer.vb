@@ -266,7 +266,7 @@ Partial Class frmProductGroupPriceLevels
         Me.txtProductGroup.MaxLength = 20
         Me.txtProductGroup.MenuName = ""
         Me.txtProductGroup.MinLength = 0
-        Me.txtProductGroup.Mode = ICS_DX_Controls.DisplayMode.Lookup
+        Me.txtProductGroup.Mode = ICS_DX_Controls.DisplayMode.Code
         Me.txtProductGroup.Name = "txtProductGroup"
         Me.txtProductGroup.NumericValue = 0R
         Me.txtProductGroup.ParamName = "PRODUCT_GROUP"
@@ -303,7 +303,7 @@ Partial Class frmProductGroupPriceLevels
         Me.txtUOM.MaxLength = 20
         Me.txtUOM.MenuName = ""
         Me.txtUOM.MinLength = 0
-        Me.txtUOM.Mode = ICS_DX_Controls.DisplayMode.Lookup
+        Me.txtUOM.Mode = ICS_DX_Controls.DisplayMode.Code
         Me.txtUOM.Name = "txtUOM"
         Me.txtUOM.NumericValue = 0R
         Me.txtUOM.ParamName = "UNIT_OF_MEASURE"

@@ -77,7 +77,7 @@ Partial Class frmProductListPriceDateListing
         Me.txtProduct.ID = CType(0, Long)
         Me.txtProduct.Location = New System.Drawing.Point(93, 43)
         Me.txtProduct.MenuName = "mnuIMS_Product_Listbox"
-        Me.txtProduct.Mode = ICS_DX_Controls.DisplayMode.Browse
+        Me.txtProduct.Mode = ICS_DX_Controls.DisplayMode.Code
         Me.txtProduct.Name = "txtProduct"
         Me.txtProduct.NumericValue = CType(0, Double)
         Me.txtProduct.ParamName = ""
@@ -124,7 +124,7 @@ Partial Class frmProductListPriceDateListing
         Me.txtUOM.ID = CType(0, Long)
         Me.txtUOM.Location = New System.Drawing.Point(93, 68)
         Me.txtUOM.MenuName = ""
-        Me.txtUOM.Mode = ICS_DX_Controls.DisplayMode.Browse
+        Me.txtUOM.Mode = ICS_DX_Controls.DisplayMode.Code
         Me.txtUOM.Name = "txtUOM"
         Me.txtUOM.NumericValue = CType(0, Double)
         Me.txtUOM.ParamName = "UNIT_OF_MEASURE"

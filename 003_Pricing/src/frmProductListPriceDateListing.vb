@@ -43,12 +43,12 @@ Public Class frmProductListPriceDateListing
 
             Select Case value
 
-                Case ICS_Enums.enumFormOpeningMode.enumListingMode
+                Case ICS_Enums.enumFormOpeningMode.Listing
 
                     Me.Name = "frmProductListPriceDateListing"
                     Me.Text = "Product List Price Date - Listing"
 
-                Case ICS_Enums.enumFormOpeningMode.enumSelectionMode
+                Case ICS_Enums.enumFormOpeningMode.Listbox
 
                     Me.Name = "frmProductListPriceDateListbox"
                     Me.Text = "Product List Price Date"

@@ -232,7 +232,7 @@ Partial Class frmProductPriceLevels
         Me.txtProduct.MaxLength = 20
         Me.txtProduct.MenuName = "mnuIMS_Product_Listbox"
         Me.txtProduct.MinLength = 0
-        Me.txtProduct.Mode = ICS_DX_Controls.DisplayMode.List
+        Me.txtProduct.Mode = ICS_DX_Controls.DisplayMode.Text
         Me.txtProduct.Name = "txtProduct"
         Me.txtProduct.NumericValue = 0.0R
         Me.txtProduct.ParamName = ""
@@ -279,7 +279,7 @@ Partial Class frmProductPriceLevels
         Me.txtProductGroup.MaxLength = 20
         Me.txtProductGroup.MenuName = ""
         Me.txtProductGroup.MinLength = 0
-        Me.txtProductGroup.Mode = ICS_DX_Controls.DisplayMode.List
+        Me.txtProductGroup.Mode = ICS_DX_Controls.DisplayMode.Text
         Me.txtProductGroup.Name = "txtProductGroup"
         Me.txtProductGroup.NumericValue = 0.0R
         Me.txtProductGroup.ParamName = "PRODUCT_GROUP"
@@ -536,7 +536,7 @@ Partial Class frmProductPriceLevels
         Me.txtReportGroup.MaxLength = 20
         Me.txtReportGroup.MenuName = ""
         Me.txtReportGroup.MinLength = 0
-        Me.txtReportGroup.Mode = ICS_DX_Controls.DisplayMode.List
+        Me.txtReportGroup.Mode = ICS_DX_Controls.DisplayMode.Text
         Me.txtReportGroup.Name = "txtReportGroup"
         Me.txtReportGroup.NumericValue = 0.0R
         Me.txtReportGroup.ParamName = "PRODUCT_REPORTING_GROUP"
@@ -601,7 +601,7 @@ Partial Class frmProductPriceLevels
         Me.txtUOM.MaxLength = 20
         Me.txtUOM.MenuName = ""
         Me.txtUOM.MinLength = 0
-        Me.txtUOM.Mode = ICS_DX_Controls.DisplayMode.List
+        Me.txtUOM.Mode = ICS_DX_Controls.DisplayMode.Text
         Me.txtUOM.Name = "txtUOM"
         Me.txtUOM.NumericValue = 0.0R
         Me.txtUOM.ParamName = "UNIT_OF_MEASURE"
@@ -648,7 +648,7 @@ Partial Class frmProductPriceLevels
         Me.txtProductStyle.MaxLength = 20
         Me.txtProductStyle.MenuName = "mnuIMS_ProductStyle_Listbox"
         Me.txtProductStyle.MinLength = 0
-        Me.txtProductStyle.Mode = ICS_DX_Controls.DisplayMode.List
+        Me.txtProductStyle.Mode = ICS_DX_Controls.DisplayMode.Text
         Me.txtProductStyle.Name = "txtProductStyle"
         Me.txtProductStyle.NumericValue = 0.0R
         Me.txtProductStyle.ParamName = ""

@@ -3,65 +3,63 @@ Option Explicit On
 Imports CentralHandlerLibrary.cCentral
 Imports DBConnector.cConnect
 Imports System.Linq
-Imports LANTAVIA_Enums
+Imports ICS_Enums
 
 Namespace Pricing
 Partial Public Class frmProductPriceLevels
-    Inherits LANTAVIA_DX_Controls.LANTAVIA_DX_Form
+    Inherits ICS_DX_Controls.ICS_DX_Form
 
-    Public Property ProductID As Long
-    Public Property UOMID As Long
 
     Private Sub SetTableStyle()
         Try
-            Dim gcolCol As LANTAVIAGrid.DataGridTextColumn
+            Dim gcolCol As ICSGrid.DataGridTextColumn
             Dim lstrLegendStyleColour As String = ""
 
-            gcolCol = New LANTAVIAGrid.DataGridTextColumn
+            gcolCol = New ICSGrid.DataGridTextColumn
             With gcolCol
                 .ReadOnly = True
             End With
             ' A width of zero hides the column. The row still carries the product and unit keys.
             gcmlFunction.SetGridCol(gcolCol, "ProductID", "", 0, grdPriceLevel, HorizontalAlignment.Left, "", 1)
 
-            gcolCol = New LANTAVIAGrid.DataGridTextColumn
+            gcolCol = New ICSGrid.DataGridTextColumn
             With gcolCol
                 .ReadOnly = True
             End With
             gcmlFunction.SetGridCol(gcolCol, "UOMID", "", 0, grdPriceLevel, HorizontalAlignment.Left, "", 1)
 
-            gcolCol = New LANTAVIAGrid.DataGridTextColumn
+            gcolCol = New ICSGrid.DataGridTextColumn
             With gcolCol
                 .ReadOnly = True
             End With
             gcmlFunction.SetGridCol(gcolCol, "ProductCode", "Product Code", 100, grdPriceLevel, HorizontalAlignment.Left, "", 1)
 
-            gcolCol = New LANTAVIAGrid.DataGridTextColumn
+            gcolCol = New ICSGrid.DataGridTextColumn
             With gcolCol
                 .ReadOnly = True
             End With
             gcmlFunction.SetGridCol(gcolCol, "ProductDesc", "Product Description", 130, grdPriceLevel, HorizontalAlignment.Left, "", 1)
 
-            gcolCol = New LANTAVIAGrid.DataGridTextColumn
+            gcolCol = New ICSGrid.DataGridTextColumn
             With gcolCol
                 .ReadOnly = True
             End With
             gcmlFunction.SetGridCol(gcolCol, "ProductGroup", "Product Group", 90, grdPriceLevel, HorizontalAlignment.Left, "", 1)
 
-            gcolCol = New LANTAVIAGrid.DataGridTextColumn
+            gcolCol = New ICSGrid.DataGridTextColumn
             With gcolCol
                 .ReadOnly = True
             End With
             gcmlFunction.SetGridCol(gcolCol, "UOM", "Unit", 60, grdPriceLevel, HorizontalAlignment.Left, "", 1)
 
-            gcolCol = New LANTAVIAGrid.DataGridTextColumn
+            gcolCol = New ICSGrid.DataGridTextColumn
             With gcolCol
                 .ReadOnly = True
             End With
             gcmlFunction.SetGridCol(gcolCol, "EffectiveDate", "Effective Date", 80, grdPriceLevel, HorizontalAlignment.Center, "", 1)
             gcolCol.Format = _typConnection.chlHandler.Language.Formats("Date_Short")
 
-            gcolCol = New LANTAVIAGrid.DataGridTextColumn
+            gcolCol = New ICSGrid.DataGridTextColumn
             With gcolCol
                 .ReadOnly = True
             End With
@@ -69,7 +67,7 @@ Partial Public Class frmProductPriceLevels
             gcolCol.Format = _typConnection.chlHandler.Language.Formats("CurrencySix")
             gcolCol.NullText = ""
 
-            gcolCol = New LANTAVIAGrid.DataGridTextColumn
+            gcolCol = New ICSGrid.DataGridTextColumn
             With gcolCol
                 .ReadOnly = True
             End With
@@ -82,12 +80,12 @@ Partial Public Class frmProductPriceLevels
             ' right after its base column.
             _typPriceLevel = clsPriceLevel.GetPriceLevels(_typConnection)
             For i As Integer = 0 To _typPriceLevel.Length - 1
-                gcolCol = New LANTAVIAGrid.DataGridTextColumn
+                gcolCol = New ICSGrid.DataGridTextColumn
                 gcmlFunction.SetGridCol(gcolCol, _typPriceLevel(i).ID, _typPriceLevel(i).Code, 60, grdPriceLevel, HorizontalAlignment.Right, "", 1)
                 gcolCol.Format = _typConnection.chlHandler.Language.Formats("CurrencySix")
 
                 If _typDefaultValueVar.GetValue_DefaultValue("SHOW_PRICES_INCLUDING_GST") = DBStructure.clsYesNoVar.Yes(_typConnection) Then
-                    gcolCol = New LANTAVIAGrid.DataGridTextColumn
+                    gcolCol = New ICSGrid.DataGridTextColumn
                     gcmlFunction.SetGridCol(gcolCol, _typPriceLevel(i).ID & "_GSTInc", _typPriceLevel(i).Code & "GST Inc", 80, grdPriceLevel, HorizontalAlignment.Right, "", 1)
                     gcolCol.Format = _typConnection.chlHandler.Language.Formats("CurrencySix")
                 End If

@@ -16,7 +16,7 @@ Partial Public Class frmProductPriceLevels
         Dim bUseGSTInclusive As Boolean = True
 
         Try
-            If _typDefaultValueVar.GetValue_DefaultValue("PRICE_SALES_AND_ALTSALES_UOM_ONLY") = DBStructure.clsYesNoVar.GetValue(_typConnection, DBConnector.YesNoType.PRICE_SALES_UOM_ONLY_BOO, ManageParameters.ReturnTypes.Integer) Then
+            If _typDefaultValueVar.GetValue_DefaultValue("PRICE_SALES_AND_ALTSALES_UOM_ONLY") = DBStructure.clsYesNoVar.GetValue(_typConnection, DBConnector.YesNoType.PRICE_SALES_UOM_ONLY_BOO, ManageParameters.ReturnTypes.ID) Then
                 _bPriceSalesAndAltSalesUOMsOnly = True
             End If
 
@@ -81,7 +81,7 @@ Partial Public Class frmProductPriceLevels
                 strSQL.AppendLine("  ,ISNULL(PCost.CostPrice, 0) As [ProductCost] ")
             End If
 
-            If _lLastPurchaseCostID = Val(DBStructure.clsCostDisplayMethodVar.GetValue(DBStructure.EnumCostDiplayMethod.COST_DISPLAY_LASTPURCHASECOST, _typConnection, ManageParameters.ReturnTypes.Integer)) Then
+            If _lLastPurchaseCostID = Val(DBStructure.clsCostDisplayMethodVar.GetValue(DBStructure.EnumCostDiplayMethod.COST_DISPLAY_LASTPURCHASECOST, _typConnection, ManageParameters.ReturnTypes.ID)) Then
                 If bUseGSTInclusive Then
                     strSQL.AppendLine(" , ( dbo.ConvertToProductUOM( P.ID , PAU.UOMID ")
                 End If

@@ -30,7 +30,7 @@ Partial Public Class frmPromotionPrice
 
             Dim strReturnCode As String = ""
 
-            If _eMode = enumFormOpeningMode.frmModeEditExisting Then
+            If _eMode = enumFormOpeningMode.Edit Then
                 ' Any result other than cErrET_False, whether the record is locked elsewhere or
                 ' the check errors, stops the load. The lock held on the record already shown is
                 ' then kept and the form is left unchanged.
@@ -42,7 +42,7 @@ Partial Public Class frmPromotionPrice
 
 
             'Do not unlock until after re-loaded
-            If _eMode = enumFormOpeningMode.frmModeEditExisting And _typPromotionPrice.ID > 0 Then
+            If _eMode = enumFormOpeningMode.Edit And _typPromotionPrice.ID > 0 Then
                 ' This releases the lock on the record currently shown, taken when it was loaded.
                 ' It runs only after the new record passed the lock check, so a refused switch
                 ' never drops the existing lock.
@@ -51,7 +51,7 @@ Partial Public Class frmPromotionPrice
 
             _typPromotionPrice = clsPromotionPrice.GetPromotionPrice(lPromotionPriceID, _typConnection)
 
-            If _eMode = enumFormOpeningMode.frmModeEditExisting Then
+            If _eMode = enumFormOpeningMode.Edit Then
                 ' The lock must succeed before the form shows the record. Otherwise the user could
                 ' edit a record this form does not hold.
                 If clsRecordLock.LockRecord(_lLockTypeID, lPromotionPriceID, _typConnection, _typPromotionPrice.Code) = True Then
@@ -87,7 +87,7 @@ Partial Public Class frmPromotionPrice
 
             ' View mode drops read-only only while loading. It is switched back after the Try
             ' block, so it is restored even if loading fails.
-            If _eMode = enumFormOpeningMode.frmModeViewExisting Then
+            If _eMode = enumFormOpeningMode.View Then
                 ChangeReadonly(False)
             End If
 
@@ -100,7 +100,7 @@ Partial Public Class frmPromotionPrice
                 If bDoNotLoadCode = False Then txtCode.Code = .Code
                 ' In edit mode the code cannot be re-looked-up while the record is locked.
                 ' SavePromotionPrice restores both settings after a successful save.
-                If _eMode = enumFormOpeningMode.frmModeEditExisting Then
+                If _eMode = enumFormOpeningMode.Edit Then
                     btnBrowseCode.Visible = False
                     txtCode.SuppressLookup = True
                 End If
@@ -175,7 +175,7 @@ Partial Public Class frmPromotionPrice
 
                 txtSalesQty.Text = _typConnection.mlpProcessor.FormatNumber(.Qty, txtSalesQty.Tag)
                 txtSalesUOM.ID = .UOMID
-                _typConnection.prmParameters.SearchParamID("UNIT_OF_MEASURE", SearchParam_Types.eSPT_ID, txtSalesUOM, txtSalesUOM.ID)
+                _typConnection.prmParameters.SearchParamID("UNIT_OF_MEASURE", SearchParam_Types.ID, txtSalesUOM, txtSalesUOM.ID)
                 ' The flag is compared with the literal 1, not with YesNoType.
                 chkLimitRepeats.Checked = IIf(.LimitRepeatFlag = 1, True, False)
                 If chkLimitRepeats.Checked Then
@@ -192,7 +192,7 @@ Partial Public Class frmPromotionPrice
                 txtWarehouse.PopulateDetails(0)
 
                 ' An unmatched type sets no radio, so the previous selection stays.
-                Select Case clsParamVar.GetEnum(_typConnection, "PROMOTION_TYPE", .PromotionTypeID, ReturnTypes.eRT_ID, False)
+                Select Case clsParamVar.GetEnum(_typConnection, "PROMOTION_TYPE", .PromotionTypeID, ReturnTypes.ID, False)
                     Case PromotionTypes.SupplyFree
                         clsCommonFunctions.SetRadioButtonValue(rdoSupplyFree, True, _typConnection)
                     Case PromotionTypes.Discount
@@ -259,7 +259,7 @@ Partial Public Class frmPromotionPrice
                 txtDiscountPer.Text = _typConnection.mlpProcessor.FormatNumber(.SupplyAltDiscount, txtDiscountPer.Tag)
 
                 txtSupplyAltUOM.ID = .SupplyAltUOMID
-                _typConnection.prmParameters.SearchParamID("UNIT_OF_MEASURE", SearchParam_Types.eSPT_ID, txtSupplyAltUOM, txtSupplyAltUOM.ID)
+                _typConnection.prmParameters.SearchParamID("UNIT_OF_MEASURE", SearchParam_Types.ID, txtSupplyAltUOM, txtSupplyAltUOM.ID)
 
                 txtSupplyAltQty.Text = _typConnection.mlpProcessor.FormatNumber(.SupplyAltQty, txtSupplyAltQty.Tag)
 
@@ -318,7 +318,7 @@ Partial Public Class frmPromotionPrice
         End Try
 
         ' This runs outside the Try so the read-only state and loading flag are always restored.
-        If _eMode = enumFormOpeningMode.frmModeViewExisting Then ChangeReadonly(True)
+        If _eMode = enumFormOpeningMode.View Then ChangeReadonly(True)
 
         _bIsLoading = False
 
@@ -337,7 +337,7 @@ Partial Public Class frmPromotionPrice
             If SaveFormToClass() = False Then Exit Sub
 
             'Re-check lock
-            If _eMode = enumFormOpeningMode.frmModeEditExisting Then
+            If _eMode = enumFormOpeningMode.Edit Then
                 ' In edit mode the save proceeds only if the lock check returns cErrET_True. Any
                 ' other result aborts before anything is written.
                 If clsRecordLock.CheckLock(_lLockTypeID,
@@ -355,7 +355,7 @@ Partial Public Class frmPromotionPrice
             End If
 
             'Update/Insert Data
-            If _eMode = enumFormOpeningMode.frmModeNewExisting Then
+            If _eMode = enumFormOpeningMode.Entry Then
                 bResult = clsPromotionPrice.InsertPromotionPrice(_typPromotionPrice, _typConnection)
             Else
                 bResult = clsPromotionPrice.UpdatePromotionPrice(_typPromotionPrice, _typConnection)
@@ -365,7 +365,7 @@ Partial Public Class frmPromotionPrice
 
                 ' On success the lock is released and the form resets to a blank entry. On failure
                 ' the data and the lock are kept so the user can retry.
-                If _eMode = enumFormOpeningMode.frmModeEditExisting Then clsRecordLock.UnLockRecord(_lLockTypeID, _typPromotionPrice.ID, _typConnection)
+                If _eMode = enumFormOpeningMode.Edit Then clsRecordLock.UnLockRecord(_lLockTypeID, _typPromotionPrice.ID, _typConnection)
 
                 'Reload form/class
                 _typPromotionPrice = New cls_PromotionPrice
@@ -401,8 +401,8 @@ Partial Public Class frmPromotionPrice
 
             If bResult Then bResult = clsCommonFunctions.ValidateStdText(txtDescription, lblDescription.Text, eValStdText.cSVT_ID, _typConnection)
 
-            If bResult Then bResult = clsCommonFunctions.ValidateAdvText(txtCustomerGroup, rdoCustomerGroup.Text, eValAdvText.cAVT_AnyNotZero, _typConnection, False)
-            If bResult Then bResult = clsCommonFunctions.ValidateAdvText(txtCustomer, rdoCustomer.Text, eValAdvText.cAVT_AnyNotZero, _typConnection, False)
+            If bResult Then bResult = clsCommonFunctions.ValidateAdvText(txtCustomerGroup, rdoCustomerGroup.Text, eValAdvText.cAVT_AnyNonZero, _typConnection, False)
+            If bResult Then bResult = clsCommonFunctions.ValidateAdvText(txtCustomer, rdoCustomer.Text, eValAdvText.cAVT_AnyNonZero, _typConnection, False)
 
             ' Creditor checks apply only when the option is both visible and chosen.
             If rdoCreditor.Visible And rdoCreditor.Checked Then

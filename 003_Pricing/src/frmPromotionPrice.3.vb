@@ -46,7 +46,7 @@ Partial Public Class frmPromotionPrice
             End If
 
             Select Case _eMode
-                Case ICS_Enums.enumFormOpeningMode.Mode_Add
+                Case ICS_Enums.enumFormOpeningMode.Entry
                     ' Forcing ID 0 makes an add always create a new record, even if the class
                     ' still holds values from an earlier record.
                     _typPromotionPrice.ID = 0
@@ -55,7 +55,7 @@ Partial Public Class frmPromotionPrice
                     ' loaded, so the save is refused with a message.
                     If _typPromotionPrice.ID = 0 Then
                         Dim param As String = ""
-                        param = _typConnection.prmParameters.GetParamID("RECORD_LOCK_TYPE", ManageParameters.SearchParam_Types.Param_Name, CStr(204), ManageParameters.SearchParam_SortByTypes.Param_Name)
+                        param = _typConnection.prmParameters.GetParamID("RECORD_LOCK_TYPE", ManageParameters.SearchParam_Types.Param_Name, CStr(204), ManageParameters.SearchParam_SortByTypes.PRM_SORT_BY_DESC)
                         _typConnection.chlHandler.MLMsg_Handler("stdAddInvalid", vbExclamation, param)
                         Return False
                     End If
@@ -100,11 +100,11 @@ Partial Public Class frmPromotionPrice
                 ' 1, discount 2, alternate supply 3. If none is checked, PromotionTypeID keeps its
                 ' previous value.
                 If rdoSupplyFree.Checked = True Then
-                    .PromotionTypeID = clsParamVar.GetID(_typConnection, "PROMOTION_TYPE", 1, ManageParameters.ReturnTypes.ParVarNo_ID, False)
+                    .PromotionTypeID = clsParamVar.GetID(_typConnection, "PROMOTION_TYPE", 1, ManageParameters.ReturnTypes.NumField1, False)
                 ElseIf rdoDiscount.Checked = True Then
-                    .PromotionTypeID = clsParamVar.GetID(_typConnection, "PROMOTION_TYPE", 2, ManageParameters.ReturnTypes.ParVarNo_ID, False)
+                    .PromotionTypeID = clsParamVar.GetID(_typConnection, "PROMOTION_TYPE", 2, ManageParameters.ReturnTypes.NumField1, False)
                 ElseIf rdoSupplyAlt.Checked = True Then
-                    .PromotionTypeID = clsParamVar.GetID(_typConnection, "PROMOTION_TYPE", 3, ManageParameters.ReturnTypes.ParVarNo_ID, False)
+                    .PromotionTypeID = clsParamVar.GetID(_typConnection, "PROMOTION_TYPE", 3, ManageParameters.ReturnTypes.NumField1, False)
                 End If
 
                 .FreeQty = Convert.ToDouble(gcmlFunction.GetValue(txtFreeQty.Text, senDBDataTypes.DB_Dbl))
@@ -144,7 +144,7 @@ Partial Public Class frmPromotionPrice
 
                 ' A new promotion is always saved as active. The checkbox only applies when
                 ' editing.
-                If _eMode = enumFormOpeningMode.Mode_Add Then _
+                If _eMode = enumFormOpeningMode.Entry Then _
                     .Active = YesNoType.Yes _
                 Else .Active = BooleanToYesNo(chkActive.Checked, _typConnection)
 

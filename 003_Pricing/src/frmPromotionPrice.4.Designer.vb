@@ -1,37 +1,37 @@
 Namespace Pricing
 Partial Class frmPromotionPrice
-    Inherits LANTAVIA_DX_Controls.LANTAVIA_DX_Form
+    Inherits ICS_DX_Controls.ICS_DX_Form
     Implements CentralHandlerLibrary.IDocumentID
 
-    Friend WithEvents lblSupplyAltAmount As LANTAVIA_DX_Controls.LANTAVIA_DX_Label
-    Friend WithEvents lblSupplyAltPerc As LANTAVIA_DX_Controls.LANTAVIA_DX_Label
-    Friend WithEvents txtDiscountPer As LANTAVIA_DX_Controls.LANTAVIA_DX_Textbox
-    Friend WithEvents Panel1 As LANTAVIA_DX_Controls.LANTAVIA_DX_Panel
-    Friend WithEvents rdoDiscountPerUOM As LANTAVIA_DX_Controls.LANTAVIA_DX_RadioButton
-    Friend WithEvents rdoPricePerUOM As LANTAVIA_DX_Controls.LANTAVIA_DX_RadioButton
-    Friend WithEvents pnlSupplyAltDiscountPer As LANTAVIA_DX_Controls.LANTAVIA_DX_Panel
-    Friend WithEvents rdoSupplyAltPercentage As LANTAVIA_DX_Controls.LANTAVIA_DX_RadioButton
-    Friend WithEvents rdoSupplyAltAmount As LANTAVIA_DX_Controls.LANTAVIA_DX_RadioButton
-    Friend WithEvents rdoAnyProducts As LANTAVIA_DX_Controls.LANTAVIA_DX_RadioButton
-    Friend WithEvents rdoAllProducts As LANTAVIA_DX_Controls.LANTAVIA_DX_RadioButton
-    Friend WithEvents tabDetails As LANTAVIA_DX_Controls.LANTAVIA_DX_Tab
-    Friend WithEvents tabQualifying As LANTAVIA_DX_Controls.LANTAVIA_DX_TabPage
-    Friend WithEvents tabDiscount As LANTAVIA_DX_Controls.LANTAVIA_DX_TabPage
-    Friend WithEvents rdoProductStyle As LANTAVIA_DX_Controls.LANTAVIA_DX_RadioButton
-    Friend WithEvents txtProductStyle As LANTAVIA_DX_Controls.LANTAVIA_DX_Textbox_Advanced
-    Friend WithEvents btnBrowseProductStyle As LANTAVIA_DX_Controls.LANTAVIA_DX_Button
-    Friend WithEvents rdoSupplyAltProductStyle As LANTAVIA_DX_Controls.LANTAVIA_DX_RadioButton
-    Friend WithEvents txtSupplyAltProductStyle As LANTAVIA_DX_Controls.LANTAVIA_DX_Textbox_Advanced
-    Friend WithEvents btnSupplyAltProductStyle As LANTAVIA_DX_Controls.LANTAVIA_DX_Button
-    Friend WithEvents lblPercentage As LANTAVIA_DX_Controls.LANTAVIA_DX_Label
-    Friend WithEvents pnlDiscountPer As LANTAVIA_DX_Controls.LANTAVIA_DX_Panel
-    Friend WithEvents rdoPercentage As LANTAVIA_DX_Controls.LANTAVIA_DX_RadioButton
-    Friend WithEvents rdoAmount As LANTAVIA_DX_Controls.LANTAVIA_DX_RadioButton
+    Friend WithEvents lblSupplyAltAmount As ICS_DX_Controls.ICS_DX_Label
+    Friend WithEvents lblSupplyAltPerc As ICS_DX_Controls.ICS_DX_Label
+    Friend WithEvents txtDiscountPer As ICS_DX_Controls.ICS_DX_Textbox
+    Friend WithEvents Panel1 As ICS_DX_Controls.ICS_DX_Panel
+    Friend WithEvents rdoDiscountPerUOM As ICS_DX_Controls.ICS_DX_RadioButton
+    Friend WithEvents rdoPricePerUOM As ICS_DX_Controls.ICS_DX_RadioButton
+    Friend WithEvents pnlSupplyAltDiscountPer As ICS_DX_Controls.ICS_DX_Panel
+    Friend WithEvents rdoSupplyAltPercentage As ICS_DX_Controls.ICS_DX_RadioButton
+    Friend WithEvents rdoSupplyAltAmount As ICS_DX_Controls.ICS_DX_RadioButton
+    Friend WithEvents rdoAnyProducts As ICS_DX_Controls.ICS_DX_RadioButton
+    Friend WithEvents rdoAllProducts As ICS_DX_Controls.ICS_DX_RadioButton
+    Friend WithEvents tabDetails As ICS_DX_Controls.ICS_DX_Tab
+    Friend WithEvents tabQualifying As ICS_DX_Controls.ICS_DX_TabPage
+    Friend WithEvents tabDiscount As ICS_DX_Controls.ICS_DX_TabPage
+    Friend WithEvents rdoProductStyle As ICS_DX_Controls.ICS_DX_RadioButton
+    Friend WithEvents txtProductStyle As ICS_DX_Controls.ICS_DX_Textbox_Advanced
+    Friend WithEvents btnBrowseProductStyle As ICS_DX_Controls.ICS_DX_Button
+    Friend WithEvents rdoSupplyAltProductStyle As ICS_DX_Controls.ICS_DX_RadioButton
+    Friend WithEvents txtSupplyAltProductStyle As ICS_DX_Controls.ICS_DX_Textbox_Advanced
+    Friend WithEvents btnSupplyAltProductStyle As ICS_DX_Controls.ICS_DX_Button
+    Friend WithEvents lblPercentage As ICS_DX_Controls.ICS_DX_Label
+    Friend WithEvents pnlDiscountPer As ICS_DX_Controls.ICS_DX_Panel
+    Friend WithEvents rdoPercentage As ICS_DX_Controls.ICS_DX_RadioButton
+    Friend WithEvents rdoAmount As ICS_DX_Controls.ICS_DX_RadioButton
 
     Private _typPromotionPrice As New cls_PromotionPrice
     Private _ePriceType As ePromotionPriceType = ePromotionPriceType.SalesOrder
     Private _ttpLastUpdated As New ToolTip
-    Private _txtBrowseBox As New LANTAVIA_DX_Controls.LANTAVIA_DX_Textbox_Advanced
+    Private _txtBrowseBox As New ICS_DX_Controls.ICS_DX_Textbox_Advanced
     Private _sLastTooltipCol As String = ""
 
     Public Sub New(typConnection As DBStructure.clsConnectionVars)
@@ -63,11 +63,11 @@ Partial Class frmPromotionPrice
         End Set
     End Property
 
-    Public Property Mode As LANTAVIA_Enums.enumFormOpeningMode
+    Public Property Mode As ICS_Enums.enumFormOpeningMode
         Get
             Return _eMode
         End Get
-        Set(value As LANTAVIA_Enums.enumFormOpeningMode)
+        Set(value As ICS_Enums.enumFormOpeningMode)
             _eMode = value
             Dim sType As String = ""
             If _ePriceType = ePromotionPriceType.PurchaseOrder Then
@@ -76,14 +76,14 @@ Partial Class frmPromotionPrice
                 sType = "Sales"
             End If
             Select Case _eMode
-                Case LANTAVIA_Enums.enumFormOpeningMode.Entry
+                Case ICS_Enums.enumFormOpeningMode.Entry
                     Me.Name = "frm" & sType & "PromotionPriceEntry"
                     Me.Text = sType & " Promotion Price - Entry"
                     txtCode.AlwaysExactMatch = True
-                Case LANTAVIA_Enums.enumFormOpeningMode.Edit
+                Case ICS_Enums.enumFormOpeningMode.Edit
                     Me.Name = "frm" & sType & "PromotionPriceEdit"
                     Me.Text = sType & " Promotion Price - Edit"
-                Case LANTAVIA_Enums.enumFormOpeningMode.View
+                Case ICS_Enums.enumFormOpeningMode.View
                     Me.Name = "frm" & sType & "PromotionPriceView"
                     Me.Text = sType & " Promotion Price - View"
                     ChangeReadonly(True)
@@ -112,8 +112,8 @@ Partial Class frmPromotionPrice
     Private Sub frmPromotionPrice_Load(sender As Object, e As EventArgs) Handles Me.Load
         Try
             _typSalesOrderPriceDefaults = New DBStructure.clsDefaultValueVar(_typConnection, "SALES_ORDER_PRICING")
-            If _eMode = LANTAVIA_Enums.enumFormOpeningMode.Edit Then
-                _lLockTypeID = CLng(_typConnection.prmParameters.GetParamID("RECORD_LOCK_TYPE", ManageParameters.SearchParam_Types.ParamValue, CStr(204), ManageParameters.SearchParam_SortByTypes.ParamID))
+            If _eMode = ICS_Enums.enumFormOpeningMode.Edit Then
+                _lLockTypeID = CLng(_typConnection.prmParameters.GetParamID("RECORD_LOCK_TYPE", ManageParameters.SearchParam_Types.Code, CStr(204), ManageParameters.SearchParam_SortByTypes.SortByDefault))
             End If
             If _typSalesOrderPriceDefaults.GetValue_DefaultValue("SHOW_SUPPLIER_PROMOTION") = DBStructure.clsYesNoVar.Yes(_typConnection) Then
                 chkSupplierInitiated.Visible = True
@@ -229,7 +229,7 @@ Partial Class frmPromotionPrice
 
     Private Sub frmPromotionPrice_FormClosed(sender As Object, e As FormClosedEventArgs) Handles Me.FormClosed
         Try
-            If _eMode = LANTAVIA_Enums.enumFormOpeningMode.Edit And _typPromotionPrice.ID > 0 Then
+            If _eMode = ICS_Enums.enumFormOpeningMode.Edit And _typPromotionPrice.ID > 0 Then
                 DBStructure.clsRecordLock.UnLockRecord(_lLockTypeID, _typPromotionPrice.ID, _typConnection)
             End If
         Catch ex As Exception

@@ -9,7 +9,7 @@ Imports DBStructure.clsCommonFunctions
 
 Namespace Pricing
     Partial Public Class frmPromotionPrice
-        Inherits LANTAVIA_DX_Controls.LANTAVIA_DX_Form
+        Inherits ICS_DX_Controls.ICS_DX_Form
         Implements CentralHandlerLibrary.IDocumentID
 
 #Region " Control Events "
@@ -21,7 +21,7 @@ Namespace Pricing
         ''' </summary>
         Private Sub rdoCustomerGroup_CheckedChanged(ByVal sender As System.Object, ByVal e As system.EventArgs) Handles rdoCustomerGroup.CheckedChanged
             Try
-                If _eMode = LANTAVIA_Enums.enumFormOpeningMode.FormDesigner Then Exit Sub
+                If _eMode = ICS_Enums.enumFormOpeningMode.FormDesigner Then Exit Sub
 
                 If rdoCustomerGroup.Checked Then
                     Call ChangeReadonlyAdvTextbox(txtCustomerGroup, False, _typConnection)
@@ -37,7 +37,7 @@ Namespace Pricing
 
         Private Sub rdoCustomer_CheckedChanged(ByVal sender As System.Object, ByVal e As system.EventArgs) Handles rdoCustomer.CheckedChanged
             Try
-                If _eMode = LANTAVIA_Enums.enumFormOpeningMode.FormDesigner Then Exit Sub
+                If _eMode = ICS_Enums.enumFormOpeningMode.FormDesigner Then Exit Sub
 
                 If rdoCustomer.Checked Then
                     Call ChangeReadonlyAdvTextbox(txtCustomerGroup, True, _typConnection)
@@ -51,7 +51,7 @@ Namespace Pricing
 
         Private Sub rdoCreditorGroup_CheckedChanged(ByVal sender As System.Object, ByVal e As system.EventArgs) Handles rdoCreditorGroup.CheckedChanged
             Try
-                If _eMode = LANTAVIA_Enums.enumFormOpeningMode.FormDesigner Then Exit Sub
+                If _eMode = ICS_Enums.enumFormOpeningMode.FormDesigner Then Exit Sub
 
                 If rdoCreditorGroup.Checked Then
                     Call ChangeReadonlyAdvTextbox(txtCreditorGroup, False, _typConnection)
@@ -65,7 +65,7 @@ Namespace Pricing
 
         Private Sub rdoCreditor_CheckedChanged(ByVal sender As System.Object, ByVal e As system.EventArgs) Handles rdoCreditor.CheckedChanged
             Try
-                If _eMode = LANTAVIA_Enums.enumFormOpeningMode.FormDesigner Then Exit Sub
+                If _eMode = ICS_Enums.enumFormOpeningMode.FormDesigner Then Exit Sub
 
                 If rdoCreditor.Checked Then
                     Call ChangeReadonlyAdvTextbox(txtCreditor, False, _typConnection)
@@ -79,7 +79,7 @@ Namespace Pricing
 
         Private Sub rdoProductGroup_CheckedChanged(ByVal sender As System.Object, ByVal e As system.EventArgs) Handles rdoProductGroup.CheckedChanged
             Try
-                If _eMode = LANTAVIA_Enums.enumFormOpeningMode.FormDesigner Then Exit Sub
+                If _eMode = ICS_Enums.enumFormOpeningMode.FormDesigner Then Exit Sub
 
                 If rdoProductGroup.Checked Then
                     Call ChangeReadonlyAdvTextbox(txtProductGroup, False, _typConnection)
@@ -94,7 +94,7 @@ Namespace Pricing
 
         Private Sub rdoProduct_CheckedChanged(ByVal sender As System.Object, ByVal e As system.EventArgs) Handles rdoProduct.CheckedChanged
             Try
-                If _eMode = LANTAVIA_Enums.enumFormOpeningMode.FormDesigner Then Exit Sub
+                If _eMode = ICS_Enums.enumFormOpeningMode.FormDesigner Then Exit Sub
 
                 If rdoProduct.Checked Then
                     Call ChangeReadonlyAdvTextbox(txtProductGroup, True, _typConnection)
@@ -109,7 +109,7 @@ Namespace Pricing
 
         Private Sub rdoProductStyle_CheckedChanged(ByVal sender As System.Object, ByVal e As system.EventArgs) Handles rdoProductStyle.CheckedChanged
             Try
-                If _eMode = LANTAVIA_Enums.enumFormOpeningMode.FormDesigner Then Exit Sub
+                If _eMode = ICS_Enums.enumFormOpeningMode.FormDesigner Then Exit Sub
 
                 If rdoProductStyle.Checked Then
                     Call ChangeReadonlyAdvTextbox(txtProductGroup, True, _typConnection)
@@ -172,7 +172,7 @@ Namespace Pricing
                         txtSalesQty.Left = 126
                     End If
                     ' Leaving multi-line resets the choice to "any", except in designer mode.
-                    If _eMode <> LANTAVIA_Enums.enumFormOpeningMode.FormDesigner And Not rdoMultiple.Checked Then
+                    If _eMode <> ICS_Enums.enumFormOpeningMode.FormDesigner And Not rdoMultiple.Checked Then
                         Call SetRadioButtonValue(rdoAnyProducts, True, _typConnection)
                     End If
                 End If
@@ -249,7 +249,7 @@ Namespace Pricing
         
         Private Sub chkLimitRepeats_CheckedChanged(ByVal sender As System.Object, ByVal e As system.EventArgs) Handles chkLimitRepeats.CheckedChanged
             Try
-                If _eMode = LANTAVIA_Enums.enumFormOpeningMode.FormDesigner Then Exit Sub
+                If _eMode = ICS_Enums.enumFormOpeningMode.FormDesigner Then Exit Sub
 
                 ' The limit is editable only while the box is ticked. Unticking it also empties
                 ' the value, so no old limit is kept.
@@ -265,7 +265,7 @@ Namespace Pricing
 
         Private Sub chkRestrictWarehouse_CheckedChanged(ByVal sender As System.Object, ByVal e As system.EventArgs) Handles chkRestrictWarehouse.CheckedChanged
             Try
-                If _eMode = LANTAVIA_Enums.enumFormOpeningMode.FormDesigner Then Exit Sub
+                If _eMode = ICS_Enums.enumFormOpeningMode.FormDesigner Then Exit Sub
 
                 ' Same rule as the repeat limit: the warehouse is cleared when the restriction is
                 ' turned off.
@@ -286,7 +286,7 @@ Namespace Pricing
         ''' </summary>
         Private Sub rdoSupplyFree_CheckedChanged(ByVal sender As System.Object, ByVal e As system.EventArgs) Handles rdoSupplyFree.CheckedChanged
             Try
-                If _eMode = LANTAVIA_Enums.enumFormOpeningMode.FormDesigner Then Exit Sub
+                If _eMode = ICS_Enums.enumFormOpeningMode.FormDesigner Then Exit Sub
 
                 If rdoSupplyFree.Checked Then
                     Call ChangeReadonlyTextbox(txtFreeQty, False, _typConnection)
@@ -318,7 +318,7 @@ Namespace Pricing
 
         Private Sub rdoDiscount_CheckedChanged(ByVal sender As System.Object, ByVal e As system.EventArgs) Handles rdoDiscount.CheckedChanged
             Try
-                If _eMode = LANTAVIA_Enums.enumFormOpeningMode.FormDesigner Then Exit Sub
+                If _eMode = ICS_Enums.enumFormOpeningMode.FormDesigner Then Exit Sub
 
                 If rdoDiscount.Checked Then
                     Call ChangeReadonlyTextbox(txtDiscount, False, _typConnection)
@@ -357,7 +357,7 @@ Namespace Pricing
 
         Private Sub rdoSupplyAlt_CheckedChanged(ByVal sender As System.Object, ByVal e As system.EventArgs) Handles rdoSupplyAlt.CheckedChanged
             Try
-                If _eMode = LANTAVIA_Enums.enumFormOpeningMode.FormDesigner Then Exit Sub
+                If _eMode = ICS_Enums.enumFormOpeningMode.FormDesigner Then Exit Sub
 
                 ' Alternative supply turns AutoCheck back on for the sub-options, which the
                 ' free-stock and discount options switch off.
@@ -404,7 +404,7 @@ Namespace Pricing
         ''' </summary>
         Private Sub rdoSupplyAltProdGroup_CheckedChanged(ByVal sender As System.Object, ByVal e As system.EventArgs) Handles rdoSupplyAltProdGroup.CheckedChanged
             Try
-                If _eMode = LANTAVIA_Enums.enumFormOpeningMode.FormDesigner Then Exit Sub
+                If _eMode = ICS_Enums.enumFormOpeningMode.FormDesigner Then Exit Sub
 
                 If rdoSupplyAltProdGroup.Checked Then
                     Call ChangeReadonlyAdvTextbox(txtSupplyAltProduct, True, _typConnection)
@@ -421,7 +421,7 @@ Namespace Pricing
 
         Private Sub rdoSupplyAltProduct_CheckedChanged(ByVal sender As System.Object, ByVal e As system.EventArgs) Handles rdoSupplyAltProduct.CheckedChanged
             Try
-                If _eMode = LANTAVIA_Enums.enumFormOpeningMode.FormDesigner Then Exit Sub
+                If _eMode = ICS_Enums.enumFormOpeningMode.FormDesigner Then Exit Sub
 
                 If rdoSupplyAltProduct.Checked Then
                     Call ChangeReadonlyAdvTextbox(txtSupplyAltProdGroup, True, _typConnection)
@@ -442,7 +442,7 @@ Namespace Pricing
         ''' </summary>
         Private Sub chkSupplierInitiated_CheckedChanged(ByVal sender As System.Object, ByVal e As system.EventArgs) Handles chkSupplierInitiated.CheckedChanged
             Try
-                If _eMode = LANTAVIA_Enums.enumFormOpeningMode.FormDesigner Then Exit Sub
+                If _eMode = ICS_Enums.enumFormOpeningMode.FormDesigner Then Exit Sub
 
                 Call ChangeReadonlyAdvTextbox(txtSupplier, Not chkSupplierInitiated.Checked, _typConnection)
 
@@ -453,7 +453,7 @@ Namespace Pricing
 
         Private Sub rdoSupplyAltProductStyle_CheckedChanged(ByVal sender As System.Object, ByVal e As system.EventArgs) Handles rdoSupplyAltProductStyle.CheckedChanged
             Try
-                If _eMode = LANTAVIA_Enums.enumFormOpeningMode.FormDesigner Then Exit Sub
+                If _eMode = ICS_Enums.enumFormOpeningMode.FormDesigner Then Exit Sub
 
                 If rdoSupplyAltProductStyle.Checked Then
                     Call ChangeReadonlyAdvTextbox(txtSupplyAltProdGroup, True, _typConnection)

@@ -160,7 +160,7 @@ Partial Public Class frmPromotionPrice
                     Dim typProduct As cls_Product
                     typProduct = clsProduct.GetProduct(_typConnection, txtProduct.ID, False, True)
                     txtSalesUOM.ID = typProduct.Sales_UOMID
-                    _typConnection.prmParameters.SearchParamID("UNIT_OF_MEASURE", ManageParameters.SearchParam_Types.sptID_Param, txtSalesUOM, txtSalesUOM.ID)
+                    _typConnection.prmParameters.SearchParamID("UNIT_OF_MEASURE", ManageParameters.SearchParam_Types.ID, txtSalesUOM, txtSalesUOM.ID)
 
                     _bIsLoading = False
                 End If
@@ -251,7 +251,7 @@ Partial Public Class frmPromotionPrice
                     Dim typProduct As cls_Product
                     typProduct = clsProduct.GetProduct(_typConnection, txtSupplyAltProduct.ID, False, True)
                     txtSupplyAltUOM.ID = typProduct.Sales_UOMID
-                    _typConnection.prmParameters.SearchParamID("UNIT_OF_MEASURE", ManageParameters.SearchParam_Types.sptID_Param, txtSupplyAltUOM, txtSupplyAltUOM.ID)
+                    _typConnection.prmParameters.SearchParamID("UNIT_OF_MEASURE", ManageParameters.SearchParam_Types.ID, txtSupplyAltUOM, txtSupplyAltUOM.ID)
 
                     _bIsLoading = False
                 End If
@@ -300,7 +300,7 @@ Partial Public Class frmPromotionPrice
                     ' A style has its own default sales UOM, taken from the style rather than from
                     ' a product.
                     txtSupplyAltUOM.ID = clsProductStyle.GetProductStyleSalesUOM(txtSupplyAltProductStyle.ID, _typConnection)
-                    _typConnection.prmParameters.SearchParamID("UNIT_OF_MEASURE", ManageParameters.SearchParam_Types.sptID_Param, txtSupplyAltUOM, txtSupplyAltUOM.ID)
+                    _typConnection.prmParameters.SearchParamID("UNIT_OF_MEASURE", ManageParameters.SearchParam_Types.ID, txtSupplyAltUOM, txtSupplyAltUOM.ID)
                     _bIsLoading = False
                 End If
 
@@ -345,7 +345,7 @@ Partial Public Class frmPromotionPrice
             If txtCode.ID = 0 And _eMode <> enumFormOpeningMode.View Then Exit Sub
             ' If the user declines, the code box is put back to the record still shown, so the box
             ' and the loaded object agree.
-            If _eMode = enumFormOpeningMode.Normal AndAlso _typConnection.chlHandler.MLMsg_Handler("stdLoadSelected", vbYesNo + vbQuestion) = vbNo Then
+            If _eMode = enumFormOpeningMode.Edit AndAlso _typConnection.chlHandler.MLMsg_Handler("stdLoadSelected", vbYesNo + vbQuestion) = vbNo Then
                 txtCode.ID = Nothing
                 txtCode.Code = _typPromotionPrice.Code
                 Exit Sub

@@ -1,14 +1,14 @@
 Option Explicit On
 Imports DBStructure
-Imports LANTAVIAGrid
+Imports ICSGrid
 Imports ManageParameters
 Imports System.ComponentModel
-Imports LANTAVIA_DX_Controls
-Imports LANTAVIA_Enums
+Imports ICS_DX_Controls
+Imports ICS_Enums
 
 Namespace Pricing
 Partial Public Class frmPromotionPrice
-    Inherits LANTAVIA_DX_Form
+    Inherits ICS_DX_Form
 
     ''' <summary>
     ''' Browse-capable columns get the browse colour once their editor opens. This is skipped when
@@ -223,7 +223,7 @@ Partial Public Class frmPromotionPrice
                     ' The unit of measure defaults to the product's sales unit. The ID is turned
                     ' into its code through the UNIT_OF_MEASURE parameter list.
                     .Item("UOMID") = objProduct.Sales_UOMID
-                    .Item("UOMCode") = DBStructure.clsParamVar.GetValue(_typConnection, "UNIT_OF_MEASURE", ReturnTypes.valueID, objProduct.Sales_UOMID, ReturnTypes.valueCODE)
+                    .Item("UOMCode") = DBStructure.clsParamVar.GetValue(_typConnection, "UNIT_OF_MEASURE", ReturnTypes.ID, objProduct.Sales_UOMID, ReturnTypes.Code)
 
                 End With
 
@@ -494,7 +494,7 @@ Partial Public Class frmPromotionPrice
                     ' The unit defaults to the style's sales unit, the same way the product lookup
                     ' defaults to the product's sales unit.
                     .Item("UOMID") = clsProductStyle.GetProductStyleSalesUOM(_txtBrowseBox.ID, _typConnection)
-                    .Item("UOMCode") = DBStructure.clsParamVar.GetValue(_typConnection, "UNIT_OF_MEASURE", ReturnTypes.valueID, .Item("UOMID"), ReturnTypes.valueCODE)
+                    .Item("UOMCode") = DBStructure.clsParamVar.GetValue(_typConnection, "UNIT_OF_MEASURE", ReturnTypes.ID, .Item("UOMID"), ReturnTypes.Code)
 
                     If Not gdvProducts.ActiveEditor Is Nothing Then
                         gdvProducts.CloseEditor()

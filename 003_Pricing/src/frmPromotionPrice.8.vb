@@ -102,7 +102,7 @@ Partial Public Class frmPromotionPrice
                     ' unit. The code is then resolved from the UNIT_OF_MEASURE parameters by that
                     ' ID.
                     .Item("UOMID") = objProduct.Sales_UOMID
-                    .Item("UOMCode") = clsParamVar.GetValue(_typConnection, "UNIT_OF_MEASURE", ManageParameters.ReturnTypes.iCode, objProduct.Sales_UOMID, ManageParameters.ReturnTypes.iID, False, False)
+                    .Item("UOMCode") = clsParamVar.GetValue(_typConnection, "UNIT_OF_MEASURE", ManageParameters.ReturnTypes.ID, objProduct.Sales_UOMID, ManageParameters.ReturnTypes.Code, False, False)
                 End With
 
                 If gdvDiscountProducts.ActiveEditor Is Nothing = False Then gdvDiscountProducts.CloseEditor()
@@ -325,7 +325,7 @@ Partial Public Class frmPromotionPrice
                     ' The style's sales unit becomes the row's unit. UOMID is written first
                     ' because the next line reads it back to find the code.
                     .Item("UOMID") = clsProductStyle.GetProductStyleSalesUOM(_txtBrowseBox.ID, _typConnection)
-                    .Item("UOMCode") = clsParamVar.GetValue(_typConnection, "UNIT_OF_MEASURE", ManageParameters.ReturnTypes.iCode, .Item("UOMID"), ManageParameters.ReturnTypes.iID, False, False)
+                    .Item("UOMCode") = clsParamVar.GetValue(_typConnection, "UNIT_OF_MEASURE", ManageParameters.ReturnTypes.ID, .Item("UOMID"), ManageParameters.ReturnTypes.Code, False, False)
                 End With
             End If
 
@@ -409,7 +409,7 @@ Partial Public Class frmPromotionPrice
             End If
             ' The sales quantity is editable only under any-products. In view mode it is left
             ' untouched so it stays read-only.
-            If _eMode <> enumFormOpeningMode.iViewMode Then clsCommonFunctions.ChangeReadonlyTextbox(Me.txtSalesQty, Not (rdoAnyProducts.Checked), _typConnection)
+            If _eMode <> enumFormOpeningMode.View Then clsCommonFunctions.ChangeReadonlyTextbox(Me.txtSalesQty, Not (rdoAnyProducts.Checked), _typConnection)
 
         Catch ex As Exception
             _typConnection.chlHandler.Err_Handler(System.Reflection.MethodInfo.GetCurrentMethod.Name, ex, MsgBoxStyle.Critical)

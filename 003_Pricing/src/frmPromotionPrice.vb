@@ -3,12 +3,12 @@ Imports DBConnector.dbConnectionClass
 Imports DBStructure
 Imports CentralHandlerLibrary
 Imports DBStructure.CollectionConvertor
-Imports LANTAVIA_Enums
+Imports ICS_Enums
 #End Region
 Namespace Pricing
 <Global.Microsoft.VisualBasic.CompilerServices.DesignerGenerated()> _
 Partial Public Class frmPromotionPrice
-    Inherits LANTAVIA_DX_Controls.LANTAVIA_DX_Form
+    Inherits ICS_DX_Controls.ICS_DX_Form
     Implements IDocumentID
 
 #Region " Member Variables "
@@ -22,7 +22,7 @@ Partial Public Class frmPromotionPrice
     ''' This holds the opening mode, adding or amending. It is set once the form is opened, and the
     ''' rest of the form reads it to tell a new record from an existing one.
     ''' </summary>
-    Private _eMode As LANTAVIA_Enums.enumFormOpeningMode  'addding or amending
+    Private _eMode As ICS_Enums.enumFormOpeningMode  'addding or amending
     ''' <summary>
     ''' This is only meaningful while a record lock is held. Outside of that its value carries no
     ''' meaning.

@@ -226,7 +226,7 @@ Public Class frmPromotionPriceListing
     ''' filter is set. The header text is refreshed at the end so the report header always matches
     ''' the filter just built.
     ''' </summary>
-    Public Function Generate_Where() As String
+    Public Function Generate_Where() As String Implements ICSGrid.iQueryGeneration.Generate_Where
         Dim strSQL As String = ""
 
         Try

@@ -228,8 +228,8 @@ Public Class frmSpecialPrice
     Private Function ValidateForm() As Boolean
         Try
 
-            If DBStructure.clsCommonFunctions.ValidateAdvText(txtProduct, lblProduct.Text, ICS_Enums.eValAdvText.Postable, _typConnection, False) = False Then Return False
-            If DBStructure.clsCommonFunctions.ValidateAdvText(txtUOM, lblUOM.Text, ICS_Enums.eValAdvText.Postable, _typConnection, False) = False Then Return False
+            If DBStructure.clsCommonFunctions.ValidateAdvText(txtProduct, lblProduct.Text, ICS_Enums.eValAdvText.cAVT_ID, _typConnection, False) = False Then Return False
+            If DBStructure.clsCommonFunctions.ValidateAdvText(txtUOM, lblUOM.Text, ICS_Enums.eValAdvText.cAVT_ID, _typConnection, False) = False Then Return False
 
             With gcmlFunction
                 ' Equal dates pass, so a one-day price such as 1 to 1 March is allowed. Only an

@@ -122,7 +122,7 @@ Partial Class frmSpecialPriceListing
         Me.txtCustomer.Location = New System.Drawing.Point(136, 47)
         Me.txtCustomer.MaxLength = 250
         Me.txtCustomer.MenuName = "mnudebtor_listbox"
-        Me.txtCustomer.Mode = ICS_DX_Controls.DisplayMode.Advanced
+        Me.txtCustomer.Mode = ICS_DX_Controls.DisplayMode.Code
         Me.txtCustomer.Name = "txtCustomer"
         Me.txtCustomer.NumericValue = 0R
         Me.txtCustomer.ParamName = ""
@@ -147,7 +147,7 @@ Partial Class frmSpecialPriceListing
         Me.txtUOM.Location = New System.Drawing.Point(136, 95)
         Me.txtUOM.MaxLength = 250
         Me.txtUOM.MenuName = ""
-        Me.txtUOM.Mode = ICS_DX_Controls.DisplayMode.Advanced
+        Me.txtUOM.Mode = ICS_DX_Controls.DisplayMode.Code
         Me.txtUOM.Name = "txtUOM"
         Me.txtUOM.NumericValue = 0R
         Me.txtUOM.ParamName = "UNIT_OF_MEASURE"
@@ -172,7 +172,7 @@ Partial Class frmSpecialPriceListing
         Me.txtProduct.Location = New System.Drawing.Point(136, 71)
         Me.txtProduct.MaxLength = 250
         Me.txtProduct.MenuName = "mnuIMS_Product_Listbox"
-        Me.txtProduct.Mode = ICS_DX_Controls.DisplayMode.Advanced
+        Me.txtProduct.Mode = ICS_DX_Controls.DisplayMode.Code
         Me.txtProduct.Name = "txtProduct"
         Me.txtProduct.NumericValue = 0R
         Me.txtProduct.ParamName = ""

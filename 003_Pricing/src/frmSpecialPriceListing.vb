@@ -40,11 +40,11 @@ Public Class frmSpecialPriceListing
             MyBase.Mode = Value
             ' Lookup mode, used to pick a price, gets no Edit or View menu. Only listing mode adds
             ' them.
-            If Value = enumFormOpeningMode.LOOKUP_MODE Then
+            If Value = enumFormOpeningMode.Listbox Then
                 Me.Name = "frmSpecialPriceListbox"
                 Me.Text = "Special Price"
             End If
-            If Value = enumFormOpeningMode.LISTBOX_MODE Then
+            If Value = enumFormOpeningMode.Listing Then
                 Me.Name = "frmSpecialPriceListing"
                 Me.Text = "Special Price - Listing"
                 InitialiseMenus()

@@ -1,4 +1,5 @@
 Imports System.Configuration
+Imports System.Data.Common
 
 Namespace Pricing
     ''' <summary>
@@ -21,6 +22,7 @@ Namespace Pricing
             Dim chlHandler As New CentralHandlerLibrary.Handler
             chlHandler.UserID = ConfigurationManager.AppSettings("UserID")
             chlHandler.UserName = ConfigurationManager.AppSettings("UserName")
+            chlHandler.DatabaseObject = OpenDatabase()
 
             Dim prmParameters As New ManageParameters.clsManageParameters
             prmParameters.CentralHandler = chlHandler
@@ -28,6 +30,25 @@ Namespace Pricing
             Dim frmMainWindow As New frmMain(chlHandler, New CommonLibrary.CommonFunctions, prmParameters)
             chlHandler.ApplicationObject = frmMainWindow
             Return frmMainWindow
+        End Function
+
+        ''' <summary>
+        ''' Connects to the database that App.config's connection string "Pricing" names (through its
+        ''' provider); a database file that is absent is created by running the DatabaseScripts folder.
+        ''' </summary>
+        Public Function OpenDatabase() As DBConnector.clsDBConnector
+            Dim cssPricing = ConfigurationManager.ConnectionStrings("Pricing")
+            Dim csbConnection As New DbConnectionStringBuilder With {.ConnectionString = cssPricing.ConnectionString}
+            Dim sFile = IO.Path.Combine(AppDomain.CurrentDomain.BaseDirectory, CStr(csbConnection("Data Source")))
+            csbConnection("Data Source") = sFile
+            Dim bCreate = Not IO.File.Exists(sFile)
+            Dim dbcConnector As New DBConnector.clsDBConnector(cssPricing.ProviderName, csbConnection.ConnectionString)
+            If bCreate AndAlso Not dbcConnector.RunScriptFolder(IO.Path.Combine(AppDomain.CurrentDomain.BaseDirectory, ConfigurationManager.AppSettings("DatabaseScripts"))) Then
+                Dim excError = dbcConnector.GetErrorException
+                IO.File.Delete(sFile)
+                Throw excError
+            End If
+            Return dbcConnector
         End Function
 
     End Module

@@ -27,13 +27,13 @@ Public Class Consignment
 
 		_typCommodityChargeMethod = New Pricing.clsCommodityChargeMethodVariables(_typConnection)
 		_typCommodityVar = New Pricing.clsCommodityVariables(_typConnection)
-		_lDebtorPricingMethod_Cumulative = _typConnection.prmParameters.GetParamID("DEBTOR_PRICING_METHOD", ManageParameters.SearchParam_Types.SP_NAME, "CUMULATIVE")
-		_lPricingCalcType_Percentage = _typConnection.prmParameters.GetParamID("PRICE_CALC_TYPE", ManageParameters.SearchParam_Types.SP_NAME, "%")
+		_lDebtorPricingMethod_Cumulative = _typConnection.prmParameters.GetParamID("DEBTOR_PRICING_METHOD", ManageParameters.SearchParam_Types.Code, "CUMULATIVE")
+		_lPricingCalcType_Percentage = _typConnection.prmParameters.GetParamID("PRICE_CALC_TYPE", ManageParameters.SearchParam_Types.Code, "%")
 		' Field1 value 1 marks the priced financial status, and 0 marks the entered status.
-		_lConsignFinancialStatusID_Price = Val(_typConnection.prmParameters.GetParamID("CONSIGN_FIN_STATUS", ManageParameters.SearchParam_Types.SP_FIELD1, 1))
-		_lConsignFinancialStatusID_Enter = Val(_typConnection.prmParameters.GetParamID("CONSIGN_FIN_STATUS", ManageParameters.SearchParam_Types.SP_FIELD1, 0))
+		_lConsignFinancialStatusID_Price = Val(_typConnection.prmParameters.GetParamID("CONSIGN_FIN_STATUS", ManageParameters.SearchParam_Types.NumField1, 1))
+		_lConsignFinancialStatusID_Enter = Val(_typConnection.prmParameters.GetParamID("CONSIGN_FIN_STATUS", ManageParameters.SearchParam_Types.NumField1, 0))
 
-		Dim lAlertType As Long = Val(typConsignmentClientPref.GetValue("PRICING_ADVICE_TYPE", DBStructure.clsDefaultValueVar.EnumReturnValue.VAL))
+		Dim lAlertType As Long = Val(typConsignmentClientPref.GetValue("PRICING_ADVICE_TYPE", DBStructure.clsDefaultValueVar.EnumReturnValue.Value))
 		' The client preference selects a parameter, and that parameter's NumField1 gives the
 		' alert type.
 		_ePricingAlertType = CType(_typConnection.prmParameters.GetParamClass("CONSIGNMENT_PRICE_ADVICE_TYPE", lAlertType).NumField1, Pricing.enumConsignmentPricingAdviceType)
@@ -117,7 +117,7 @@ Public Class Consignment
 
 		Calculate = False
 		Try
-			Dim typCalc As New ZalteLor.cls_CalculationVariables
+			Dim typCalc As New cls_CalculationVariables
 			Dim decPreforwardingWeight, decCubic, decOnforwardingWeight, decTotalDGCubic As Decimal
 			Dim iOnforwardingPalletRateRowIndex As Integer = -1
 			Dim iMinInvValueRowIndex As Integer = -1
@@ -138,11 +138,11 @@ Public Class Consignment
 				decCubicUnit = GetCubicConversionUnit(.DebtorID, .Consignment_Date, typConsignment.ChargeZoneID, False)
 			End With
 
-			_eOverAllMethod = Val(DBStructure.clsParamVar.GetEnum(_typConnection, "CON_OVERALL_PRICING_METHOD", typConsignment.Customer.ConsignmentPricingMethod, ManageParameters.ReturnTypes.INT_VALUE, False))
+			_eOverAllMethod = Val(DBStructure.clsParamVar.GetEnum(_typConnection, "CON_OVERALL_PRICING_METHOD", typConsignment.Customer.ConsignmentPricingMethod, ManageParameters.ReturnTypes.NumField1, False))
 
 			' An overall method that is missing (negative) or NONE falls back to INDIVIDUAL. The
 			' field is read by GetPricingBreakQty during this same run.
-			If _eOverAllMethod = Pricing.enumConOverallPricingMethod.NONE Or _eOverAllMethod < 0 Then _eOverAllMethod = Pricing.enumConOverallPricingMethod.INDIVIDUAL
+			If _eOverAllMethod = Pricing.enumConOverallPricingMethod.Undefined Or _eOverAllMethod < 0 Then _eOverAllMethod = Pricing.enumConOverallPricingMethod.ByConsignmentLine
 
 			SetLinesInfo(typLineChargeDetail, typConsignment, typCalc, decCubicUnit, sErrorMessage, bCommodityPriceFound)
 			decCubic = GetCubicConversion(typConsignment.DebtorID, typConsignment.Consignment_Date, _
@@ -260,11 +260,11 @@ Public Class Consignment
 				If _typConnection.chlHandler.SuppressMessages = False Then
 					With typConsignment
 						Select Case _ePricingAlertType
-							Case Pricing.enumConsignmentPricingAdviceType.VISUAL_MSG_UPDATE_SAVE
+							Case Pricing.enumConsignmentPricingAdviceType.PopupWhenSaving
 								If ._IsFromSaving Then _typConnection.chlHandler.Msg_Handler(sErrorMessage, MsgBoxStyle.Exclamation)
-							Case Pricing.enumConsignmentPricingAdviceType.VISUAL_MSG_UPDATE
+							Case Pricing.enumConsignmentPricingAdviceType.PopupWhenCalculate
 								If Not ._IsFromSaving Then _typConnection.chlHandler.Msg_Handler(sErrorMessage, MsgBoxStyle.Exclamation)
-							Case Pricing.enumConsignmentPricingAdviceType.VISUAL_MSG
+							Case Pricing.enumConsignmentPricingAdviceType.PopupForBoth
 								_typConnection.chlHandler.Msg_Handler(sErrorMessage, MsgBoxStyle.Exclamation)
 						End Select
 					End With
@@ -743,7 +743,7 @@ Public Class Consignment
 
 		Try
 			With typConsignment
-				Select Case Val(_typCommodityVar.GetCommodity(lCommodityID, ManageParameters.ReturnTypes.INT_VALUE))
+				Select Case Val(_typCommodityVar.GetCommodity(lCommodityID, ManageParameters.ReturnTypes.NumField1))
 					Case _typCommodityChargeMethod.lChargeMethodID_Cubic
 						If ._IsQuote Then
 							GetCommodityChargeQty = .ConsignmentLines(lConLineNo).QtCubic
@@ -2599,13 +2599,13 @@ Public Class Consignment
 			decTotalQty_CommodityCharge_Items = decLineQty
 			decTotalQty_CommodityCharge_Weight = decLineQty
 
-			Dim eCommodityChargeType As DBStructure.eCommodityChargeMethodType = DBStructure.clsParamVar.GetEnum(_typConnection, "COMMODITY_CHARGE_METHOD", DBStructure.clsParamVar.GetEnum(_typConnection, "COMMODITY", typConsignmentLine.CommodityID, ManageParameters.ReturnTypes.INT_VALUE, False), ManageParameters.ReturnTypes.INT_VALUE, False)
+			Dim eCommodityChargeType As DBStructure.eCommodityChargeMethodType = DBStructure.clsParamVar.GetEnum(_typConnection, "COMMODITY_CHARGE_METHOD", DBStructure.clsParamVar.GetEnum(_typConnection, "COMMODITY", typConsignmentLine.CommodityID, ManageParameters.ReturnTypes.NumField1, False), ManageParameters.ReturnTypes.NumField1, False)
 			Select Case eMethod
-				Case Pricing.enumConOverallPricingMethod.INDIVIDUAL
+				Case Pricing.enumConOverallPricingMethod.ByConsignmentLine
 					typPricingSearch.SearchQuantity = decLineQty
 					GetPricingBreakQty = DBConnector.TrueFalseErrorType.OK
 
-				Case Pricing.enumConOverallPricingMethod.HEAVIER, Pricing.enumConOverallPricingMethod.COMMODITY_GROUP
+				Case Pricing.enumConOverallPricingMethod.ByConsignmentProductThenLine, Pricing.enumConOverallPricingMethod.ByConsignmentProduct
 					decTotalQty_CommodityCharge_Items = 0
 					decTotalQty_CommodityCharge_Weight = 0
 					Dim lLineIndex As Integer = 0
@@ -2633,15 +2633,15 @@ Public Class Consignment
 					Next
 
 					Select Case eCommodityChargeType
-						Case DBStructure.eCommodityChargeMethodType.BY_WEIGHT
+						Case DBStructure.eCommodityChargeMethodType.Weight
 							typPricingSearch.SearchQuantity = decTotalQty_CommodityCharge_Weight
-						Case DBStructure.eCommodityChargeMethodType.BY_NO_UNITS
+						Case DBStructure.eCommodityChargeMethodType.Unit
 							typPricingSearch.SearchQuantity = decTotalQty_CommodityCharge_Items
-						Case DBStructure.eCommodityChargeMethodType.BY_CUBIC
+						Case DBStructure.eCommodityChargeMethodType.Cubic
 							typPricingSearch.SearchQuantity = decTotalQty_CommodityCharge_Cubic
 					End Select
 					GetPricingBreakQty = DBConnector.TrueFalseErrorType.OK
-				Case Pricing.enumConOverallPricingMethod.VOLUMETRIC, Pricing.enumConOverallPricingMethod.MELBOURNE, Pricing.enumConOverallPricingMethod.MELBOURNE_2_LBAUW
+				Case Pricing.enumConOverallPricingMethod.ByConsignmentWeight, Pricing.enumConOverallPricingMethod.ByConsignmentWeightThenProductWeight, Pricing.enumConOverallPricingMethod.ByConsignmentWeightThenLine
 
 					decTotalQty_CommodityCharge_Items = 0
 					decTotalQty_CommodityCharge_Weight = 0
@@ -2654,23 +2654,23 @@ Public Class Consignment
 						' For a by-weight commodity, the weight of every by-weight line is summed
 						' regardless of commodity. For other charge types, only lines of this
 						' commodity add items and cubic.
-						If eCommodityChargeType = DBStructure.eCommodityChargeMethodType.BY_WEIGHT Then
+						If eCommodityChargeType = DBStructure.eCommodityChargeMethodType.Weight Then
 							Dim eChargeMethod As DBStructure.eCommodityChargeMethodType = _
-									DBStructure.clsParamVar.GetEnum(_typConnection, "COMMODITY_CHARGE_METHOD", DBStructure.clsParamVar.GetEnum(_typConnection, "COMMODITY", typConLine.CommodityID, ManageParameters.ReturnTypes.INT_VALUE, False), ManageParameters.ReturnTypes.INT_VALUE, False)
+									DBStructure.clsParamVar.GetEnum(_typConnection, "COMMODITY_CHARGE_METHOD", DBStructure.clsParamVar.GetEnum(_typConnection, "COMMODITY", typConLine.CommodityID, ManageParameters.ReturnTypes.NumField1, False), ManageParameters.ReturnTypes.NumField1, False)
 
-							If eChargeMethod = DBStructure.eCommodityChargeMethodType.BY_WEIGHT Then
+							If eChargeMethod = DBStructure.eCommodityChargeMethodType.Weight Then
 								If decCubicUnit = 0 Then decCubicUnit = GetCubicConversionUnit(typConsignment.DebtorID, _
 									 typConsignment.Consignment_Date, typConsignment.ChargeZoneID, False)
 
 								Select Case _eOverAllMethod
-									Case Pricing.enumConOverallPricingMethod.MELBOURNE
+									Case Pricing.enumConOverallPricingMethod.ByConsignmentWeightThenProductWeight
 										If typConLine.Metrics.Cubic * decCubicUnit > typConLine.Metrics.Weight Then
 											decTotalQty_CommodityCharge_Weight += (typConLine.Metrics.Cubic * decCubicUnit)
 										Else
 											decTotalQty_CommodityCharge_Weight += typConLine.Metrics.Weight
 										End If
 
-									Case Pricing.enumConOverallPricingMethod.MELBOURNE_2_LBAUW, Pricing.enumConOverallPricingMethod.VOLUMETRIC
+									Case Pricing.enumConOverallPricingMethod.ByConsignmentWeightThenLine, Pricing.enumConOverallPricingMethod.ByConsignmentWeight
 										If typConLine.Metrics.Cubic * decCubicUnit > typConLine.Metrics.Weight Then
 											decTotalQty_CommodityCharge_Weight += (typConLine.Metrics.Cubic * decCubicUnit)
 										Else
@@ -2700,11 +2700,11 @@ Public Class Consignment
 					Next
 
 					Select Case eCommodityChargeType
-						Case DBStructure.eCommodityChargeMethodType.BY_WEIGHT
+						Case DBStructure.eCommodityChargeMethodType.Weight
 							typPricingSearch.SearchQuantity = decTotalQty_CommodityCharge_Weight
-						Case DBStructure.eCommodityChargeMethodType.BY_NO_UNITS
+						Case DBStructure.eCommodityChargeMethodType.Unit
 							typPricingSearch.SearchQuantity = decTotalQty_CommodityCharge_Items
-						Case DBStructure.eCommodityChargeMethodType.BY_CUBIC
+						Case DBStructure.eCommodityChargeMethodType.Cubic
 							typPricingSearch.SearchQuantity = decTotalQty_CommodityCharge_Cubic
 					End Select
 					GetPricingBreakQty = DBConnector.TrueFalseErrorType.OK

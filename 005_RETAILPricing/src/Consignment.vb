@@ -62,14 +62,14 @@ Public Class Consignment
 
         ' These parameter IDs are read once per instance. A parameter change is not seen until a
         ' new Consignment is created.
-        _lDebtorPricingMethod_Cumulative = _typConnection.prmParameters.GetParamID("DEBTOR_PRICING_METHOD", ManageParameters.SearchParam_Types.PRM_TYPE_SYSTEM_LEVEL, "CUMULATIVE", ManageParameters.SearchParam_SortByTypes.PRM_SORT_BY_DESC)
-        _lPricingCalcType_Percentage = _typConnection.prmParameters.GetParamID("PRICE_CALC_TYPE", ManageParameters.SearchParam_Types.PRM_TYPE_SYSTEM_LEVEL, "%", ManageParameters.SearchParam_SortByTypes.PRM_SORT_BY_DESC)
+        _lDebtorPricingMethod_Cumulative = _typConnection.prmParameters.GetParamID("DEBTOR_PRICING_METHOD", ManageParameters.SearchParam_Types.Code, "CUMULATIVE", ManageParameters.SearchParam_SortByTypes.PRM_SORT_BY_DESC)
+        _lPricingCalcType_Percentage = _typConnection.prmParameters.GetParamID("PRICE_CALC_TYPE", ManageParameters.SearchParam_Types.Code, "%", ManageParameters.SearchParam_SortByTypes.PRM_SORT_BY_DESC)
 
-        _lConsignFinancialStatusID_Price = Val(_typConnection.prmParameters.GetParamID("CONSIGN_FIN_STATUS", ManageParameters.SearchParam_Types.PRM_TYPE_PARAM_VALUE, CStr(1), ManageParameters.SearchParam_SortByTypes.PRM_SORT_BY_DESC))
+        _lConsignFinancialStatusID_Price = Val(_typConnection.prmParameters.GetParamID("CONSIGN_FIN_STATUS", ManageParameters.SearchParam_Types.NumField1, CStr(1), ManageParameters.SearchParam_SortByTypes.PRM_SORT_BY_DESC))
 
         ' The client default holds a parameter ID. The advice type used when showing messages is
         ' that parameter's NumField1.
-        Dim intAdviceType As Long = Val(typConsignmentClientPref.GetValue("PRICING_ADVICE_TYPE", DBStructure.clsDefaultValueVar.EnumReturnValue.LongValue))
+        Dim intAdviceType As Long = Val(typConsignmentClientPref.GetValue("PRICING_ADVICE_TYPE", DBStructure.clsDefaultValueVar.EnumReturnValue.Value))
         _ePricingAlertType = _typConnection.prmParameters.GetParamClass("CONSIGNMENT_PRICE_ADVICE_TYPE", intAdviceType).NumField1
     End Sub
 
@@ -302,15 +302,15 @@ Public Class Consignment
                         ' one, and All always. The status bar gets the message in every case
                         ' unless messages are suppressed.
                         Select Case _ePricingAlertType
-                            Case enumConsignmentPricingAdviceType.OnSave
+                            Case enumConsignmentPricingAdviceType.PopupWhenSaving
                                 If ._IsFromSaving Then
                                     Me._typConnection.chlHandler.Msg_Handler(sMsg, MsgBoxStyle.Exclamation)
                                 End If
-                            Case enumConsignmentPricingAdviceType.OnCalculation
+                            Case enumConsignmentPricingAdviceType.PopupWhenCalculate
                                 If Not ._IsFromSaving Then
                                     Me._typConnection.chlHandler.Msg_Handler(sMsg, MsgBoxStyle.Exclamation)
                                 End If
-                            Case enumConsignmentPricingAdviceType.All
+                            Case enumConsignmentPricingAdviceType.PopupForBoth
                                 Me._typConnection.chlHandler.Msg_Handler(sMsg, MsgBoxStyle.Exclamation)
                         End Select
                     End With
@@ -799,7 +799,7 @@ Public Class Consignment
 
         Try
             With typConsignment
-                Select Case Val(_typCommodityVar.GetCommodity(lCommodityID, ReturnTypes.CHARGEMETHOD_ID))
+                Select Case Val(_typCommodityVar.GetCommodity(lCommodityID, ReturnTypes.NumField1))
                     Case _typCommodityChargeMethod.lChargeMethodID_Cubic
                         If ._IsQuote Then
                             GetCommodityChargeQty = .ConsignmentLines(lConLineNo).QtCubic

@@ -83,32 +83,32 @@ Public Class Inventory_Pricing
 
                 Select Case _typPricingPriority(i).EnumID
 
-                    Case Pricing.EnumPricingMethodPriority.CustomerDiscount
-                        typPriceResult = GetPrice_CustomerDiscountVolume(typDetail, EnumVolumePricingType.DiscountVolume)
+                    Case Pricing.EnumPricingMethodPriority.CustomerDiscountVolume
+                        typPriceResult = GetPrice_CustomerDiscountVolume(typDetail, EnumVolumePricingType.Volume)
 
-                    Case Pricing.EnumPricingMethodPriority.CustomerDiscountArea
-                        typPriceResult = GetPrice_CustomerDiscountVolume(typDetail, EnumVolumePricingType.DiscountVolumeArea)
+                    Case Pricing.EnumPricingMethodPriority.CustomerDiscountAreaVolume
+                        typPriceResult = GetPrice_CustomerDiscountVolume(typDetail, EnumVolumePricingType.AreaVolume)
 
-                    Case Pricing.EnumPricingMethodPriority.CustomerProductPrice
-                        typPriceResult = GetPrice_CustomerProductPricingVolume(typDetail, EnumVolumePricingType.DiscountVolume)
+                    Case Pricing.EnumPricingMethodPriority.CustomerProductPricingVolume
+                        typPriceResult = GetPrice_CustomerProductPricingVolume(typDetail, EnumVolumePricingType.Volume)
 
-                    Case Pricing.EnumPricingMethodPriority.CustomerProductPriceArea
-                        typPriceResult = GetPrice_CustomerProductPricingVolume(typDetail, EnumVolumePricingType.DiscountVolumeArea)
+                    Case Pricing.EnumPricingMethodPriority.CustomerProductPricingAreaVolume
+                        typPriceResult = GetPrice_CustomerProductPricingVolume(typDetail, EnumVolumePricingType.AreaVolume)
 
-                    Case Pricing.EnumPricingMethodPriority.PricingGroupDiscount
-                        typPriceResult = GetPrice_PricingGroupDiscountVolume(typDetail, EnumVolumePricingType.DiscountVolume)
+                    Case Pricing.EnumPricingMethodPriority.PricingGroupDiscountVolume
+                        typPriceResult = GetPrice_PricingGroupDiscountVolume(typDetail, EnumVolumePricingType.Volume)
 
-                    Case Pricing.EnumPricingMethodPriority.PricingGroupDiscountArea
-                        typPriceResult = GetPrice_PricingGroupDiscountVolume(typDetail, EnumVolumePricingType.DiscountVolumeArea)
+                    Case Pricing.EnumPricingMethodPriority.PricingGroupDiscountAreaVolume
+                        typPriceResult = GetPrice_PricingGroupDiscountVolume(typDetail, EnumVolumePricingType.AreaVolume)
 
-                    Case Pricing.EnumPricingMethodPriority.PricingGroupProductPrice
-                        typPriceResult = GetPrice_PricingGroupPriceVolume(typDetail, EnumVolumePricingType.DiscountVolume)
+                    Case Pricing.EnumPricingMethodPriority.PricingGroupPriceVolume
+                        typPriceResult = GetPrice_PricingGroupPriceVolume(typDetail, EnumVolumePricingType.Volume)
 
-                    Case Pricing.EnumPricingMethodPriority.PricingGroupProductPriceArea
-                        typPriceResult = GetPrice_PricingGroupPriceVolume(typDetail, EnumVolumePricingType.DiscountVolumeArea)
+                    Case Pricing.EnumPricingMethodPriority.PricingGroupPriceAreaVolume
+                        typPriceResult = GetPrice_PricingGroupPriceVolume(typDetail, EnumVolumePricingType.AreaVolume)
                     ' Price levels are read straight from the price-level class with no
                     ' volume-rule search. Its found flag alone decides whether the loop stops.
-                    Case Pricing.EnumPricingMethodPriority.PriceLevels
+                    Case Pricing.EnumPricingMethodPriority.ProductPriceLevel
                         'get price from ProductPrice class
                         Dim typResult1 As Pricing.ProductPriceResult
                         Dim typDetail1 As New Pricing.ProductPriceDetail
@@ -197,7 +197,7 @@ Public Class Inventory_Pricing
             With typPricingSearch
 
                 'Check for different pricing objects 
-                If eVolumePricingType = EnumVolumePricingType.DiscountVolumeArea Then
+                If eVolumePricingType = EnumVolumePricingType.AreaVolume Then
                     'Get the pricing code ID 
                     .PricingCodeID = Pricing.clsPricingCode.GetPricingCodeID("CDAV", _typConnection)
                 Else
@@ -219,7 +219,7 @@ Public Class Inventory_Pricing
                 ' skipped, so a line with area 0 tries each combination once.
                 .PricingTableID_1 = typPriceDetail.CustomerID
                 .PricingTableID_2 = typPriceDetail.ProductGroupID
-                If eVolumePricingType = EnumVolumePricingType.DiscountVolumeArea Then
+                If eVolumePricingType = EnumVolumePricingType.AreaVolume Then
                     .PricingTableID_3 = typPriceDetail.PickupDeliveryAreaID 'CUSTOMER AREA
                 Else
                     .PricingTableID_3 = 0
@@ -237,7 +237,7 @@ Public Class Inventory_Pricing
                 End If
 
                 'We could not find a price for this, we should try to search again without the product group
-                If Not bPriceFound AndAlso eVolumePricingType = EnumVolumePricingType.DiscountVolume Then
+                If Not bPriceFound AndAlso eVolumePricingType = EnumVolumePricingType.Volume Then
                     .PricingTableID_2 = 0
                     bPriceFound = clsPricing.GetPricingValues(typPricingSearch, _typConnection) = TrueFalseErrorType.True
                 End If
@@ -249,7 +249,7 @@ Public Class Inventory_Pricing
                     ' step would search with no keys at all and miss a group-only row.
                     .PricingTableID_1 = 0
                     .PricingTableID_2 = typPriceDetail.ProductGroupID
-                    If eVolumePricingType = EnumVolumePricingType.DiscountVolumeArea Then
+                    If eVolumePricingType = EnumVolumePricingType.AreaVolume Then
                         .PricingTableID_3 = typPriceDetail.PickupDeliveryAreaID 'CUSTOMER AREA
                     Else
                         .PricingTableID_3 = 0
@@ -258,7 +258,7 @@ Public Class Inventory_Pricing
                 End If
 
                 'if we still did not get a price, get it without the customer and the product group
-                If Not bPriceFound AndAlso eVolumePricingType = EnumVolumePricingType.DiscountVolume Then
+                If Not bPriceFound AndAlso eVolumePricingType = EnumVolumePricingType.Volume Then
                     .PricingTableID_1 = 0
                     .PricingTableID_2 = 0
                     bPriceFound = clsPricing.GetPricingValues(typPricingSearch, _typConnection) = TrueFalseErrorType.True
@@ -327,7 +327,7 @@ Public Class Inventory_Pricing
                                 ' A matched 0% discount still counts as found; the message
                                 ' then shows only the list price.
                                 strTemp = strTemp & strCustomerName & " Discount"
-                                If eVolumePricingType = EnumVolumePricingType.DiscountVolumeArea Then
+                                If eVolumePricingType = EnumVolumePricingType.AreaVolume Then
                                     strTemp = strTemp & " Area"
                                 End If
                                 strTemp = strTemp & " Volume: " & _typConnection.chlHandler.MultiLingualObject.FormatNumber(CDbl(.DiscountPerc), "Percentage") & "%"
@@ -393,7 +393,7 @@ Public Class Inventory_Pricing
             With typPricingSearch
 
                 'Check for different pricing objects 
-                If eVolumePricingType = EnumVolumePricingType.DiscountVolumeArea Then
+                If eVolumePricingType = EnumVolumePricingType.AreaVolume Then
                     'Get the pricing code ID 
                     .PricingCodeID = Pricing.clsPricingCode.GetPricingCodeID("CPAV", _typConnection)
                 Else
@@ -413,7 +413,7 @@ Public Class Inventory_Pricing
                 .PricingTableID_1 = typPriceDetail.CustomerID
                 .PricingTableID_2 = typPriceDetail.ProductID
                 .PricingTableID_3 = typPriceDetail.UnitOfMeasureID
-                If eVolumePricingType = EnumVolumePricingType.DiscountVolumeArea Then
+                If eVolumePricingType = EnumVolumePricingType.AreaVolume Then
                     .PricingTableID_4 = typPriceDetail.PickupDeliveryAreaID 'CUSTOMER AREA
                 Else
                     .PricingTableID_4 = 0
@@ -432,7 +432,7 @@ Public Class Inventory_Pricing
                 If Not bPriceFound Then
                     'We could not find a price for this, we should try to search again without the customer
                     .PricingTableID_1 = 0
-                    If eVolumePricingType = EnumVolumePricingType.DiscountVolumeArea Then
+                    If eVolumePricingType = EnumVolumePricingType.AreaVolume Then
                         .PricingTableID_4 = typPriceDetail.PickupDeliveryAreaID 'CUSTOMER AREA
                     Else
                         .PricingTableID_4 = 0
@@ -473,7 +473,7 @@ Public Class Inventory_Pricing
                         'Check that pricing was found...
                         If typPricingSearch.VariableValue <> 0 Then
                             strTemp = strTemp & strCustomerName & " Product Pricing"
-                            If eVolumePricingType = EnumVolumePricingType.DiscountVolumeArea Then
+                            If eVolumePricingType = EnumVolumePricingType.AreaVolume Then
                                 strTemp = strTemp & " Area"
                             End If
                             strTemp = strTemp & " Volume: " & _typConnection.chlHandler.MultiLingualObject.FormatNumber(CDbl(.UnitPrice), "Currency")
@@ -528,7 +528,7 @@ Public Class Inventory_Pricing
             With typPricingSearch
 
                 'Check for different pricing objects 
-                If eVolumePricingType = EnumVolumePricingType.DiscountVolumeArea Then
+                If eVolumePricingType = EnumVolumePricingType.AreaVolume Then
                     'Get the pricing code ID 
                     .PricingCodeID = Pricing.clsPricingCode.GetPricingCodeID("SGDAV", _typConnection)
                 Else
@@ -547,7 +547,7 @@ Public Class Inventory_Pricing
                 .PricingTableID_1 = 0
                 .PricingTableID_2 = typPriceDetail.DebtorPricingGroupID
                 .PricingTableID_3 = typPriceDetail.ProductGroupID
-                If eVolumePricingType = EnumVolumePricingType.DiscountVolumeArea Then
+                If eVolumePricingType = EnumVolumePricingType.AreaVolume Then
                     .PricingTableID_4 = typPriceDetail.PickupDeliveryAreaID 'CUSTOMER AREA
                 Else
                     .PricingTableID_4 = 0
@@ -598,7 +598,7 @@ Public Class Inventory_Pricing
                             'Check that pricing was found...
                             If typPricingSearch.VariableValue <> 0 Then
                                 strTemp = strTemp & " Pricing Group Discount"
-                                If eVolumePricingType = EnumVolumePricingType.DiscountVolumeArea Then
+                                If eVolumePricingType = EnumVolumePricingType.AreaVolume Then
                                     strTemp = strTemp & " Area"
                                 End If
                                 strTemp = strTemp & " Volume: " & _typConnection.chlHandler.MultiLingualObject.FormatNumber(CDbl(.DiscountPerc), "Percentage") & "%"
@@ -653,7 +653,7 @@ Public Class Inventory_Pricing
             With typPricingSearch
 
                 'Check for different pricing objects 
-                If eVolumePricingType = EnumVolumePricingType.DiscountVolumeArea Then
+                If eVolumePricingType = EnumVolumePricingType.AreaVolume Then
                     'Get the pricing code ID 
                     .PricingCodeID = Pricing.clsPricingCode.GetPricingCodeID("SGPAV", _typConnection)
                 Else
@@ -673,7 +673,7 @@ Public Class Inventory_Pricing
                 .PricingTableID_2 = typPriceDetail.ProductID
                 .PricingTableID_3 = typPriceDetail.UnitOfMeasureID
                 .PricingTableID_4 = typPriceDetail.DebtorPricingGroupID
-                If eVolumePricingType = EnumVolumePricingType.DiscountVolumeArea Then
+                If eVolumePricingType = EnumVolumePricingType.AreaVolume Then
                     .PricingTableID_5 = typPriceDetail.PickupDeliveryAreaID 'CUSTOMER AREA
                 Else
                     .PricingTableID_5 = 0
@@ -704,7 +704,7 @@ Public Class Inventory_Pricing
                         'Check that price was found...
                         If typPricingSearch.VariableValue <> 0 Then
                             strTemp = strTemp & " Pricing Group Price"
-                            If eVolumePricingType = EnumVolumePricingType.DiscountVolumeArea Then
+                            If eVolumePricingType = EnumVolumePricingType.AreaVolume Then
                                 strTemp = strTemp & " Area"
                             End If
                             strTemp = strTemp & " Volume: " & _typConnection.chlHandler.MultiLingualObject.FormatNumber(CDbl(.UnitPrice), "Currency")

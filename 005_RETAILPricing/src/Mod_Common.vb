@@ -1,6 +1,6 @@
 Imports CommonLibrary
 
-Module Mod_Common
+Public Module Mod_Common
     ''' <summary>
     ''' One shared instance for the whole namespace, created on first use of the module.
     ''' </summary>

@@ -1,15 +1,15 @@
-Imports ICS.Enums
+Imports DBConnector
 
 ''' <summary>
 ''' Works out the partner-carrier freight costs at each end of a consignment, using rates held by
 ''' the shared costing object.
 ''' </summary>
-Friend Class clsConsignmentCosting
+Public Class clsConsignmentCosting
     ''' <summary>
     ''' Created on the first call from that call's connection and reused by every later call,
     ''' whatever connection they pass.
     ''' </summary>
-    Private Shared typCost As DBStructure.Transport_Costing
+    Private Shared typCost As Pricing.Transport_Costing
     Private Shared lPricingCodeID As Object
 
 
@@ -17,27 +17,27 @@ Friend Class clsConsignmentCosting
     ''' Writes OnforwardCost and PreForwardCost into the consignment's ConsignmentCosts. A cost
     ''' flagged as overridden is left exactly as it was.
     ''' </summary>
-    Friend Shared Function GetOnforwardingCost(ByRef typConsignment As ICS.Entities.cls_TMS_Consignment, _
+    Public Shared Function GetOnforwardingCost(ByRef typConsignment As DBStructure.cls_TMS_Consignment, _
                                                ByVal decTotalWeight As Decimal, _
                                                ByVal decCubicWeight_Preforwarding As Decimal, _
                                                ByVal decCubicWeight_Onforwarding As Decimal, _
                                               ByVal typConnection As DBStructure.clsConnectionVars) As Boolean
         Try
             If IsNothing(typCost) Then
-                typCost = New DBStructure.Transport_Costing(typConnection)
+                typCost = New Pricing.Transport_Costing(typConnection)
             End If
 
-            Dim typPricing As ICS.Entities.cls_PricingSearch
+            Dim typPricing As Pricing.cls_PricingSearch
 
             If typConsignment.ConsignmentCosts.OverrideOnforwardCost = YesNoType.No Then
-                typPricing = New ICS.Entities.cls_PricingSearch()
+                typPricing = New Pricing.cls_PricingSearch()
                 With typPricing
                     .PricingCodeID = typCost.OnforwardingCostID
                     .PricingTableID_1 = typConsignment.Forwarding_OnforwarderID
                     .PricingTableID_2 = typConsignment.TransportModeID
                     .PricingTableID_3 = typConsignment.FreightTypeID
                     .PricingTableID_4 = typConsignment.ReceiverAreaID
-                    .PricingTableID_5 = DBStructure.clsUnitOfMeasure_Cached.GetClass(eUOMType.Weight, typConnection).ID
+                    .PricingTableID_5 = DBStructure.clsUnitOfMeasure_Cached.GetClass(DBStructure.eUOMType.Weight, typConnection).ID
 
                     ' The charge uses the greater of actual and cubic weight, and a zero cubic
                     ' weight means actual weight. For example, 120 actual and 150 cubic searches
@@ -76,14 +76,14 @@ Friend Class clsConsignmentCosting
 
 
             If typConsignment.ConsignmentCosts.OverridePreforwardCost = YesNoType.No Then
-                typPricing = New ICS.Entities.cls_PricingSearch()
+                typPricing = New Pricing.cls_PricingSearch()
                 With typPricing
                     .PricingCodeID = typCost.OnforwardingCostID
                     .PricingTableID_1 = typConsignment.Forwarding_PreforwarderID
                     .PricingTableID_2 = typConsignment.TransportModeID
                     .PricingTableID_3 = typConsignment.FreightTypeID
                     .PricingTableID_4 = typConsignment.SenderAreaID
-                    .PricingTableID_5 = DBStructure.clsUnitOfMeasure_Cached.GetClass(eUOMType.Weight, typConnection).ID
+                    .PricingTableID_5 = DBStructure.clsUnitOfMeasure_Cached.GetClass(DBStructure.eUOMType.Weight, typConnection).ID
 
                     If decCubicWeight_Onforwarding = 0.0 Then
                         .SearchQuantity = decTotalWeight
@@ -121,7 +121,7 @@ End Class
 ''' Holds the running weight, cubic and price totals for a consignment's charge calculation, all
 ''' starting at zero.
 ''' </summary>
-Friend Class cls_CalculationVariables
+Public Class cls_CalculationVariables
     Public TotalWeight As Decimal = 0D
     Public TotalCubic As Decimal = 0D
     Public TotalWeight_Commodity As Decimal = 0D
@@ -136,7 +136,7 @@ Friend Class cls_CalculationVariables
     Public TotalCommodityPrice_Onforwarding As Decimal = 0D
 End Class
 
-Friend Class cls_ConsignmentLineChargeDetail
+Public Class cls_ConsignmentLineChargeDetail
 
     Public ChargeMethodID As Long
     Public ChargeRate As Decimal

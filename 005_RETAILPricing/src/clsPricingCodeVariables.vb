@@ -8,7 +8,7 @@ Imports ManageParameters
 ''' Holds pricing parameters and charge item IDs looked up by code. Everything stays at its default
 ''' until Initialise has run.
 ''' </summary>
-Friend Class clsPricingCodeVariables
+Public Class clsPricingCodeVariables
     Friend Const sCHARGE_ITEM_AUTO As String = "AUTO"
     Friend Const sCHARGE_ITEM_MAN As String = "MAN"
     Friend Const sCHARGE_ITEM_CUBIC As String = "CUBIC"
@@ -74,9 +74,9 @@ Friend Class clsPricingCodeVariables
     ''' Shared across all instances: the most recent Initialise call on any instance sets them for
     ''' everyone.
     ''' </summary>
-    Friend Shared lPricingCodeID_Cubic As Long
-    Friend Shared lPricingCodeID_FreightAreaToAreaDirect As Long
-    Friend Shared lPricingCodeID_Onforwarding_Cubic As Long
+    Public Shared lPricingCodeID_Cubic As Long
+    Public Shared lPricingCodeID_FreightAreaToAreaDirect As Long
+    Public Shared lPricingCodeID_Onforwarding_Cubic As Long
     Friend Shared lPricingCodeID_Onforwarding_LineHaulCharge As Long
 
     ''' <summary>

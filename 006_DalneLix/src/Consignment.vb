@@ -45,9 +45,9 @@ Public Class Consignment
 		Me._typCommodityChargeMethod = New clsCommodityChargeMethodVariables(Me._typConnection)
 		Me._typCommodityVar = New clsCommodityVariables(Me._typConnection)
 
-		Me._lDebtorPricingMethod_Cumulative = Me._typConnection.prmParameters.GetParamID("DEBTOR_PRICING_METHOD", ManageParameters.SearchParam_Types.Code, "CUMULATIVE", ManageParameters.SearchParam_SortByTypes.KeyValue)
-		Me._lPricingCalcType_Percentage = Me._typConnection.prmParameters.GetParamID("PRICE_CALC_TYPE", ManageParameters.SearchParam_Types.Code, "%", ManageParameters.SearchParam_SortByTypes.KeyValue)
-		Me._lConsignFinancialStatusID_Price = Val(Me._typConnection.prmParameters.GetParamID("CONSIGN_FIN_STATUS", ManageParameters.SearchParam_Types.NumField1, 1, ManageParameters.SearchParam_SortByTypes.KeyValue))
+		Me._lDebtorPricingMethod_Cumulative = Me._typConnection.prmParameters.GetParamID("DEBTOR_PRICING_METHOD", ManageParameters.SearchParam_Types.Code, "CUMULATIVE", ManageParameters.SearchParam_SortByTypes.SortByDefault)
+		Me._lPricingCalcType_Percentage = Me._typConnection.prmParameters.GetParamID("PRICE_CALC_TYPE", ManageParameters.SearchParam_Types.Code, "%", ManageParameters.SearchParam_SortByTypes.SortByDefault)
+		Me._lConsignFinancialStatusID_Price = Val(Me._typConnection.prmParameters.GetParamID("CONSIGN_FIN_STATUS", ManageParameters.SearchParam_Types.NumField1, 1, ManageParameters.SearchParam_SortByTypes.SortByDefault))
 
 		' The client preference gives a parameter, whose NumField1 becomes the alert type. A
 		' value matching no case shows warnings on the status bar only.
@@ -258,15 +258,15 @@ Public Class Consignment
 					' client's advice type matches how the calculation was started. The status
 					' bar always shows them.
 					Select Case _ePricingAlertType
-						Case enumConsignmentPricingAdviceType.Saving
+						Case enumConsignmentPricingAdviceType.PopupWhenSaving
 							If ._IsFromSaving Then
 								Me._typConnection.chlHandler.Msg_Handler(sErrorMessage, MsgBoxStyle.Exclamation)
 							End If
-						Case enumConsignmentPricingAdviceType.NonSaving
+						Case enumConsignmentPricingAdviceType.PopupWhenCalculate
 							If Not ._IsFromSaving Then
 								Me._typConnection.chlHandler.Msg_Handler(sErrorMessage, MsgBoxStyle.Exclamation)
 							End If
-						Case enumConsignmentPricingAdviceType.Both
+						Case enumConsignmentPricingAdviceType.PopupForBoth
 							Me._typConnection.chlHandler.Msg_Handler(sErrorMessage, MsgBoxStyle.Exclamation)
 
 					End Select
@@ -697,7 +697,7 @@ Public Class Consignment
 		GetCommodityChargeQty = 0D
 		Try
 			With typConsignment
-				Select Case Val(Me._typCommodityVar.GetCommodity(lCommodityID, ManageParameters.ReturnTypes.ID_ChargeMethodID))
+				Select Case Val(Me._typCommodityVar.GetCommodity(lCommodityID, ManageParameters.ReturnTypes.NumField1))
 					Case Me._typCommodityChargeMethod.lChargeMethodID_Cubic
 						If ._IsQuote Then
 							GetCommodityChargeQty = CDec(.ConsignmentLines(lConLineNo).QtCubic)

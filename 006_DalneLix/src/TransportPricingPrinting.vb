@@ -38,7 +38,7 @@ Public Class TransportPricingPrinting
             _hstPrintAndSQLFormat = GetPrintAndSQLFormat()
             ' ID of the PRICE_CALC_TYPE parameter whose value is "%". Charge types equal to this
             ' ID print as percentages. Val turns a missing or non-numeric ID into 0.
-            _lPricingCalcType_Percentage = Val(_typConnection.prmParameters.GetParamID("PRICE_CALC_TYPE", SearchParam_Types.ParamValue, "%", SearchParam_SortByTypes.Sort_Param_Value))
+            _lPricingCalcType_Percentage = Val(_typConnection.prmParameters.GetParamID("PRICE_CALC_TYPE", SearchParam_Types.Code, "%", SearchParam_SortByTypes.Sort_Param_Value))
             iRoundingDecimal = 4
 
         Catch ex As Exception

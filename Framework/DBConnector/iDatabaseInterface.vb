@@ -4,6 +4,7 @@ Namespace DBConnector
     ''' </summary>
     Public Interface iDatabaseInterface
         Function GetDataSet(ByVal sSQL As String) As DataSet
+        Function GetDataSet(ByVal sSQL As String, ByVal ParamArray oParameters() As Object) As DataSet
         Function GetDataView(ByVal sSQL As String) As DataView
         Function GetDataTable(ByVal sSQL As String) As DataTable
         Function ExecSQL(ByVal sSQL As String) As Boolean

@@ -7,7 +7,18 @@ Namespace DBStructure
         Public chlHandler As CentralHandlerLibrary.Handler
         Public dbcConnector As DBConnector.iDatabaseInterface
         Public prmParameters As ManageParameters.clsManageParameters
-        Public mlpProcessor As Object
+        Private _mlpProcessor As Multilingual.MLProcessor
+
+        ''' <summary>The multilingual processor; the handler's when none was given (a connection built with New).</summary>
+        Public Property mlpProcessor As Multilingual.MLProcessor
+            Get
+                If _mlpProcessor Is Nothing AndAlso chlHandler IsNot Nothing Then Return chlHandler.MultiLingualObject
+                Return _mlpProcessor
+            End Get
+            Set(ByVal value As Multilingual.MLProcessor)
+                _mlpProcessor = value
+            End Set
+        End Property
 
         ''' <summary>The database the connection reads and writes (the connector).</summary>
         Public ReadOnly Property DBase As DBConnector.iDatabaseInterface
