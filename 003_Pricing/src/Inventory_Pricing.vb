@@ -227,7 +227,7 @@ lblExit:
                     ' own, a parent exists, and the USE_PARENTS_UNIT_PRICE setting matches the
                     ' clsYesNoVar value for No_Yes.
                     If typCustomerProductCost.ID < 1 AndAlso .ParentID > 0 _
-                        AndAlso CLng(_typDefaultVar_Pricing.GetValue("USE_PARENTS_UNIT_PRICE", clsDefaultValueVar.EnumReturnValue.ID)) = CDbl(clsYesNoVar.GetValue(_typConnection, YesNoType.No_Yes, ReturnTypes.ID)) Then
+                        AndAlso CLng(_typDefaultVar_Pricing.GetValue("USE_PARENTS_UNIT_PRICE", clsDefaultValueVar.EnumReturnValue.ID)) = CDbl(clsYesNoVar.GetValue(_typConnection, YesNoType.Yes, ReturnTypes.ID)) Then
                         typCustomerProductCost = Pricing.clsCustomerProductCost.GetCustomerProductCost(.PricingDate, .ParentID, .ProductID, _typConnection)
                         If typCustomerProductCost.ID > 0 Then
                             blnExtraMsg = True
@@ -337,7 +337,7 @@ lblExit:
             Dim typResult_PricingEff As cls_PricingEffectiveDate = clsPricingEffectiveDate.GetPricingEffectiveDate(typDebtorSearch, _typConnection)
             ' Falls back to the parent debtor only when the customer has no effective-date row and
             ' the same USE_PARENTS_UNIT_PRICE condition as cost-plus pricing holds.
-            If typResult_PricingEff.ID = 0 AndAlso CLng(_typDefaultVar_Pricing.GetValue("USE_PARENTS_UNIT_PRICE", clsDefaultValueVar.EnumReturnValue.ID)) = CDbl(clsYesNoVar.GetValue(_typConnection, YesNoType.No_Yes, ReturnTypes.ID)) Then
+            If typResult_PricingEff.ID = 0 AndAlso CLng(_typDefaultVar_Pricing.GetValue("USE_PARENTS_UNIT_PRICE", clsDefaultValueVar.EnumReturnValue.ID)) = CDbl(clsYesNoVar.GetValue(_typConnection, YesNoType.Yes, ReturnTypes.ID)) Then
                 Dim lParentID As Long
                 With clsDebtor.GetDebtor(lDebtorID, _typConnection, True, False)
                     lParentID = .ParentID
@@ -477,7 +477,7 @@ lblExit:
                 .PricingTableID_2 = 0
                 .PricingTableID_3 = typPriceDetail.ProductID
                 .PricingTableID_4 = 0
-                blnCustomer = clsPricing.GetPricingValues(typDebtorSearch, _typConnection) = TrueFalseErrorType.NoErrorOccured
+                blnCustomer = clsPricing.GetPricingValues(typDebtorSearch, _typConnection) = TrueFalseErrorType.True
                 If Not blnCustomer Then
                     ' PricingTableID_3 still holds the product at this level, so the group rows
                     ' searched here are product-specific.
@@ -487,8 +487,8 @@ lblExit:
 
                     typDebtorSearchAlt.PricingTableID_2 = typPriceDetail.AltCustomerGroupID
 
-                    blnCustomer = clsPricing.GetPricingValues(typDebtorSearch, _typConnection) = TrueFalseErrorType.NoErrorOccured
-                    blnAltCustomerGroup = clsPricing.GetPricingValues(typDebtorSearchAlt, _typConnection) = TrueFalseErrorType.NoErrorOccured
+                    blnCustomer = clsPricing.GetPricingValues(typDebtorSearch, _typConnection) = TrueFalseErrorType.True
+                    blnAltCustomerGroup = clsPricing.GetPricingValues(typDebtorSearchAlt, _typConnection) = TrueFalseErrorType.True
 
                     If Not blnCustomer And blnAltCustomerGroup Then
                         ' With keeps the object it started on, so after this reassignment any
@@ -509,7 +509,7 @@ lblExit:
                     .PricingTableID_2 = 0
                     .PricingTableID_3 = typPriceDetail.ProductID
                     .PricingTableID_4 = 0
-                    blnCustomer = clsPricing.GetPricingValues(typDebtorSearch, _typConnection) = TrueFalseErrorType.NoErrorOccured
+                    blnCustomer = clsPricing.GetPricingValues(typDebtorSearch, _typConnection) = TrueFalseErrorType.True
                 End If
 
                 If Not blnCustomer Then
@@ -517,7 +517,7 @@ lblExit:
                     .PricingTableID_2 = 0
                     .PricingTableID_3 = 0
                     .PricingTableID_4 = typPriceDetail.ProductGroupID
-                    blnCustomer = clsPricing.GetPricingValues(typDebtorSearch, _typConnection) = TrueFalseErrorType.NoErrorOccured
+                    blnCustomer = clsPricing.GetPricingValues(typDebtorSearch, _typConnection) = TrueFalseErrorType.True
                 End If
                 If Not blnCustomer Then
                     .PricingTableID_1 = 0
@@ -528,8 +528,8 @@ lblExit:
 
                     typDebtorSearchAlt.PricingTableID_2 = typPriceDetail.AltCustomerGroupID
 
-                    blnCustomer = clsPricing.GetPricingValues(typDebtorSearch, _typConnection) = TrueFalseErrorType.NoErrorOccured
-                    blnAltCustomerGroup = clsPricing.GetPricingValues(typDebtorSearchAlt, _typConnection) = TrueFalseErrorType.NoErrorOccured
+                    blnCustomer = clsPricing.GetPricingValues(typDebtorSearch, _typConnection) = TrueFalseErrorType.True
+                    blnAltCustomerGroup = clsPricing.GetPricingValues(typDebtorSearchAlt, _typConnection) = TrueFalseErrorType.True
 
                     If Not blnCustomer And blnAltCustomerGroup Then
                         ' Same With rule as the earlier group level: the block still points at the
@@ -550,7 +550,7 @@ lblExit:
                     .PricingTableID_2 = typPriceDetail.CustomerGroupID
                     .PricingTableID_3 = 0
                     .PricingTableID_4 = 0
-                    blnCustomer = clsPricing.GetPricingValues(typDebtorSearch, _typConnection) = TrueFalseErrorType.NoErrorOccured
+                    blnCustomer = clsPricing.GetPricingValues(typDebtorSearch, _typConnection) = TrueFalseErrorType.True
                 End If
 
             End With
@@ -727,7 +727,7 @@ lblExit:
                 .PricingTableID_2 = 0
                 .PricingTableID_3 = typPriceDetail.ProductID
                 .PricingTableID_4 = 0
-                blnCustomer = clsPricing.GetPricingValues(typDebtorSearch, typConnection) = TrueFalseErrorType.NoErrorOccured
+                blnCustomer = clsPricing.GetPricingValues(typDebtorSearch, typConnection) = TrueFalseErrorType.True
                 If Not blnCustomer Then
                     .PricingTableID_1 = 0
                     .PricingTableID_2 = typPriceDetail.CustomerGroupID
@@ -735,8 +735,8 @@ lblExit:
 
                     typDebtorSearchAlt.PricingTableID_2 = typPriceDetail.AltCustomerGroupID
 
-                    blnCustomer = clsPricing.GetPricingValues(typDebtorSearch, typConnection) = TrueFalseErrorType.NoErrorOccured
-                    blnAltCustomerGroup = clsPricing.GetPricingValues(typDebtorSearchAlt, typConnection) = TrueFalseErrorType.NoErrorOccured
+                    blnCustomer = clsPricing.GetPricingValues(typDebtorSearch, typConnection) = TrueFalseErrorType.True
+                    blnAltCustomerGroup = clsPricing.GetPricingValues(typDebtorSearchAlt, typConnection) = TrueFalseErrorType.True
 
                     If Not blnCustomer And blnAltCustomerGroup Then
                         ' As in GetPrice_GroupPercentageDiscount, With keeps the original object
@@ -756,7 +756,7 @@ lblExit:
                     .PricingTableID_2 = 0
                     .PricingTableID_3 = typPriceDetail.ProductID
                     .PricingTableID_4 = 0
-                    blnCustomer = clsPricing.GetPricingValues(typDebtorSearch, typConnection) = TrueFalseErrorType.NoErrorOccured
+                    blnCustomer = clsPricing.GetPricingValues(typDebtorSearch, typConnection) = TrueFalseErrorType.True
                 End If
 
                 If Not blnCustomer Then
@@ -764,7 +764,7 @@ lblExit:
                     .PricingTableID_2 = 0
                     .PricingTableID_3 = 0
                     .PricingTableID_4 = typPriceDetail.ProductGroupID
-                    blnCustomer = clsPricing.GetPricingValues(typDebtorSearch, typConnection) = TrueFalseErrorType.NoErrorOccured
+                    blnCustomer = clsPricing.GetPricingValues(typDebtorSearch, typConnection) = TrueFalseErrorType.True
                 End If
                 If Not blnCustomer Then
                     .PricingTableID_1 = 0
@@ -775,8 +775,8 @@ lblExit:
 
                     typDebtorSearchAlt.PricingTableID_2 = typPriceDetail.AltCustomerGroupID
 
-                    blnCustomer = clsPricing.GetPricingValues(typDebtorSearch, typConnection) = TrueFalseErrorType.NoErrorOccured
-                    blnAltCustomerGroup = clsPricing.GetPricingValues(typDebtorSearchAlt, typConnection) = TrueFalseErrorType.NoErrorOccured
+                    blnCustomer = clsPricing.GetPricingValues(typDebtorSearch, typConnection) = TrueFalseErrorType.True
+                    blnAltCustomerGroup = clsPricing.GetPricingValues(typDebtorSearchAlt, typConnection) = TrueFalseErrorType.True
 
                     If Not blnCustomer And blnAltCustomerGroup Then
                         typDebtorSearch = typDebtorSearchAlt
@@ -817,11 +817,11 @@ lblExit:
     ''' rows. The parameter is ByRef, so the caller sees the cleared ID after a fallback.
     ''' </summary>
     Private Function GetDebtorPricing(ByRef typPricingSearch As cls_PricingSearch) As TrueFalseErrorType
-        Dim eReturn As TrueFalseErrorType = TrueFalseErrorType.ErrorOccured
+        Dim eReturn As TrueFalseErrorType = TrueFalseErrorType.Error
         Try
             'Get default debtor variables
             eReturn = clsPricing.GetPricingValues(typPricingSearch, _typConnection)
-            If eReturn = TrueFalseErrorType.ErrorOccured Then
+            If eReturn = TrueFalseErrorType.Error Then
                 typPricingSearch.PricingTableID_1 = 0
                 eReturn = clsPricing.GetPricingValues(typPricingSearch, _typConnection)
             End If
@@ -849,22 +849,22 @@ lblExit:
             End With
             Dim eResult As TrueFalseErrorType
             eResult = clsPricing.GetPricingValues(typDebtorSearch, _typConnection)
-            If eResult = TrueFalseErrorType.ErrorOccured Then
+            If eResult = TrueFalseErrorType.Error Then
                 typDebtorSearch.PricingTableID_1 = 0
                 typDebtorSearch.PricingTableID_2 = lCustomerGroupID
                 eResult = clsPricing.GetPricingValues(typDebtorSearch, _typConnection)
             End If
-            If eResult = TrueFalseErrorType.ErrorOccured And lAltCustomerGroupID > 0 Then
+            If eResult = TrueFalseErrorType.Error And lAltCustomerGroupID > 0 Then
                 typDebtorSearch.PricingTableID_1 = 0
                 typDebtorSearch.PricingTableID_2 = lAltCustomerGroupID
                 eResult = clsPricing.GetPricingValues(typDebtorSearch, _typConnection)
             End If
-            If eResult = TrueFalseErrorType.ErrorOccured Then
+            If eResult = TrueFalseErrorType.Error Then
                 typDebtorSearch.PricingTableID_1 = 0
                 typDebtorSearch.PricingTableID_2 = 0
                 eResult = clsPricing.GetPricingValues(typDebtorSearch, _typConnection)
             End If
-            If eResult = TrueFalseErrorType.NoErrorOccured Then
+            If eResult = TrueFalseErrorType.True Then
                 decReturn = typDebtorSearch.FixedValue
             End If
 
@@ -1194,7 +1194,7 @@ lblExit:
 
                 typNewPricingVariables.AssignToPricingSearch(typPricingSearch, typPriceDetail.PricingDate, False)
 
-                If typNewPricingVariables.SearchPricingValues(typPricingSearch, True, True, False) = TrueFalseErrorType.NoErrorOccured Then
+                If typNewPricingVariables.SearchPricingValues(typPricingSearch, True, True, False) = TrueFalseErrorType.True Then
                     typReturn.UnitPrice = typPricingSearch.VariableValue
                     ' This uses a fixed "$0.00" format rather than FormatCurrency, so the currency
                     ' symbol does not follow regional settings.

@@ -288,7 +288,7 @@ Public Class ProductPricing
 			dtsListPriceLevel = Me._typConnection.dbcConnector.GetDataSet(strSQl)
 
 			' A failed group query is only reported. Pricing goes on with the product query.
-			If _typConnection.dbcConnector.DatasetIsEmpty(dtsListPriceLevel) = TrueFalseErrorType.Err Then
+			If _typConnection.dbcConnector.DatasetIsEmpty(dtsListPriceLevel) = TrueFalseErrorType.Error Then
 				_typConnection.chlHandler.Err_Handler(System.Reflection.MethodBase.GetCurrentMethod.Name, Me._typConnection.dbcConnector.GetErrorException(), MsgBoxStyle.Critical)
 			End If
 
@@ -305,7 +305,7 @@ Public Class ProductPricing
 			' When both queries return no rows (True), nothing is set and PriceFound stays False,
 			' which lets GetPrice try another UOM.
 			Select Case _typConnection.dbcConnector.DatasetIsEmpty(dtsPriceLevel)
-				Case TrueFalseErrorType.Err
+				Case TrueFalseErrorType.Error
 					_typConnection.chlHandler.Err_Handler(System.Reflection.MethodBase.GetCurrentMethod.Name, Me._typConnection.dbcConnector.GetErrorException(), MsgBoxStyle.Critical)
 				Case TrueFalseErrorType.False
 
@@ -315,18 +315,18 @@ Public Class ProductPricing
 					' ListPrice is 0 whenever ListPriceFound is 0, so the list-price fallbacks
 					' below give 0 in that case.
 					If Val(dtbPriceLevel.Rows(0).Item("ListPriceFound").ToString) = 1 Then
-						GetProductPriceLevel.ListPrice = GetValue(dtbPriceLevel.Rows(0).Item("ListPrice").ToString, 6)
+						GetProductPriceLevel.ListPrice = gcmlFunction.GetValue(dtbPriceLevel.Rows(0).Item("ListPrice").ToString, 6)
 						strMessageProduct &= dtbPriceLevel.Rows(0).Item("ListPriceDesc").ToString
 						strMessageProduct &= " " & _typConnection.chlHandler.MultiLingualObject.FormatNumber(Val(dtbPriceLevel.Rows(0).Item("ListPrice").ToString), "Currency")
 					End If
 
 					If Val(dtbPriceLevel.Rows(0).Item("DiscountPriceFound").ToString) = 1 Then
-						decDiscountPrice = GetValue(dtbPriceLevel.Rows(0).Item("DiscountPrice").ToString, 6)
+						decDiscountPrice = gcmlFunction.GetValue(dtbPriceLevel.Rows(0).Item("DiscountPrice").ToString, 6)
 						' A product discount row whose price is 0 gives way to a group discount,
 						' but only if the group query returned a discount row.
 						If decDiscountPrice = 0 And _typConnection.dbcConnector.DatasetIsEmpty(dtsListPriceLevel) = TrueFalseErrorType.False Then
 							If Val(dtsListPriceLevel.Tables(0).Rows(0).Item("DiscountPriceFound").ToString) = 1 Then
-								decDiscountPrice = GetValue(dtsListPriceLevel.Tables(0).Rows(0).Item("DiscountPrice").ToString, 6)
+								decDiscountPrice = gcmlFunction.GetValue(dtsListPriceLevel.Tables(0).Rows(0).Item("DiscountPrice").ToString, 6)
 							End If
 						End If
 
@@ -345,7 +345,7 @@ Public Class ProductPricing
 						' above 0.
 						If _typConnection.dbcConnector.DatasetIsEmpty(dtsListPriceLevel) = TrueFalseErrorType.False Then
 							If Val(dtsListPriceLevel.Tables(0).Rows(0).Item("DiscountPriceFound").ToString) = 1 Then
-								decDiscountPrice = GetValue(dtsListPriceLevel.Tables(0).Rows(0).Item("DiscountPrice").ToString, 6)
+								decDiscountPrice = gcmlFunction.GetValue(dtsListPriceLevel.Tables(0).Rows(0).Item("DiscountPrice").ToString, 6)
 								If decDiscountPrice > 0 Then
 									GetProductPriceLevel.UnitPrice = decDiscountPrice
 									strMessageProduct &= " - " & dtsListPriceLevel.Tables(0).Rows(0).Item("DiscountPriceDesc").ToString
@@ -358,7 +358,7 @@ Public Class ProductPricing
 						' This covers no discount at all, or a group discount of 0. The unit price
 						' falls back to the list price of whichever row was chosen.
 						If decDiscountPrice = 0 Then
-							GetProductPriceLevel.UnitPrice = GetValue(dtbPriceLevel.Rows(0).Item("ListPrice").ToString, 6)
+							GetProductPriceLevel.UnitPrice = gcmlFunction.GetValue(dtbPriceLevel.Rows(0).Item("ListPrice").ToString, 6)
 						End If
 					End If
 
@@ -535,7 +535,7 @@ Public Class ProductPricing
 
 			' Empty (True) leaves PriceFound False and UnitPrice at its default.
 			Select Case _typConnection.dbcConnector.DatasetIsEmpty(dtsPriceLevel)
-				Case TrueFalseErrorType.Err
+				Case TrueFalseErrorType.Error
 					_typConnection.chlHandler.Err_Handler(System.Reflection.MethodBase.GetCurrentMethod.Name, _typConnection.dbcConnector.GetErrorException(), MsgBoxStyle.Critical)
 				Case TrueFalseErrorType.False
 

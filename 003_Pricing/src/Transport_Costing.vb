@@ -202,7 +202,7 @@ Public Class Transport_Costing
                     typPricingSearch.SearchQuantity = typManifest._TotalWeight
                 End If
                 typPricingSearch.SearchDate = .DateEntered
-                If (GetPickupDeliveryCost(typPricingSearch) = TrueFalseErrorType.Success) Then
+                If (GetPickupDeliveryCost(typPricingSearch) = TrueFalseErrorType.True) Then
                     Dim decTotal As Decimal
                     With typPricingSearch
                         decTotal = .VariableValue * .SearchQuantity
@@ -230,7 +230,7 @@ Public Class Transport_Costing
                 typPricingSearch.PricingTableID_3 = .LoadTypeID
                 typPricingSearch.PricingTableID_4 = .VehicleTypeID
                 typPricingSearch.SearchDate = .DateEntered
-                If (GetSubcontractorCost_Old(typPricingSearch) = TrueFalseErrorType.Success) Then
+                If (GetSubcontractorCost_Old(typPricingSearch) = TrueFalseErrorType.True) Then
                     ' A fixed cost per manifest is added as one unit at the rate found.
                     AddCostToManifest(.ManifestExtraCosts, _lSubcontractorCostID, 1, typPricingSearch.FixedValue, typPricingSearch.FixedValue)
                 End If
@@ -307,7 +307,7 @@ Public Class Transport_Costing
                 ' driver run only when a subcontractor is set. Each later step runs only while the
                 ' previous step returned No.
                 eRet = GetSubCostHr_Search(typPricingSearch)
-                If eRet = TrueFalseErrorType.No AndAlso .SubcontractorID > 0 Then
+                If eRet = TrueFalseErrorType.False AndAlso .SubcontractorID > 0 Then
                     typPricingSearch.PricingCodeID = _lSubCostHrID
                     typPricingSearch.PricingTableID_1 = .SubcontractorID
                     typPricingSearch.PricingTableID_2 = 0
@@ -317,7 +317,7 @@ Public Class Transport_Costing
                     typPricingSearch.SearchDate = .DateEntered
                     eRet = GetSubCostHr_Search(typPricingSearch)
                 End If
-                If eRet = TrueFalseErrorType.No Then
+                If eRet = TrueFalseErrorType.False Then
                     typPricingSearch.PricingCodeID = _lSubCostHrID
                     typPricingSearch.PricingTableID_1 = .SubcontractorID
                     typPricingSearch.PricingTableID_2 = .DriverID
@@ -329,7 +329,7 @@ Public Class Transport_Costing
                     typPricingSearch.SearchDate = .DateEntered
                     eRet = GetSubCostHr_Search(typPricingSearch)
                 End If
-                If eRet = TrueFalseErrorType.No AndAlso .SubcontractorID > 0 Then
+                If eRet = TrueFalseErrorType.False AndAlso .SubcontractorID > 0 Then
                     typPricingSearch.PricingCodeID = _lSubCostHrID
                     typPricingSearch.PricingTableID_1 = .SubcontractorID
                     typPricingSearch.PricingTableID_2 = 0
@@ -339,7 +339,7 @@ Public Class Transport_Costing
                     typPricingSearch.SearchDate = .DateEntered
                     eRet = GetSubCostHr_Search(typPricingSearch)
                 End If
-                If (eRet = TrueFalseErrorType.Success) Then
+                If (eRet = TrueFalseErrorType.True) Then
                     decHourlyRate = typPricingSearch.FixedValue
                     ' A rate found at zero or below falls back to the subcontractor's or driver's
                     ' own hourly rate. When no pricing row is found at all, no hourly cost is
@@ -363,19 +363,19 @@ Public Class Transport_Costing
     ''' used.
     ''' </summary>
     Friend Function GetSubCostHr_Search(ByRef typPricingSearch As cls_PricingSearch) As DBConnector.TrueFalseErrorType
-        Dim eRet As TrueFalseErrorType = TrueFalseErrorType.No
+        Dim eRet As TrueFalseErrorType = TrueFalseErrorType.False
         Try
             With typPricingSearch
                 ' Search For The Debtor, Location & Zone
                 eRet = clsPricing.GetPricingValues(typPricingSearch, _typConnection)
-                If (eRet = TrueFalseErrorType.No) Then
+                If (eRet = TrueFalseErrorType.False) Then
                     ' Fallback, used only when the exact search returns No. An error result is
                     ' returned as it is, with no further search. When load type and vehicle type
                     ' are both set, each is dropped in turn, and if both searches find a rate the
                     ' higher fixed value wins. If neither finds one, both are dropped together.
                     If .PricingTableID_4 > 0 And .PricingTableID_5 > 0 Then
-                        Dim eRetA As DBConnector.TrueFalseErrorType = DBConnector.TrueFalseErrorType.No
-                        Dim eRetB As DBConnector.TrueFalseErrorType = DBConnector.TrueFalseErrorType.No
+                        Dim eRetA As DBConnector.TrueFalseErrorType = DBConnector.TrueFalseErrorType.False
+                        Dim eRetB As DBConnector.TrueFalseErrorType = DBConnector.TrueFalseErrorType.False
                         ' Both clones start from the same exact search. eRetA holds the result of
                         ' typBackupSearchB (load type dropped) and eRetB holds the result of
                         ' typBackUpSearchA (vehicle type dropped).
@@ -388,7 +388,7 @@ Public Class Transport_Costing
 
                         typBackUpSearchA.PricingTableID_5 = 0
                         eRetB = clsPricing.GetPricingValues(typBackUpSearchA, _typConnection)
-                        If eRetA = TrueFalseErrorType.Success And eRetB = TrueFalseErrorType.Success Then
+                        If eRetA = TrueFalseErrorType.True And eRetB = TrueFalseErrorType.True Then
                             ' On equal fixed values, the rate found without the load type is used.
                             If typBackupSearchB.FixedValue >= typBackUpSearchA.FixedValue Then
                                 eRet = eRetA
@@ -400,10 +400,10 @@ Public Class Transport_Costing
                                 eRet = eRetB
                                 typPricingSearch = typBackUpSearchA
                             End If
-                        ElseIf eRetA = TrueFalseErrorType.Success And eRetB = TrueFalseErrorType.No Then
+                        ElseIf eRetA = TrueFalseErrorType.True And eRetB = TrueFalseErrorType.False Then
                             eRet = eRetA
                             typPricingSearch = typBackupSearchB
-                        ElseIf eRetA = TrueFalseErrorType.No And eRetB = TrueFalseErrorType.Success Then
+                        ElseIf eRetA = TrueFalseErrorType.False And eRetB = TrueFalseErrorType.True Then
                             eRet = eRetB
                             typPricingSearch = typBackUpSearchA
                         Else
@@ -438,7 +438,7 @@ Public Class Transport_Costing
                 typPricingSearch.PricingTableID_2 = .RouteCodeID
                 typPricingSearch.PricingTableID_3 = .LoadTypeID
                 typPricingSearch.SearchDate = .DateEntered
-                If (GetShippingCost(typPricingSearch) = TrueFalseErrorType.Success) Then
+                If (GetShippingCost(typPricingSearch) = TrueFalseErrorType.True) Then
                     ' A flat shipping rate per manifest is added as one unit.
                     AddCostToManifest(.ManifestExtraCosts, _lShippingCostID, 1, typPricingSearch.FixedValue, typPricingSearch.FixedValue)
                 End If
@@ -459,7 +459,7 @@ Public Class Transport_Costing
                 typPricingSearch.PricingTableID_1 = .CarrierID
                 typPricingSearch.PricingTableID_2 = .RouteCodeID
                 typPricingSearch.SearchDate = .DateEntered
-                If (GetExtraCost_AQIS(typPricingSearch) = TrueFalseErrorType.Success) Then
+                If (GetExtraCost_AQIS(typPricingSearch) = TrueFalseErrorType.True) Then
                     Dim decValue As Decimal = typPricingSearch.FixedValue
                     ' The fixed charge is raised to the minimum value when it is lower.
                     If decValue < typPricingSearch.MinimumValue Then decValue = typPricingSearch.MinimumValue
@@ -487,7 +487,7 @@ Public Class Transport_Costing
                 typPricingSearch.PricingTableID_2 = .RouteCodeID
                 typPricingSearch.PricingTableID_3 = .LoadTypeID
                 typPricingSearch.SearchDate = .DateEntered
-                If (GetShippingCost_LinearMetre(typPricingSearch) = TrueFalseErrorType.Success) Then
+                If (GetShippingCost_LinearMetre(typPricingSearch) = TrueFalseErrorType.True) Then
                     ' The quantity comes from the entry kept by GetCost. With no entry, the
                     ' quantity is 0, so a zero total is added.
                     Dim intIndex As Integer = GetManifestExtraCostIndex(.ManifestExtraCosts, _lShippingCost_LinearMetreID)
@@ -605,11 +605,11 @@ Public Class Transport_Costing
                 ' An empty result falls through every case, so nothing is added and False is
                 ' returned. The caller then falls back to other pricing.
                 Select Case .DatasetIsEmpty(data)
-                    Case DBConnector.TrueFalseErrorType.Error_Occurred
+                    Case DBConnector.TrueFalseErrorType.Error
                         ' Error
                         _typConnection.chlHandler.Err_Handler(System.Reflection.MethodBase.GetCurrentMethod.Name, .GetErrorException, MsgBoxStyle.Critical)
 
-                    Case DBConnector.TrueFalseErrorType.No
+                    Case DBConnector.TrueFalseErrorType.False
                         With data.Tables(0)
                             For intRowIndex As Integer = 0 To .Rows.Count - 1
                                 decSquareMetre = Val(.Rows(intRowIndex).Item("SquareMetre").ToString)
@@ -652,7 +652,7 @@ Public Class Transport_Costing
                 typPricingSearch.PricingCodeID = _lLineHaulCostID
                 typPricingSearch.PricingTableID_1 = .VehicleTypeID
                 typPricingSearch.SearchDate = .DateEntered
-                If (GetLineHaulCost(typPricingSearch) = TrueFalseErrorType.Success) Then
+                If (GetLineHaulCost(typPricingSearch) = TrueFalseErrorType.True) Then
                     ' For example, 350 km at 2.10 per km gives 735, raised to the minimum if it
                     ' falls below it.
                     Dim decValue As Decimal = typRouteCode.TotalKm * typPricingSearch.FixedValue
@@ -790,7 +790,7 @@ Public Class Transport_Costing
                 typPricingSearch.PricingTableID_1 = .CarrierID
                 ' The time of day is removed so that only the entry date is searched.
                 typPricingSearch.SearchDate = New Date(.DateEntered.Year, .DateEntered.Month, .DateEntered.Day)
-                If (GetShippingFuelSurcharge(typPricingSearch) = TrueFalseErrorType.Success) Then
+                If (GetShippingFuelSurcharge(typPricingSearch) = TrueFalseErrorType.True) Then
                     ' The rate is held as a percentage. For example, 12.5 gives 0.125, so a levy
                     ' base of 2000 gives 250 before the final rounding.
                     Dim decSurcharge As Decimal = (typPricingSearch.FixedValue / 100)
@@ -820,7 +820,7 @@ Public Class Transport_Costing
             typPricingSearch.PricingTableID_1 = lSubcontractorID
             typPricingSearch.PricingTableID_2 = lVehicleTypeID
             typPricingSearch.SearchDate = dteManifestDate
-            If GetExtraCost_Demurrage(typPricingSearch) = TrueFalseErrorType.Success Then
+            If GetExtraCost_Demurrage(typPricingSearch) = TrueFalseErrorType.True Then
                 ' For example, 3 hours at 55 per hour gives 165, raised to the minimum when it is
                 ' lower. The result is 0 when no rate is found or an error occurs.
                 Dim decTotal As Decimal = typPricingSearch.FixedValue * decHour
@@ -833,18 +833,18 @@ Public Class Transport_Costing
     End Function
 
     Friend Function GetPickupDeliveryCost(ByRef typPricingSearch As cls_PricingSearch) As DBConnector.TrueFalseErrorType
-        Dim eRet As TrueFalseErrorType = TrueFalseErrorType.No
+        Dim eRet As TrueFalseErrorType = TrueFalseErrorType.False
         Try
             With typPricingSearch
                 ' Search For The Debtor, Location & Zone
                 eRet = clsPricing.GetPricingValues(typPricingSearch, _typConnection)
-                If (eRet = TrueFalseErrorType.No) Then
+                If (eRet = TrueFalseErrorType.False) Then
                     ' This follows the same fallback pattern, over load type (table 1) and route
                     ' (table 2). Rates are compared by quantity times variable value instead of
                     ' fixed value, and on a tie the rate found without the load type wins.
                     If .PricingTableID_1 > 0 And .PricingTableID_2 > 0 Then
-                        Dim eRetA As DBConnector.TrueFalseErrorType = DBConnector.TrueFalseErrorType.No
-                        Dim eRetB As DBConnector.TrueFalseErrorType = DBConnector.TrueFalseErrorType.No
+                        Dim eRetA As DBConnector.TrueFalseErrorType = DBConnector.TrueFalseErrorType.False
+                        Dim eRetB As DBConnector.TrueFalseErrorType = DBConnector.TrueFalseErrorType.False
                         Dim typBackUpSearchA As Pricing.cls_PricingSearch = typPricingSearch.Clone
                         Dim typBackupSearchB As Pricing.cls_PricingSearch = typPricingSearch.Clone
 
@@ -854,7 +854,7 @@ Public Class Transport_Costing
 
                         typBackUpSearchA.PricingTableID_2 = 0
                         eRetB = clsPricing.GetPricingValues(typBackUpSearchA, _typConnection)
-                        If eRetA = TrueFalseErrorType.Success And eRetB = TrueFalseErrorType.Success Then
+                        If eRetA = TrueFalseErrorType.True And eRetB = TrueFalseErrorType.True Then
                             ' Compare To Figure Which Is The General Cost And Which Is The Specific Cost
                             If typBackupSearchB.SearchQuantity * typBackupSearchB.VariableValue >= typBackUpSearchA.SearchQuantity * typBackUpSearchA.VariableValue Then
                                 eRet = eRetA
@@ -863,10 +863,10 @@ Public Class Transport_Costing
                                 eRet = eRetB
                                 typPricingSearch = typBackUpSearchA
                             End If
-                        ElseIf eRetA = TrueFalseErrorType.Success And eRetB = TrueFalseErrorType.No Then
+                        ElseIf eRetA = TrueFalseErrorType.True And eRetB = TrueFalseErrorType.False Then
                             eRet = eRetA
                             typPricingSearch = typBackupSearchB
-                        ElseIf eRetA = TrueFalseErrorType.No And eRetB = TrueFalseErrorType.Success Then
+                        ElseIf eRetA = TrueFalseErrorType.False And eRetB = TrueFalseErrorType.True Then
                             eRet = eRetB
                             typPricingSearch = typBackUpSearchA
                         Else
@@ -890,14 +890,14 @@ Public Class Transport_Costing
     End Function
 
     Friend Function GetLineHaulCost(ByRef typPricingSearch As cls_PricingSearch) As DBConnector.TrueFalseErrorType
-        Dim eRet As TrueFalseErrorType = TrueFalseErrorType.No
+        Dim eRet As TrueFalseErrorType = TrueFalseErrorType.False
         Try
             With typPricingSearch
                 ' Search For The Debtor, Location & Zone
                 eRet = clsPricing.GetPricingValues(typPricingSearch, _typConnection)
                 ' When no rate exists for the vehicle type, the general rate with no vehicle type
                 ' is searched.
-                If (eRet = TrueFalseErrorType.No) Then
+                If (eRet = TrueFalseErrorType.False) Then
                     .PricingTableID_1 = 0
                     eRet = clsPricing.GetPricingValues(typPricingSearch, _typConnection)
                 End If
@@ -909,18 +909,18 @@ Public Class Transport_Costing
     End Function
 
     Friend Function GetSubcontractorCost_Old(ByRef typPricingSearch As cls_PricingSearch) As DBConnector.TrueFalseErrorType
-        Dim eRet As TrueFalseErrorType = TrueFalseErrorType.No
+        Dim eRet As TrueFalseErrorType = TrueFalseErrorType.False
         Try
             With typPricingSearch
                 ' Search For The Debtor, Location & Zone
                 eRet = clsPricing.GetPricingValues(typPricingSearch, _typConnection)
-                If (eRet = TrueFalseErrorType.No) Then
+                If (eRet = TrueFalseErrorType.False) Then
                     ' This follows the same fallback pattern, over load type (table 3) and vehicle
                     ' type (table 4). Subcontractor and route are always kept, and on equal fixed
                     ' values the rate found without the load type wins.
                     If .PricingTableID_3 > 0 And .PricingTableID_4 > 0 Then
-                        Dim eRetA As DBConnector.TrueFalseErrorType = DBConnector.TrueFalseErrorType.No
-                        Dim eRetB As DBConnector.TrueFalseErrorType = DBConnector.TrueFalseErrorType.No
+                        Dim eRetA As DBConnector.TrueFalseErrorType = DBConnector.TrueFalseErrorType.False
+                        Dim eRetB As DBConnector.TrueFalseErrorType = DBConnector.TrueFalseErrorType.False
                         Dim typBackUpSearchA As Pricing.cls_PricingSearch = typPricingSearch.Clone
                         Dim typBackupSearchB As Pricing.cls_PricingSearch = typPricingSearch.Clone
 
@@ -930,7 +930,7 @@ Public Class Transport_Costing
 
                         typBackUpSearchA.PricingTableID_4 = 0
                         eRetB = clsPricing.GetPricingValues(typBackUpSearchA, _typConnection)
-                        If eRetA = TrueFalseErrorType.Success And eRetB = TrueFalseErrorType.Success Then
+                        If eRetA = TrueFalseErrorType.True And eRetB = TrueFalseErrorType.True Then
                             If typBackupSearchB.FixedValue >= typBackUpSearchA.FixedValue Then
                                 eRet = eRetA
                                 typPricingSearch = typBackupSearchB
@@ -938,10 +938,10 @@ Public Class Transport_Costing
                                 eRet = eRetB
                                 typPricingSearch = typBackUpSearchA
                             End If
-                        ElseIf eRetA = TrueFalseErrorType.Success And eRetB = TrueFalseErrorType.No Then
+                        ElseIf eRetA = TrueFalseErrorType.True And eRetB = TrueFalseErrorType.False Then
                             eRet = eRetA
                             typPricingSearch = typBackupSearchB
-                        ElseIf eRetA = TrueFalseErrorType.No And eRetB = TrueFalseErrorType.Success Then
+                        ElseIf eRetA = TrueFalseErrorType.False And eRetB = TrueFalseErrorType.True Then
                             eRet = eRetB
                             typPricingSearch = typBackUpSearchA
                         Else
@@ -965,14 +965,14 @@ Public Class Transport_Costing
     End Function
 
     Friend Function GetShippingCost(ByRef typPricingSearch As cls_PricingSearch) As DBConnector.TrueFalseErrorType
-        Dim eRet As TrueFalseErrorType = TrueFalseErrorType.No
+        Dim eRet As TrueFalseErrorType = TrueFalseErrorType.False
         Try
             With typPricingSearch
                 ' Search For The Debtor, Location & Zone
                 eRet = clsPricing.GetPricingValues(typPricingSearch, _typConnection)
                 ' When no rate exists for the load type, the carrier and route rate with no load
                 ' type is used.
-                If (eRet = TrueFalseErrorType.No) Then
+                If (eRet = TrueFalseErrorType.False) Then
                     .PricingTableID_3 = 0
                     eRet = clsPricing.GetPricingValues(typPricingSearch, _typConnection)
                 End If
@@ -984,14 +984,14 @@ Public Class Transport_Costing
     End Function
 
     Friend Function GetShippingCost_LinearMetre(ByRef typPricingSearch As cls_PricingSearch) As DBConnector.TrueFalseErrorType
-        Dim eRet As TrueFalseErrorType = TrueFalseErrorType.No
+        Dim eRet As TrueFalseErrorType = TrueFalseErrorType.False
         Try
             With typPricingSearch
                 ' Search For The Debtor, Location & Zone
                 eRet = clsPricing.GetPricingValues(typPricingSearch, _typConnection)
                 ' When no rate exists for the load type, the carrier and route rate with no load
                 ' type is used.
-                If (eRet = TrueFalseErrorType.No) Then
+                If (eRet = TrueFalseErrorType.False) Then
                     .PricingTableID_3 = 0
                     eRet = clsPricing.GetPricingValues(typPricingSearch, _typConnection)
                 End If
@@ -1025,13 +1025,13 @@ Public Class Transport_Costing
     End Function
 
     Friend Function GetShippingFuelSurcharge(ByRef typPricingSearch As cls_PricingSearch) As DBConnector.TrueFalseErrorType
-        Dim eRet As TrueFalseErrorType = TrueFalseErrorType.No
+        Dim eRet As TrueFalseErrorType = TrueFalseErrorType.False
         Try
             With typPricingSearch
                 ' Search For The Debtor, Location & Zone
                 eRet = clsPricing.GetPricingValues(typPricingSearch, _typConnection)
                 ' When the carrier has no rate, the general rate with no carrier is searched.
-                If (eRet = TrueFalseErrorType.No) Then
+                If (eRet = TrueFalseErrorType.False) Then
                     .PricingTableID_1 = 0
                     eRet = clsPricing.GetPricingValues(typPricingSearch, _typConnection)
                 End If
@@ -1047,18 +1047,18 @@ Public Class Transport_Costing
     ''' returns No.
     ''' </summary>
     Public Function GetOnforwardingCost(ByRef typPricingSearch As cls_PricingSearch) As DBConnector.TrueFalseErrorType
-        Dim eRet As TrueFalseErrorType = TrueFalseErrorType.No
+        Dim eRet As TrueFalseErrorType = TrueFalseErrorType.False
         Try
             With typPricingSearch
                 ' Search For The Debtor, Location & Zone
                 eRet = clsPricing.GetPricingValues(typPricingSearch, _typConnection)
-                If (eRet = TrueFalseErrorType.No) Then
+                If (eRet = TrueFalseErrorType.False) Then
                     ' This follows the same fallback pattern, over tables 1 and 3, with table 2
                     ' always kept. Rates are compared by quantity times variable value, and on a
                     ' tie the rate found without table 3 wins.
                     If .PricingTableID_1 > 0 And .PricingTableID_3 > 0 Then
-                        Dim eRetA As DBConnector.TrueFalseErrorType = DBConnector.TrueFalseErrorType.No
-                        Dim eRetB As DBConnector.TrueFalseErrorType = DBConnector.TrueFalseErrorType.No
+                        Dim eRetA As DBConnector.TrueFalseErrorType = DBConnector.TrueFalseErrorType.False
+                        Dim eRetB As DBConnector.TrueFalseErrorType = DBConnector.TrueFalseErrorType.False
                         Dim typBackUpSearchA As Pricing.cls_PricingSearch = typPricingSearch.Clone
                         Dim typBackupSearchB As Pricing.cls_PricingSearch = typPricingSearch.Clone
 
@@ -1068,7 +1068,7 @@ Public Class Transport_Costing
 
                         typBackUpSearchA.PricingTableID_1 = 0
                         eRetB = clsPricing.GetPricingValues(typBackUpSearchA, _typConnection)
-                        If eRetA = TrueFalseErrorType.Success And eRetB = TrueFalseErrorType.Success Then
+                        If eRetA = TrueFalseErrorType.True And eRetB = TrueFalseErrorType.True Then
                             ' Compare To Figure Which Is The General Cost And Which Is The Specific Cost
                             If typBackupSearchB.SearchQuantity * typBackupSearchB.VariableValue >= typBackUpSearchA.SearchQuantity * typBackUpSearchA.VariableValue Then
                                 eRet = eRetA
@@ -1077,10 +1077,10 @@ Public Class Transport_Costing
                                 eRet = eRetB
                                 typPricingSearch = typBackUpSearchA
                             End If
-                        ElseIf eRetA = TrueFalseErrorType.Success And eRetB = TrueFalseErrorType.No Then
+                        ElseIf eRetA = TrueFalseErrorType.True And eRetB = TrueFalseErrorType.False Then
                             eRet = eRetA
                             typPricingSearch = typBackupSearchB
-                        ElseIf eRetA = TrueFalseErrorType.No And eRetB = TrueFalseErrorType.Success Then
+                        ElseIf eRetA = TrueFalseErrorType.False And eRetB = TrueFalseErrorType.True Then
                             eRet = eRetB
                             typPricingSearch = typBackUpSearchA
                         Else
@@ -1104,13 +1104,13 @@ Public Class Transport_Costing
     End Function
 
     Friend Function GetExtraCost_AQIS(ByRef typPricingSearch As cls_PricingSearch) As DBConnector.TrueFalseErrorType
-        Dim eRet As TrueFalseErrorType = TrueFalseErrorType.No
+        Dim eRet As TrueFalseErrorType = TrueFalseErrorType.False
         Try
             With typPricingSearch
                 ' Search For The Debtor, Location & Zone
                 eRet = clsPricing.GetPricingValues(typPricingSearch, _typConnection)
                 ' When the route has no rate, the carrier-wide rate with no route is used.
-                If eRet = TrueFalseErrorType.No Then
+                If eRet = TrueFalseErrorType.False Then
                     ' Only the route is dropped, and the carrier is always kept.
                     .PricingTableID_2 = 0
                     eRet = clsPricing.GetPricingValues(typPricingSearch, _typConnection)
@@ -1123,18 +1123,18 @@ Public Class Transport_Costing
     End Function
 
     Friend Function GetExtraCost_Demurrage(ByRef typPricingSearch As cls_PricingSearch) As DBConnector.TrueFalseErrorType
-        Dim eRet As TrueFalseErrorType = TrueFalseErrorType.No
+        Dim eRet As TrueFalseErrorType = TrueFalseErrorType.False
         Try
             With typPricingSearch
                 ' Search For The Debtor, Location & Zone
                 eRet = clsPricing.GetPricingValues(typPricingSearch, _typConnection)
-                If (eRet = TrueFalseErrorType.No) Then
+                If (eRet = TrueFalseErrorType.False) Then
                     ' This follows the same fallback pattern, over subcontractor (table 1) and
                     ' vehicle type (table 2). The higher fixed value wins, and on a tie the rate
                     ' found without the subcontractor is used.
                     If .PricingTableID_1 > 0 And .PricingTableID_2 > 0 Then
-                        Dim eRetA As DBConnector.TrueFalseErrorType = DBConnector.TrueFalseErrorType.No
-                        Dim eRetB As DBConnector.TrueFalseErrorType = DBConnector.TrueFalseErrorType.No
+                        Dim eRetA As DBConnector.TrueFalseErrorType = DBConnector.TrueFalseErrorType.False
+                        Dim eRetB As DBConnector.TrueFalseErrorType = DBConnector.TrueFalseErrorType.False
                         Dim typBackUpSearchA As Pricing.cls_PricingSearch = typPricingSearch.Clone
                         Dim typBackupSearchB As Pricing.cls_PricingSearch = typPricingSearch.Clone
 
@@ -1144,7 +1144,7 @@ Public Class Transport_Costing
 
                         typBackUpSearchA.PricingTableID_2 = 0
                         eRetB = clsPricing.GetPricingValues(typBackUpSearchA, _typConnection)
-                        If eRetA = TrueFalseErrorType.Success And eRetB = TrueFalseErrorType.Success Then
+                        If eRetA = TrueFalseErrorType.True And eRetB = TrueFalseErrorType.True Then
                             If typBackupSearchB.FixedValue >= typBackUpSearchA.FixedValue Then
                                 eRet = eRetA
                                 typPricingSearch = typBackupSearchB
@@ -1152,10 +1152,10 @@ Public Class Transport_Costing
                                 eRet = eRetB
                                 typPricingSearch = typBackUpSearchA
                             End If
-                        ElseIf eRetA = TrueFalseErrorType.Success And eRetB = TrueFalseErrorType.No Then
+                        ElseIf eRetA = TrueFalseErrorType.True And eRetB = TrueFalseErrorType.False Then
                             eRet = eRetA
                             typPricingSearch = typBackupSearchB
-                        ElseIf eRetA = TrueFalseErrorType.No And eRetB = TrueFalseErrorType.Success Then
+                        ElseIf eRetA = TrueFalseErrorType.False And eRetB = TrueFalseErrorType.True Then
                             eRet = eRetB
                             typPricingSearch = typBackUpSearchA
                         Else

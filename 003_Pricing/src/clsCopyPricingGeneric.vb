@@ -297,7 +297,7 @@ Namespace Pricing
                         ''No Pricing was found for this table
                         bln_Success = True
                         Exit Try
-                    Case TrueFalseErrorType.Err
+                    Case TrueFalseErrorType.Error
                         _typConnection.chlHandler.Err_Handler(System.Reflection.MethodBase.GetCurrentMethod().Name, _typConnection.dbcConnector.GetErrorException())
                         Exit Try
                     Case TrueFalseErrorType.False

@@ -932,7 +932,7 @@ Public Class clsGetPromoPrice
             For Each iLine In typResult.NewLines
                 GetTotalDiscount += (iLine.Qty * iLine.UnitPrice)
                 ' The TAX parameter value is used as a percentage of each line value.
-                decTax += RoundNumber((iLine.Qty * iLine.UnitPrice) * (DBStructure.clsParamVar.GetEnum(typConnection, "TAX", iLine.TaxID, ReturnTypes.NumField1, False) / 100), -1)
+                decTax += gcmlFunction.RoundNumber((iLine.Qty * iLine.UnitPrice) * (DBStructure.clsParamVar.GetEnum(typConnection, "TAX", iLine.TaxID, ReturnTypes.NumField1, False) / 100), -1)
             Next
 
             If typPromoPrice.PriceType = ePromotionPriceType.SalesOrder Then
@@ -1132,7 +1132,7 @@ Public Class clsGetPromoPrice
 
                                 'Add tax
                                 Dim decTax As Decimal = clsParamVar.GetNumericValue(typConnection, "TAX", ReturnTypes.ID, tmpLine.TaxID, ReturnTypes.NumField1, False, False)
-                                datLineResult.UnitPrice = RoundNumber(datLineResult.UnitPrice * (1 + (decTax / 100)), 2)
+                                datLineResult.UnitPrice = gcmlFunction.RoundNumber(datLineResult.UnitPrice * (1 + (decTax / 100)), 2)
 
                             Else
                                 ' All other promotions ' Amount Off, Fixed Price, Quantity
@@ -1230,7 +1230,7 @@ Public Class clsGetPromoPrice
                     ' priced 8 gives -3.
                     If typPromoPrice.SupplyAltDiscount > 0 Then
                         If typPromoPrice.SupplyAltDiscountPercFlag = YesNoType.Yes Then
-                            iSupplyAltValue = RoundNumber((typPromoPrice.SupplyAltDiscount / 100) * tmpLine.UnitPrice, -1) * -1
+                            iSupplyAltValue = gcmlFunction.RoundNumber((typPromoPrice.SupplyAltDiscount / 100) * tmpLine.UnitPrice, -1) * -1
                         Else
                             iSupplyAltValue = typPromoPrice.SupplyAltDiscount * -1
                         End If
@@ -1622,7 +1622,7 @@ Public Class clsGetPromoPrice
                 End If
 
 
-                decPromValue = RoundNumber(decPerct * typPromo._TotalDiscount, iPrecisionNumOfDecimals)
+                decPromValue = gcmlFunction.RoundNumber(decPerct * typPromo._TotalDiscount, iPrecisionNumOfDecimals)
 
                 iLine.PromoDiscValue = decPromValue
 

@@ -1267,7 +1267,7 @@ Public Class clsManagePrintRates
                                 _hstXMLHeight(.Rows(iReportRow)("CODE").ToString.ToUpper) = .Rows(iReportRow)("NumField1")
                             Next
                         End With
-                    Case TrueFalseErrorType.ErrorOccurred
+                    Case TrueFalseErrorType.Error
                         _typConnection.chlHandler.Err_Handler(Reflection.MethodBase.GetCurrentMethod.Name, .GetErrorException, MsgBoxStyle.Critical)
                         blnSuccess = False
                 End Select
@@ -1630,7 +1630,7 @@ Public Class clsManagePrintRates
                         sPageHeader = sPageHeader.Replace("%COMPANY_ABN%", System.Web.HttpUtility.HtmlEncode(.Rows(0)("Company_ABN").ToString))
                         sPageHeader = sPageHeader.Replace("%CorrectAt%", "Prices at " & Format(_dtEffectiveDate, "dd-MMM-yyyy"))
                     End With
-                Case TrueFalseErrorType.ErrorOccurred
+                Case TrueFalseErrorType.Error
                     _typConnection.chlHandler.Err_Handler(Reflection.MethodBase.GetCurrentMethod.Name, _typConnection.dbcConnector.GetErrorException, MsgBoxStyle.Critical)
             End Select
 

@@ -211,7 +211,7 @@ Partial Public Class clsNewPricingCodeVariables
         End Try
     End Sub
     Private Function ReciprocalSearch(ByRef typPricingSearch As cls_PricingSearch, Optional bIncludeCalcMethod As Boolean = False) As TrueFalseErrorType
-        Dim eResult As TrueFalseErrorType = TrueFalseErrorType.FalseType
+        Dim eResult As TrueFalseErrorType = TrueFalseErrorType.False
         Try
             Dim typReciprocalSearch As cls_PricingSearch
             ' The swaps go into a clone so the caller's search keeps its criteria. The table IDs
@@ -257,7 +257,7 @@ Partial Public Class clsNewPricingCodeVariables
                 End If
             End If
 
-            If Me(enumPricingTableType.FromDepot) And Me(enumPricingTableType.ToDepot) And (eResult <> TrueFalseErrorType.TrueType) Then
+            If Me(enumPricingTableType.FromDepot) And Me(enumPricingTableType.ToDepot) And (eResult <> TrueFalseErrorType.True) Then
                 GetReciprocalDepots()
                 If ReciprocalDetailsSet Then
                     'swap depots
@@ -279,7 +279,7 @@ Partial Public Class clsNewPricingCodeVariables
                 typPricingSearch.CopyFoundValues(typReciprocalSearch, _typConnection)
 
             Else
-                eResult = TrueFalseErrorType.FalseType
+                eResult = TrueFalseErrorType.False
             End If
 
 

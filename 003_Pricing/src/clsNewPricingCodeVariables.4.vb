@@ -304,9 +304,9 @@ Partial Public Class clsNewPricingCodeVariables
                 dtsData = DBStructure.clsParamVar.GetDataset(_typConnection, "PRICING_CODE", True, True, "NumField10 = " & CStr(lInternalPricingID), False)
                 Select Case _typConnection.dbcConnector.DatasetIsEmpty(dtsData)
                     ' An empty or failed read returns a blank parameter rather than raising.
-                    Case DBConnector.TrueFalseErrorType.IsError, DBConnector.TrueFalseErrorType.IsTrue
+                    Case DBConnector.TrueFalseErrorType.Error, DBConnector.TrueFalseErrorType.True
                         Return prmReturn
-                    Case DBConnector.TrueFalseErrorType.IsFalse
+                    Case DBConnector.TrueFalseErrorType.False
                         ' With several matching pricing codes, the first row is used and a warning
                         ' listing all their codes is logged.
                         If dtsData.Tables(0).Rows.Count > 1 Then
@@ -340,8 +340,8 @@ Partial Public Class clsNewPricingCodeVariables
             Dim eResult As DBConnector.TrueFalseErrorType = _typConnection.dbcConnector.DatasetIsEmpty(dtsDataset)
             ' A failed read reports the connector's error, and an empty dataset returns a blank
             ' parameter. Only a non-empty dataset reads row iRow.
-            If eResult <> DBConnector.TrueFalseErrorType.IsError Then
-                If eResult = DBConnector.TrueFalseErrorType.IsFalse Then
+            If eResult <> DBConnector.TrueFalseErrorType.Error Then
+                If eResult = DBConnector.TrueFalseErrorType.False Then
                     With dtsDataset.Tables(0).Rows(iRow)
                         ' DirectCast needs the ID column to hold a Long exactly. Any other numeric
                         ' type throws, and the partly filled parameter is returned.

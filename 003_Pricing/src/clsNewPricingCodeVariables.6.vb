@@ -199,7 +199,7 @@ Partial Public Class clsNewPricingCodeVariables
 
             Select Case eTypeEnumPricingTable
 
-                Case DBConnector.TrueFalseErrorType.Skip
+                Case DBConnector.TrueFalseErrorType.Error
 
                     'An error has occured
 
@@ -450,7 +450,7 @@ Partial Public Class clsNewPricingCodeVariables
         Catch ex As Exception
             _typConnection.chlHandler.Err_Handler(System.Reflection.MethodBase.GetCurrentMethod.Name, ex, MsgBoxStyle.Critical)
             ' Skip tells the caller that the search itself failed, not that no rate exists.
-            SearchPricingValues = TrueFalseErrorType.Skip
+            SearchPricingValues = TrueFalseErrorType.Error
         End Try
 
 

@@ -29,7 +29,7 @@ Partial Public Class clsNewPricingCodeVariables
             ' When the dataset is empty or the check fails, a new header with default values is
             ' returned.
             Select Case _typConnection.chlHandler.DatabaseObject.DatasetIsEmpty(dtsDataset)
-                Case TrueFalseErrorType.Errored
+                Case TrueFalseErrorType.Error
                     _typConnection.chlHandler.Err_Handler(System.Reflection.MethodBase.GetCurrentMethod.Name,
                                                           _typConnection.chlHandler.DatabaseObject.GetErrorException, MsgBoxStyle.Critical)
                 Case TrueFalseErrorType.True
@@ -424,8 +424,8 @@ Partial Public Class clsNewPricingCodeVariables
                     End If
                     .Format = Format
                     .Position = 1
-                    .ReadonlyFlag = YesNoType.True
-                    .FixedWidth = YesNoType.False
+                    .ReadonlyFlag = YesNoType.Yes
+                    .FixedWidth = YesNoType.No
                     .Visible = True
                 End With
             Catch ex As Exception

@@ -51,7 +51,7 @@ Public Class clsPricingAuditLog
                     typPricingAuditLog.Description = drwTemp("Description").ToString
                     typPricingAuditLog._UserName = drwTemp("UserName").ToString
                     drwTemp = Nothing
-                Case TrueFalseErrorType.Error_Encountered
+                Case TrueFalseErrorType.Error
                     'Handle Error
                     typConnection.chlHandler.Err_Handler(System.Reflection.MethodBase.GetCurrentMethod().Name.ToString, typConnection.dbcConnector.GetErrorException(), Microsoft.VisualBasic.MsgBoxStyle.Critical)
             End Select

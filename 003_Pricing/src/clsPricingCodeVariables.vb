@@ -111,7 +111,7 @@ Public Class clsPricingCodeVariables
       dstData = clsParamVar.GetDataset(typConnection, "PRICING_CODE", True, False, False)
 
       ' Exiting here also skips the PRICING_ITEM load, which leaves every charge item ID at 0.
-      If typConnection.dbcConnector.DatasetIsEmpty(dstData) = eERROR Then
+      If typConnection.dbcConnector.DatasetIsEmpty(dstData) = DBConnector.TrueFalseErrorType.Error Then
         typConnection.chlHandler.Err_Handler(System.Reflection.MethodBase.GetCurrentMethod.Name, typConnection.dbcConnector.GetErrorException, MsgBoxStyle.Critical)
         Exit Sub
       End If
@@ -153,7 +153,7 @@ Public Class clsPricingCodeVariables
       ' Charge items come from PRICING_ITEM, and a code missing there leaves its ID at 0.
       dstData = typConnection.prmParameters.GetParamDataset("PRICING_ITEM", True, False)
 
-      If typConnection.dbcConnector.DatasetIsEmpty(dstData) = eERROR Then
+      If typConnection.dbcConnector.DatasetIsEmpty(dstData) = DBConnector.TrueFalseErrorType.Error Then
         typConnection.chlHandler.Err_Handler(System.Reflection.MethodBase.GetCurrentMethod.Name, typConnection.dbcConnector.GetErrorException, MsgBoxStyle.Critical)
         Exit Sub
       End If

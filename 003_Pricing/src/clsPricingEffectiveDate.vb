@@ -54,7 +54,7 @@ Public Class clsPricingEffectiveDate
 
                 Select Case CType(.chlHandler.DatabaseObject.DatasetIsEmpty(dtsDataset), DBConnector.TrueFalseErrorType)
 
-                    Case DBConnector.TrueFalseErrorType.ErrorFound
+                    Case DBConnector.TrueFalseErrorType.Error
                         .chlHandler.Err_Handler(System.Reflection.MethodBase.GetCurrentMethod.Name, .chlHandler.DatabaseObject.GetErrorException(), MsgBoxStyle.Critical)
 
                     Case False
@@ -316,7 +316,7 @@ Public Class clsPricingEffectiveDate
 
             Select Case CType(typConnection.chlHandler.DatabaseObject.DatasetIsEmpty(dtsEffectiveDate), DBConnector.TrueFalseErrorType)
 
-                Case DBConnector.TrueFalseErrorType.ErrorFound
+                Case DBConnector.TrueFalseErrorType.Error
                     typConnection.chlHandler.Err_Handler(System.Reflection.MethodBase.GetCurrentMethod.Name, typConnection.chlHandler.DatabaseObject.GetErrorException(), MsgBoxStyle.Critical)
 
                 Case False
@@ -586,7 +586,7 @@ Public Class clsPricingEffectiveDate
 
             Select Case CType(typConnection.chlHandler.DatabaseObject.DatasetIsEmpty(dtsMatchingEffDates), DBConnector.TrueFalseErrorType)
 
-                Case DBConnector.TrueFalseErrorType.ErrorFound
+                Case DBConnector.TrueFalseErrorType.Error
                     typConnection.chlHandler.Err_Handler(System.Reflection.MethodBase.GetCurrentMethod.Name, typConnection.chlHandler.DatabaseObject.GetErrorException(), MsgBoxStyle.Critical)
 
                 Case False
@@ -705,7 +705,7 @@ Public Class clsPricingEffectiveDate
 
             Select Case CType(typConnection.chlHandler.DatabaseObject.DatasetIsEmpty(dtsEffectiveDate), DBConnector.TrueFalseErrorType)
 
-                Case DBConnector.TrueFalseErrorType.ErrorFound
+                Case DBConnector.TrueFalseErrorType.Error
                     typConnection.chlHandler.Err_Handler(System.Reflection.MethodBase.GetCurrentMethod.Name, typConnection.chlHandler.DatabaseObject.GetErrorException(), MsgBoxStyle.Critical)
 
                 Case False

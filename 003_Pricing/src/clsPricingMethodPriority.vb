@@ -28,9 +28,9 @@ Friend Class clsPricingMethodPriority
             ' object is returned.
             Select Case typConnection.dbcConnector.DatasetIsEmpty(dtsDataset)
 
-                Case DBConnector.TrueFalseErrorType.TrueCondition
+                Case DBConnector.TrueFalseErrorType.True
 
-                Case DBConnector.TrueFalseErrorType.FalseCondition
+                Case DBConnector.TrueFalseErrorType.False
 
                     ' lRow is not range checked in this overload. An index at or past the row
                     ' count raises an exception, which the Catch reports.
@@ -54,7 +54,7 @@ Friend Class clsPricingMethodPriority
 
                     drwRows = Nothing
 
-                Case DBConnector.TrueFalseErrorType.ErrorBoolean
+                Case DBConnector.TrueFalseErrorType.Error
 
                     typConnection.chlHandler.Err_Handler(Reflection.MethodBase.GetCurrentMethod().Name, typConnection.dbcConnector.GetErrorException, MsgBoxStyle.Critical)
 
@@ -501,9 +501,9 @@ Friend Class clsPricingMethodPriority
 
             Select Case typConnection.dbcConnector.DatasetIsEmpty(dtsDataset)
 
-                Case DBConnector.TrueFalseErrorType.TrueCondition
+                Case DBConnector.TrueFalseErrorType.True
 
-                Case DBConnector.TrueFalseErrorType.FalseCondition
+                Case DBConnector.TrueFalseErrorType.False
 
                     For iCount As Integer = 0 To dtsDataset.Tables(0).Rows.Count - 1
 
@@ -514,7 +514,7 @@ Friend Class clsPricingMethodPriority
 
                     Next
 
-                Case DBConnector.TrueFalseErrorType.ErrorBoolean
+                Case DBConnector.TrueFalseErrorType.Error
 
                     typConnection.chlHandler.Err_Handler(Reflection.MethodBase.GetCurrentMethod().Name, typConnection.dbcConnector.GetErrorException, MsgBoxStyle.Critical)
 
@@ -838,14 +838,14 @@ Public Class clsPricingMethodPriority_ML
             ' reported and answered as False, which sends the caller down the insert path.
             Select Case typConnection.dbcConnector.DatasetIsEmpty(dtsDataset)
 
-                Case DBConnector.TrueFalseErrorType.ErrorBoolean
+                Case DBConnector.TrueFalseErrorType.Error
                     typConnection.chlHandler.Err_Handler(Reflection.MethodBase.GetCurrentMethod().Name, typConnection.dbcConnector.GetErrorException, MsgBoxStyle.Critical)
                     IsExist_PricingMethodPriority_ML = False
 
-                Case DBConnector.TrueFalseErrorType.FalseCondition
+                Case DBConnector.TrueFalseErrorType.False
                     IsExist_PricingMethodPriority_ML = True
 
-                Case DBConnector.TrueFalseErrorType.TrueCondition
+                Case DBConnector.TrueFalseErrorType.True
                     IsExist_PricingMethodPriority_ML = False
 
             End Select

@@ -203,7 +203,7 @@ Public Class clsPricing_Listing
             ' Only an error result switches to the empty fallback dataset. An empty result without
             ' an error keeps the dataset returned by the query. The error is reported first, then
             ' the fallback lets the grid bind to a table with the expected columns.
-            If typConnection.dbcConnector.DatasetIsEmpty(dstListing) = TrueFalseErrorType.Err Then
+            If typConnection.dbcConnector.DatasetIsEmpty(dstListing) = TrueFalseErrorType.Error Then
                 typConnection.chlHandler.Err_Handler(System.Reflection.MethodBase.GetCurrentMethod.Name, typConnection.dbcConnector.GetErrorException(), vbCritical)
                 dstListing = InitialiseDataset_PricingCode(typConnection)
             End If
@@ -234,7 +234,7 @@ Public Class clsPricing_Listing
 
             strSQL_Listing = GetSQL_AllPricingCodeListing(ePricingTypeID, typConnection, bActiveOnly)
             dstListing = typConnection.dbcConnector.GetDataSet(strSQL_Listing)
-            If typConnection.dbcConnector.DatasetIsEmpty(dstListing) = TrueFalseErrorType.Err Then
+            If typConnection.dbcConnector.DatasetIsEmpty(dstListing) = TrueFalseErrorType.Error Then
                 typConnection.chlHandler.Err_Handler(System.Reflection.MethodBase.GetCurrentMethod.Name, typConnection.dbcConnector.GetErrorException(), vbCritical)
                 dstListing = InitialiseDataset_PricingCode(typConnection)
             End If
@@ -558,7 +558,7 @@ Public Class clsPricing_Listing
 
             strSQL = GetSQL_EffectiveDateListing(lRefTypeID, lRefID, lPricingCodeID, lPricingHeaderID, bActiveOnly, typConnection)
             dstData = typConnection.dbcConnector.GetDataSet(strSQL)
-            If typConnection.dbcConnector.DatasetIsEmpty(dstData) = TrueFalseErrorType.Err Then
+            If typConnection.dbcConnector.DatasetIsEmpty(dstData) = TrueFalseErrorType.Error Then
                 typConnection.chlHandler.Err_Handler(System.Reflection.MethodBase.GetCurrentMethod.Name, typConnection.dbcConnector.GetErrorException(), vbCritical)
                 dstData = InitialiseDataset_EffectiveDate(typConnection)
             End If
@@ -586,7 +586,7 @@ Public Class clsPricing_Listing
 
             strSQL = GetSQL_EffectiveDateListing(typPricingHeader, bActiveOnly, typConnection)
             dstData = typConnection.dbcConnector.GetDataSet(strSQL)
-            If typConnection.dbcConnector.DatasetIsEmpty(dstData) = TrueFalseErrorType.Err Then
+            If typConnection.dbcConnector.DatasetIsEmpty(dstData) = TrueFalseErrorType.Error Then
                 typConnection.chlHandler.Err_Handler(System.Reflection.MethodBase.GetCurrentMethod.Name, typConnection.dbcConnector.GetErrorException(), vbCritical)
                 dstData = InitialiseDataset_EffectiveDate(typConnection)
             End If
@@ -745,7 +745,7 @@ Public Class clsPricing_Listing
 
             strSQL_Listing = GetSQL_QtyBreakListing(lPricingEffectiveDateID, typConnection)
             dstListing = typConnection.dbcConnector.GetDataSet(strSQL_Listing)
-            If typConnection.dbcConnector.DatasetIsEmpty(dstListing) = TrueFalseErrorType.Err Then
+            If typConnection.dbcConnector.DatasetIsEmpty(dstListing) = TrueFalseErrorType.Error Then
                 typConnection.chlHandler.Err_Handler(System.Reflection.MethodBase.GetCurrentMethod.Name, typConnection.dbcConnector.GetErrorException(), vbCritical)
                 dstListing = InitialiseDataset_QtyBreak(typConnection)
             End If
@@ -1333,7 +1333,7 @@ Public Class clsPricing_Listing
             ' listings do. The error check and the error message come from the same object.
             dstListing = typConnection.chlHandler.DatabaseObject.GetDataSet(strSQL_Listing)
             Dim TrueFalse As TrueFalseErrorType = typConnection.chlHandler.DatabaseObject.DatasetIsEmpty(dstListing)
-            If TrueFalse = TrueFalseErrorType.Err Then
+            If TrueFalse = TrueFalseErrorType.Error Then
                 typConnection.chlHandler.Err_Handler(System.Reflection.MethodBase.GetCurrentMethod.Name, typConnection.chlHandler.DatabaseObject.GetErrorException(), vbCritical)
                 dstListing = InitialiseDataset_PricingTable(typConnection)
             End If

@@ -17,16 +17,16 @@ Public Class clsProductCost
             Select Case typConnection.dbcConnector.DatasetIsEmpty(dtsDataset)
                 ' On an error state the handler is called and the empty object is returned, so
                 ' callers get default values rather than an exception.
-                Case DBConnector.TrueFalseErrorType.ErrorState
+                Case DBConnector.TrueFalseErrorType.Error
                     ' error condition
                     typConnection.chlHandler.Err_Handler(System.Reflection.MethodBase.GetCurrentMethod().Name, _
                                                          typConnection.dbcConnector.GetErrorException, _
                                                          MsgBoxStyle.Critical)
                 ' An empty dataset also returns an object with default values. Callers cannot tell
                 ' this apart from the error state by the result alone.
-                Case DBConnector.TrueFalseErrorType.TrueState
+                Case DBConnector.TrueFalseErrorType.True
                     ' return empty type
-                Case DBConnector.TrueFalseErrorType.FalseState
+                Case DBConnector.TrueFalseErrorType.False
                     With typProductCost
                         ' Only the row at lRow is read. An index past the last row throws and is
                         ' handled by the Catch below.
@@ -491,7 +491,7 @@ Public Class clsProductCost
 
             ' With no active configuration row the object comes back with ProductID 0 and every
             ' cost at its default. Callers can use ProductID 0 to detect this.
-            If typConnection.dbcConnector.DatasetIsEmpty(dstTemp) = DBConnector.TrueFalseErrorType.TrueState Then
+            If typConnection.dbcConnector.DatasetIsEmpty(dstTemp) = DBConnector.TrueFalseErrorType.True Then
                 ' Do we want to throw an error here?.. or just have the system come up with a big fat ZERO for a price?
                 Return typProdCost
             End If
@@ -570,7 +570,7 @@ Public Class clsProductCost
 
             ' Only the error state takes this path. An empty dataset falls through and reaches the
             ' same all-materials result through the inner Catch.
-            If typConnection.dbcConnector.DatasetIsEmpty(dstTemp) = DBConnector.TrueFalseErrorType.ErrorState Then
+            If typConnection.dbcConnector.DatasetIsEmpty(dstTemp) = DBConnector.TrueFalseErrorType.Error Then
                 ' return whole thing as materials..
                 typProdCost.MaterialCost = CDec(decCostPrice)
                 typProdCost.CostPrice = CDec(decCostPrice)
@@ -712,7 +712,7 @@ Public Class clsProductCost
             dstCostData = dbcConnector.GetDataSet(strSQL)
 
             ' check for empty dataset
-            If dbcConnector.DatasetIsEmpty(dstCostData) = DBConnector.TrueFalseErrorType.ErrorState Then
+            If dbcConnector.DatasetIsEmpty(dstCostData) = DBConnector.TrueFalseErrorType.Error Then
                 ' On a data error the zero-length array is returned, not one matching dtvProducts.
                 ' Callers must not assume both have the same length.
                 chlHandler.Err_Handler(System.Reflection.MethodBase.GetCurrentMethod().Name, dbcConnector.GetErrorException, MsgBoxStyle.Critical)

@@ -491,7 +491,7 @@ Public Class clsProductPriceLevel
             ' ErrorDetected reports the connector's stored exception and returns the unfilled
             ' record. True means no data, which also returns it unfilled.
             Select Case typConnection.dbcConnector.DatasetIsEmpty(dtsDataset)
-                Case DBConnector.TrueFalseErrorType.ErrorDetected
+                Case DBConnector.TrueFalseErrorType.Error
                     typConnection.chlHandler.Err_Handler(System.Reflection.MethodBase.GetCurrentMethod.Name, typConnection.dbcConnector.GetErrorException, MsgBoxStyle.Critical)
                 Case DBConnector.TrueFalseErrorType.True
                     'NO DATA - CANNOT POPULATE...

@@ -31,7 +31,7 @@ Public Class clsRounding
 
         Try
             Select Case _typConnection.dbcConnector.DatasetIsEmpty(dtsDataset)
-                Case TrueFalseErrorType.Null
+                Case TrueFalseErrorType.Error
                     _typConnection.chlHandler.Err_Handler(System.Reflection.MethodBase.GetCurrentMethod().Name, _typConnection.dbcConnector.GetErrorException, MsgBoxStyle.Critical)
                 Case TrueFalseErrorType.False
                     With dtsDataset.Tables(0).Rows(lRow)
@@ -253,7 +253,7 @@ Public Class clsRounding
             dstDataset = _typConnection.dbcConnector.GetDataSet(sSQL)
 
             Select Case _typConnection.dbcConnector.DatasetIsEmpty(dstDataset)
-                Case TrueFalseErrorType.Null
+                Case TrueFalseErrorType.Error
                     _typConnection.chlHandler.Err_Handler(System.Reflection.MethodBase.GetCurrentMethod().Name, _typConnection.dbcConnector.GetErrorException, MsgBoxStyle.Critical)
                 Case TrueFalseErrorType.False
                     With dstDataset

@@ -12,7 +12,7 @@ Class clsSpecialPrice
     ''' This holds the cached USE_ALT_SALES_UOM preference for the whole process. It stays
     ''' YES_NO_UNDEFINED until SearchSpecialPrice first reads it.
     ''' </summary>
-    Private Shared _ynUseAltSalesUOM As YesNoType = YesNoType.YES_NO_UNDEFINED
+    Private Shared _ynUseAltSalesUOM As YesNoType = YesNoType.NotSet
 
 #Region "Route Specific Price Functions"
 
@@ -44,7 +44,7 @@ Class clsSpecialPrice
             With typConnection.dbcConnector
                 dtsDataset = .GetDataSet(sSQL)
                 Select Case .DatasetIsEmpty(dtsDataset)
-                    Case TrueFalseErrorType.FALSE
+                    Case TrueFalseErrorType.False
                         With dtsDataset.Tables(0).Rows(0)
                             ' A null Price comes through ToString as an empty string, and Val
                             ' turns that into 0.
@@ -61,7 +61,7 @@ Class clsSpecialPrice
                                 GetPriceByDetail.EndDate = CDate(.Item("EndDate"))
                             End If
                         End With
-                    Case TrueFalseErrorType.ERRORED
+                    Case TrueFalseErrorType.Error
                         typConnection.chlHandler.Err_Handler(System.Reflection.MethodInfo.GetCurrentMethod.Name,
                                                          .GetErrorException, MsgBoxStyle.Critical)
                 End Select
@@ -115,7 +115,7 @@ Class clsSpecialPrice
             ' An empty dataset returns the new, unfilled object. An error is reported and also
             ' returns that object.
             Select Case typConnection.dbcConnector.DatasetIsEmpty(dtsDataset)
-                Case TrueFalseErrorType.FALSE
+                Case TrueFalseErrorType.False
                     ' lRow must be within Int32 range and below the row count, or the exception is
                     ' caught and reported.
                     With dtsDataset.Tables(0).Rows(CInt(lRow))
@@ -138,7 +138,7 @@ Class clsSpecialPrice
                         End If
                         Populate_SpecialPrice.UserID = CLng(.Item("UserID"))
                     End With
-                Case TrueFalseErrorType.ERRORED
+                Case TrueFalseErrorType.Error
                     'Error
                     typConnection.chlHandler.Err_Handler(System.Reflection.MethodInfo.GetCurrentMethod.Name,
                                                           typConnection.dbcConnector.GetErrorException, MsgBoxStyle.Critical)
@@ -449,9 +449,9 @@ Class clsSpecialPrice
             With typConnection.dbcConnector
                 dtsDataset = .GetDataSet(sSQL)
                 Select Case .DatasetIsEmpty(dtsDataset)
-                    Case TrueFalseErrorType.FALSE
+                    Case TrueFalseErrorType.False
                         GetSpecialPrice = Populate_SpecialPrice(dtsDataset, typConnection, 0)
-                    Case TrueFalseErrorType.ERRORED
+                    Case TrueFalseErrorType.Error
                         'Error
                         typConnection.chlHandler.Err_Handler(System.Reflection.MethodInfo.GetCurrentMethod.Name,
                                                               .GetErrorException, MsgBoxStyle.Critical)
@@ -520,9 +520,9 @@ Class clsSpecialPrice
             With typConnection.dbcConnector
                 dtsDataset = .GetDataSet(sSQL)
                 Select Case .DatasetIsEmpty(dtsDataset)
-                    Case TrueFalseErrorType.TRUE
+                    Case TrueFalseErrorType.True
                         IsExistSpecialPrice = False
-                    Case TrueFalseErrorType.ERRORED
+                    Case TrueFalseErrorType.Error
                         'Error
                         typConnection.chlHandler.Err_Handler(System.Reflection.MethodInfo.GetCurrentMethod.Name,
                                                               .GetErrorException, MsgBoxStyle.Critical)
@@ -586,11 +586,11 @@ Class clsSpecialPrice
             Dim sSQL As String = ""
             ' The preference is read once, on the first search, and then kept in a Shared field.
             ' Later changes to USE_ALT_SALES_UOM are not seen until the process restarts.
-            If _ynUseAltSalesUOM = YesNoType.YES_NO_UNDEFINED Then
+            If _ynUseAltSalesUOM = YesNoType.NotSet Then
                 If clsClientPreferences.GetClientPrefDefaultID("USE_ALT_SALES_UOM", typConnection) = clsYesNoVar.Yes(typConnection) Then
-                    _ynUseAltSalesUOM = YesNoType.YES
+                    _ynUseAltSalesUOM = YesNoType.Yes
                 Else
-                    _ynUseAltSalesUOM = YesNoType.NO
+                    _ynUseAltSalesUOM = YesNoType.No
                 End If
             End If
 
@@ -601,7 +601,7 @@ Class clsSpecialPrice
                 dtsSearchSpecialPricing = .GetDataSet(sSQL)
                 Dim tfeResult As TrueFalseErrorType = .DatasetIsEmpty(dtsSearchSpecialPricing)
                 Select Case tfeResult
-                    Case TrueFalseErrorType.FALSE
+                    Case TrueFalseErrorType.False
                         With dtsSearchSpecialPricing.Tables(0).Rows(0)
                             ' As above, a null Price reads as 0 through Val.
                             SearchSpecialPrice.UnitPrice = CDec(Val(.Item("Price").ToString))
@@ -614,9 +614,9 @@ Class clsSpecialPrice
                                 SearchSpecialPrice.Message &= " Effective Date " & typConnection.chlHandler.MultiLingualObject.FormatDate(SearchSpecialPrice.UnitPriceEffectiveDate, "Date_Short")
                             End If
                         End With
-                    Case TrueFalseErrorType.TRUE
+                    Case TrueFalseErrorType.True
                         'Now Try Search with Alt Sales UOMID - No Need to try for PriceRuleResult.UnitDeliveryCharge
-                        If _ynUseAltSalesUOM = YesNoType.YES Then
+                        If _ynUseAltSalesUOM = YesNoType.Yes Then
                             Dim lRequestedUOMID As Long = typPriceDetail.UnitOfMeasureID
                             Dim lAltSalesParamUOMID As Long = clsProdAltUOM.GetAltSalesParamUOMID(typPriceDetail.ProductID, typPriceDetail.UnitOfMeasureID, typConnection)
                             ' An alternate unit of 0 or less means there is none, and the result
@@ -633,7 +633,7 @@ Class clsSpecialPrice
                                 ' Only a found row changes the result. An empty second search
                                 ' leaves UnitPriceFound unset.
                                 Select Case typConnection.dbcConnector.DatasetIsEmpty(dtsSearchSpecialPricing)
-                                    Case TrueFalseErrorType.FALSE
+                                    Case TrueFalseErrorType.False
                                         With dtsSearchSpecialPricing.Tables(0).Rows(0)
                                             SearchSpecialPrice.UnitPrice = CDec(Val(.Item("Price").ToString))
                                             SearchSpecialPrice.UnitPriceFound = True
@@ -652,7 +652,7 @@ Class clsSpecialPrice
                                 End Select
                             End If
                         End If
-                    Case TrueFalseErrorType.ERRORED
+                    Case TrueFalseErrorType.Error
                         'Error
                         typConnection.chlHandler.Err_Handler(System.Reflection.MethodInfo.GetCurrentMethod.Name, .GetErrorException, MsgBoxStyle.Critical)
                 End Select

@@ -25,7 +25,7 @@ Public Class clsTransportCostingCommon
     ''' selected by eType, so the other cost fields keep their stored values.
     ''' </summary>
     Public Shared Function SaveCostingResult(ByVal typConsignment As cls_TMS_Consignment, ByVal decNewValue As Decimal, ByVal eType As clsConsignmentCost.CostDetail, ByVal bSaveToDatabase As Boolean, ByVal typConnection As clsConnectionVars, Optional ByRef typNewCost As cls_TMS_ConsignmentCost = Nothing) As TrueFalseErrorType
-        Dim eReturn As TrueFalseErrorType = TrueFalseErrorType.TrueStatus
+        Dim eReturn As TrueFalseErrorType = TrueFalseErrorType.True
         Try
             Dim typNewConsignmentCost As cls_TMS_ConsignmentCost
             Dim bIsQuote As Boolean
@@ -54,7 +54,7 @@ Public Class clsTransportCostingCommon
                 ' An unlisted cost type returns ErrorOccurred before anything is saved, and
                 ' typNewCost is left as passed in.
                 Case Else
-                    eReturn = TrueFalseErrorType.ErrorOccurred
+                    eReturn = TrueFalseErrorType.Error
                     Exit Try
             End Select
 
@@ -74,7 +74,7 @@ Public Class clsTransportCostingCommon
                 If clsConsignmentCost.SaveConsignmentCost(typNewConsignmentCost, bIsQuote, typConnection) = False Then
                     ' A failed save returns FalseStatus and skips the clone, so typNewCost is not
                     ' updated.
-                    eReturn = TrueFalseErrorType.FalseStatus
+                    eReturn = TrueFalseErrorType.False
                     Exit Try
                 End If
             End If
@@ -82,7 +82,7 @@ Public Class clsTransportCostingCommon
             typNewCost = typNewConsignmentCost.Clone
         Catch ex As Exception
             typConnection.chlHandler.Err_Handler(Reflection.MethodBase.GetCurrentMethod.Name, ex, MsgBoxStyle.Critical)
-            eReturn = TrueFalseErrorType.ErrorOccurred
+            eReturn = TrueFalseErrorType.Error
         End Try
         Return eReturn
     End Function
@@ -277,12 +277,12 @@ Public Class clsTransportCostingCommon
         Try
             Dim dstParam As DataSet = clsParamVar.GetDataset(typConnection, "SALES_ORDER_SINGLE_COMMODITY", True, True, False)
             Select Case typConnection.dbcConnector.DatasetIsEmpty(dstParam)
-                Case TrueFalseErrorType.ErrorOccurred
+                Case TrueFalseErrorType.Error
                     typConnection.chlHandler.Err_Handler(Reflection.MethodBase.GetCurrentMethod.Name, typConnection.dbcConnector.GetErrorException, MsgBoxStyle.Critical)
                     Exit Try
-                Case TrueFalseErrorType.FalseStatus
+                Case TrueFalseErrorType.False
                     typParam = typConnection.prmParameters.PopulateParam(dstParam, 0)
-                Case TrueFalseErrorType.TrueStatus
+                Case TrueFalseErrorType.True
                     'do nothing
             End Select
         Catch ex As Exception

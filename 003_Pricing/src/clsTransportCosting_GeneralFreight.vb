@@ -379,7 +379,7 @@ Public Class clsTransportCosting_GeneralFreight
                     If (clsTransportCostingCommon.SaveCostingResult(oConsignment, decLineAmount, typCostType, SaveCostsPerConsignment, _typConnection, typCostRecord) <> TrueFalseErrorType.True) Then
                         ' A failed save marks the result Failure, but the remaining consignments
                         ' are still priced and saved.
-                        bFoundPriceValue = TrueFalseErrorType.Failure
+                        bFoundPriceValue = TrueFalseErrorType.Error
                     End If
 
                     ' Only a single consignment passed in gets its ConsignmentCosts copied back,
@@ -398,12 +398,12 @@ Public Class clsTransportCosting_GeneralFreight
 
             ' On-forwarding always runs after the delivery costs. Only a Failure from it changes
             ' this result; its True or False does not.
-            If CalculateOnforwardingCost(typConsignment, typManifest, decContractorOnforwardingCost) = TrueFalseErrorType.Failure Then bFoundPriceValue = TrueFalseErrorType.Failure
+            If CalculateOnforwardingCost(typConsignment, typManifest, decContractorOnforwardingCost) = TrueFalseErrorType.Error Then bFoundPriceValue = TrueFalseErrorType.Error
 
         Catch ex As Exception
             _typConnection.chlHandler.Err_Handler(System.Reflection.MethodBase.GetCurrentMethod.Name, ex, vbCritical)
             ' After an exception the outputs keep whatever was summed before it.
-            bFoundPriceValue = TrueFalseErrorType.Failure
+            bFoundPriceValue = TrueFalseErrorType.Error
         End Try
 
         Return bFoundPriceValue
@@ -585,7 +585,7 @@ Public Class clsTransportCosting_GeneralFreight
                     ' Save Cost against Consignment for carrier payments
 
                     If (clsTransportCostingCommon.SaveCostingResult(oConsignment, decLineAmount, typCostType, SaveCostsPerConsignment, _typConnection, typCostRecord) <> TrueFalseErrorType.True) Then
-                        bFoundPriceValue = TrueFalseErrorType.Failure
+                        bFoundPriceValue = TrueFalseErrorType.Error
                     End If
 
                     If typConsignment IsNot Nothing AndAlso typCostRecord IsNot Nothing Then
@@ -601,7 +601,7 @@ Public Class clsTransportCosting_GeneralFreight
 
         Catch ex As Exception
             _typConnection.chlHandler.Err_Handler(System.Reflection.MethodBase.GetCurrentMethod.Name, ex, vbCritical)
-            bFoundPriceValue = TrueFalseErrorType.Failure
+            bFoundPriceValue = TrueFalseErrorType.Error
         End Try
 
         Return bFoundPriceValue
@@ -899,12 +899,12 @@ Public Class clsTransportCosting_GeneralFreight
                 ' for debugging the costs
                 clsTransportCostingCommon.AddChargeToSalesOrder(typSalesOrder, _lSalesOrderFreightChargeID, bUsingQtyBreaks, decContractorDeliveryCost, _typConnection)
             Else
-                Return TrueFalseErrorType.Failure
+                Return TrueFalseErrorType.Error
             End If
 
         Catch ex As Exception
             _typConnection.chlHandler.Err_Handler(System.Reflection.MethodBase.GetCurrentMethod.Name, ex, vbCritical)
-            Return TrueFalseErrorType.Failure
+            Return TrueFalseErrorType.Error
         End Try
 
         Return bFoundPriceValue

@@ -141,7 +141,7 @@ Public Class clsTransportCosting_LowestOfMany
                 Me.CarrierCost = decLowestCostForSalesOrder
             End If
         Catch ex As Exception
-            terrOperationComplete = DBConnector.TrueFalseErrorType.Because_Exception
+            terrOperationComplete = DBConnector.TrueFalseErrorType.Error
             Me._typConnection.chlHandler.Err_Handler(System.Reflection.MethodBase.GetCurrentMethod().Name, ex, MsgBoxStyle.Critical)
         End Try
 
@@ -278,7 +278,7 @@ Public Class clsTransportCosting_LowestOfMany
                 Me.CarrierCost = typConsignment.ConsignmentCosts.TotalCost
             End If
         Catch ex As Exception
-            terrOperationComplete = DBConnector.TrueFalseErrorType.Because_Exception
+            terrOperationComplete = DBConnector.TrueFalseErrorType.Error
             Me._typConnection.chlHandler.Err_Handler(System.Reflection.MethodBase.GetCurrentMethod().Name, ex, MsgBoxStyle.Critical)
         End Try
 
@@ -344,8 +344,8 @@ Public Class clsTransportCosting_LowestOfMany
             lstSubcontractorID.Clear()
 
             Select Case Me._typConnection.dbcConnector.DatasetIsEmpty(dsData)
-                Case DBConnector.TrueFalseErrorType.Error_Found
-                    terrOperationComplete = DBConnector.TrueFalseErrorType.Error_Found
+                Case DBConnector.TrueFalseErrorType.Error
+                    terrOperationComplete = DBConnector.TrueFalseErrorType.Error
                     Exit Try
                 ' No matching rows gives False with an empty list.
                 Case DBConnector.TrueFalseErrorType.True
@@ -364,7 +364,7 @@ Public Class clsTransportCosting_LowestOfMany
                     terrOperationComplete = DBConnector.TrueFalseErrorType.True
             End Select
         Catch ex As Exception
-            terrOperationComplete = DBConnector.TrueFalseErrorType.Because_Exception
+            terrOperationComplete = DBConnector.TrueFalseErrorType.Error
             Me._typConnection.chlHandler.Err_Handler(System.Reflection.MethodBase.GetCurrentMethod().Name, ex, MsgBoxStyle.Critical)
         End Try
 
@@ -385,7 +385,7 @@ Public Class clsTransportCosting_LowestOfMany
             ' A value of zero or below returns Error_Found before any search is made.
             lCarrierCostingCodeID = Val(_typCostingClientPref.GetValue("CON_CHEAPEST_CARRIER_COST", CType(1, DBStructure.clsDefaultValueVar.EnumReturnValue)))
             If lCarrierCostingCodeID <= 0 Then
-                terrOperationComplete = DBConnector.TrueFalseErrorType.Error_Found
+                terrOperationComplete = DBConnector.TrueFalseErrorType.Error
                 Exit Try
             End If
 
@@ -447,8 +447,8 @@ Public Class clsTransportCosting_LowestOfMany
             lstSubcontractorID.Clear()
 
             Select Case Me._typConnection.dbcConnector.DatasetIsEmpty(dsData)
-                Case DBConnector.TrueFalseErrorType.Error_Found
-                    terrOperationComplete = DBConnector.TrueFalseErrorType.Error_Found
+                Case DBConnector.TrueFalseErrorType.Error
+                    terrOperationComplete = DBConnector.TrueFalseErrorType.Error
                     Exit Try
                 Case DBConnector.TrueFalseErrorType.True
                     terrOperationComplete = DBConnector.TrueFalseErrorType.False
@@ -461,7 +461,7 @@ Public Class clsTransportCosting_LowestOfMany
                     terrOperationComplete = DBConnector.TrueFalseErrorType.True
             End Select
         Catch ex As Exception
-            terrOperationComplete = DBConnector.TrueFalseErrorType.Because_Exception
+            terrOperationComplete = DBConnector.TrueFalseErrorType.Error
             Me._typConnection.chlHandler.Err_Handler(System.Reflection.MethodBase.GetCurrentMethod().Name, ex, MsgBoxStyle.Critical)
         End Try
 

@@ -56,7 +56,7 @@ Public Class clsTransportCosting_TripRate
             End If
         Catch ex As Exception
             Me._typConnection.chlHandler.Err_Handler(System.Reflection.MethodBase.GetCurrentMethod().Name, ex, MsgBoxStyle.Critical)
-            terrOperationComplete = DBConnector.TrueFalseErrorType.Because_Exception
+            terrOperationComplete = DBConnector.TrueFalseErrorType.Error
         End Try
 
         Return terrOperationComplete
@@ -79,7 +79,7 @@ Public Class clsTransportCosting_TripRate
             dsData = _typConnection.dbcConnector.GetDataSet(strSQL)
 
             Select Case _typConnection.dbcConnector.DatasetIsEmpty(dsData)
-                Case DBConnector.TrueFalseErrorType.Error_Found
+                Case DBConnector.TrueFalseErrorType.Error
                     _typConnection.chlHandler.Err_Handler((System.Reflection.MethodBase.GetCurrentMethod.Name), _typConnection.dbcConnector.GetErrorException, MsgBoxStyle.Critical)
                 Case DBConnector.TrueFalseErrorType.False
                     Dim drwData As DataRow = dsData.Tables(0).Rows(0)

@@ -85,7 +85,7 @@ Public Class clsTransportPricing_FuelDelivery
 			GetDeliveryCondition(typConsignment.TransportModeID, typCalcVars, sErrorMessage)
 			If typCalcVars.DeliveryCondition = eFD_DeliveryCondition.Undefined Then
 				typConsignment.ConsignmentCalcDescription.AppendLine(sErrorMessage)
-				typConsignment.PricedOK = YesNoType.isFalse
+				typConsignment.PricedOK = YesNoType.No
 				Exit Function
 			End If
 
@@ -101,7 +101,7 @@ Public Class clsTransportPricing_FuelDelivery
 					eInternalPricingCode = enumInternalPricingCode.Transport_FuelDeliv_Receiver_FuelPrice
 				Case Else
 					typConsignment.ConsignmentCalcDescription.AppendLine("Overall Pricing Method not found")
-					typConsignment.PricedOK = YesNoType.isFalse
+					typConsignment.PricedOK = YesNoType.No
 					Exit Function
 			End Select
 
@@ -109,7 +109,7 @@ Public Class clsTransportPricing_FuelDelivery
 			' stops before a pricing code object is built from it.
 			If _typConnection.prmParameters.GetParamClass("INTERNAL_PRICING_CODE", , eInternalPricingCode).ID <= 0 Then
 				typConsignment.ConsignmentCalcDescription.AppendLine(String.Format("Internal Pricing Code not found: {0} ", eInternalPricingCode))
-				typConsignment.PricedOK = YesNoType.isFalse
+				typConsignment.PricedOK = YesNoType.No
 				Exit Function
 			End If
 
@@ -118,7 +118,7 @@ Public Class clsTransportPricing_FuelDelivery
 			_sCurrency = _typMainPrcCode.FixedValueDataType
 			' PricedOK is set true here so that each rate lookup below can clear it. The check
 			' further down then skips line charges and zeroes the totals.
-			typConsignment.PricedOK = YesNoType.isTrue
+			typConsignment.PricedOK = YesNoType.Yes
 
 			Select Case eInternalPricingCode
 				Case enumInternalPricingCode.Transport_FuelDeliv_RateChart
@@ -145,27 +145,27 @@ Public Class clsTransportPricing_FuelDelivery
 			' a rate of 0 rather than a stale one.
 			typCalcVars.ChargeRate = typPrcSrch.VariableValue
 
-			If typConsignment.PricedOK = YesNoType.isTrue And typConsignment.ConsignmentLines.Count > 0 Then
+			If typConsignment.PricedOK = YesNoType.Yes And typConsignment.ConsignmentLines.Count > 0 Then
 
 				' ----------------------------------------------------
 				CalculateLineCharges(typConsignment, typCalcVars, sErrorMessage)
 				' ----------------------------------------------------
 
-				If typConsignment.OverrideSubTotal = YesNoType.isFalse Then typConsignment.SubTotal = 0
+				If typConsignment.OverrideSubTotal = YesNoType.No Then typConsignment.SubTotal = 0
 				' OrgSubTotal always receives the calculated figure. SubTotal keeps a
 				' user-overridden value when OverrideSubTotal is set.
 				typConsignment.OrgSubTotal = 0
 
 				typConsignment._OnforwardingSubTotal = 0
 
-				If typConsignment.OverrideSubTotal = YesNoType.isFalse Then typConsignment.SubTotal += typCalcVars.SubTotal
+				If typConsignment.OverrideSubTotal = YesNoType.No Then typConsignment.SubTotal += typCalcVars.SubTotal
 				typConsignment.OrgSubTotal += typCalcVars.SubTotal
 
 				' The function's return value comes only from this step. Every early exit and the
 				' no-lines branch return False.
 				bCalcOK = CalcAndDescribeExtraCharges(typConsignment, typCalcVars, _glAssocPrcCodes, sErrorMessage, _typConnection)
 
-				If typConsignment.PricedOK = YesNoType.isTrue Then
+				If typConsignment.PricedOK = YesNoType.Yes Then
 					typConsignment.SubTotal = Mod_Common.gcmlFunction.RoundNumber(typConsignment.SubTotal, 2)
 					' Tax is charged on subtotal plus extra charges. For example, 1000 + 100 at a
 					' rate of 15 gives 165 before rounding.
@@ -179,14 +179,14 @@ Public Class clsTransportPricing_FuelDelivery
 				' With pricing failed or no lines, every total is cleared so no partial figures
 				' remain on the consignment.
 				typConsignment.ExtraCharges = 0
-				typConsignment.ExtraChargesPricedOK = YesNoType.isFalse
+				typConsignment.ExtraChargesPricedOK = YesNoType.No
 				typConsignment.SubTotal = 0
 				typConsignment.Tax = 0
 				typConsignment.Total = 0
 
 				If typConsignment.ConsignmentLines.Count <= 0 Then
 					typConsignment.ConsignmentCalcDescription.AppendLine("No consignment lines")
-					typConsignment.PricedOK = YesNoType.isFalse
+					typConsignment.PricedOK = YesNoType.No
 				End If
 			End If
 
@@ -200,9 +200,9 @@ Public Class clsTransportPricing_FuelDelivery
 
 			' An overridden subtotal marks the consignment priced whenever it has lines, even if a
 			' rate lookup failed above.
-			If typConsignment.OverrideSubTotal = YesNoType.isTrue Then
+			If typConsignment.OverrideSubTotal = YesNoType.Yes Then
 				If typConsignment.ConsignmentLines.Count > 0 Then
-					typConsignment.PricedOK = YesNoType.isTrue
+					typConsignment.PricedOK = YesNoType.Yes
 					typConsignment.ConsignmentCalcDescription.AppendLine("Subtotal overridden")
 				End If
 			End If
@@ -328,7 +328,7 @@ Public Class clsTransportPricing_FuelDelivery
 
 			If lFuelPriceRangeID = 0 Then
 				typConsignment.ConsignmentCalcDescription.AppendLine(String.Format("Fuel Price Range not found"))
-				typConsignment.PricedOK = YesNoType.isFalse
+				typConsignment.PricedOK = YesNoType.No
 				Return typPricingSearch
 			End If
 
@@ -339,7 +339,7 @@ Public Class clsTransportPricing_FuelDelivery
 
 			If _typSRDepot.ID = 0 Then
 				typConsignment.ConsignmentCalcDescription.AppendLine(String.Format("Sender/Receiver Depot not found"))
-				typConsignment.PricedOK = YesNoType.isFalse
+				typConsignment.PricedOK = YesNoType.No
 				Return typPricingSearch
 			End If
 
@@ -347,7 +347,7 @@ Public Class clsTransportPricing_FuelDelivery
 
 			typPricingSearch.SearchQuantity = _typSRDepot.Distance
 
-			If _typMainPrcCode.SearchPricingValues(typPricingSearch, False, True, False) = TrueFalseErrorType.isFalse Then
+			If _typMainPrcCode.SearchPricingValues(typPricingSearch, False, True, False) = TrueFalseErrorType.False Then
 
 				Dim sErrMessage As String = _typMainPrcCode.ExplainSearchFailure(typPricingSearch)
 				If sErrMessage = "" Then
@@ -355,7 +355,7 @@ Public Class clsTransportPricing_FuelDelivery
 				Else
 					typConsignment.ConsignmentCalcDescription.AppendLine(sErrMessage)
 				End If
-				typConsignment.PricedOK = YesNoType.isFalse
+				typConsignment.PricedOK = YesNoType.No
 				Return typPricingSearch
 
 			End If
@@ -380,7 +380,7 @@ Public Class clsTransportPricing_FuelDelivery
 				sDescribe = sDescribe & String.Format("Pricing found for Distance Range: {0:n2}-{1:n2} Kms : Rate - {2:n3}", lDistStart, lDistFinish, typPricingSearch.VariableValue)
 			Else
 				sDescribe = sDescribe & "Distance Range not found for Distance."
-				typConsignment.PricedOK = YesNoType.isFalse
+				typConsignment.PricedOK = YesNoType.No
 			End If
 
 			typConsignment.ConsignmentCalcDescription.AppendLine(sDescribe)
@@ -412,7 +412,7 @@ Public Class clsTransportPricing_FuelDelivery
 			_typMainPrcCode.SetPricingTableID(enumPricingTableType.CustomerGroup, _typDebtor.CustomGroupID)
 			_typMainPrcCode.AssignToPricingSearch(typPricingSearch)
 
-			If _typMainPrcCode.SearchPricingValues(typPricingSearch, False, True, False) = TrueFalseErrorType.isFalse Then
+			If _typMainPrcCode.SearchPricingValues(typPricingSearch, False, True, False) = TrueFalseErrorType.False Then
 
 				Dim sErrMessage As String = _typMainPrcCode.ExplainSearchFailure(typPricingSearch)
 				If sErrMessage = "" Then
@@ -420,7 +420,7 @@ Public Class clsTransportPricing_FuelDelivery
 				Else
 					typConsignment.ConsignmentCalcDescription.AppendLine(sErrMessage)
 				End If
-				typConsignment.PricedOK = YesNoType.isFalse
+				typConsignment.PricedOK = YesNoType.No
 				Return typPricingSearch
 
 			End If
@@ -461,7 +461,7 @@ Public Class clsTransportPricing_FuelDelivery
 					lFuelPriceRangeID = GetFuelPriceRange(typConsignment)
 
 					If lFuelPriceRangeID = 0 Then
-						typConsignment.PricedOK = YesNoType.isFalse
+						typConsignment.PricedOK = YesNoType.No
 						Return typPricingSearch
 					End If
 
@@ -470,7 +470,7 @@ Public Class clsTransportPricing_FuelDelivery
 
 				Case Else
 					typConsignment.ConsignmentCalcDescription.AppendLine(String.Format("Invalid Delivery Condition"))
-					typConsignment.PricedOK = YesNoType.isFalse
+					typConsignment.PricedOK = YesNoType.No
 					Return typPricingSearch
 
 			End Select
@@ -481,7 +481,7 @@ Public Class clsTransportPricing_FuelDelivery
 
 			eRetVal = _typMainPrcCode.SearchPricingValues(typPricingSearch, True, True, False)
 
-			If eRetVal = TrueFalseErrorType.isTrue Then
+			If eRetVal = TrueFalseErrorType.True Then
 
 				Select Case eDeliveryCondition
 					Case eFD_DeliveryCondition.Transfer
@@ -499,7 +499,7 @@ Public Class clsTransportPricing_FuelDelivery
 				Else
 					typConsignment.ConsignmentCalcDescription.AppendLine(sErrorMessage)
 				End If
-				typConsignment.PricedOK = YesNoType.isFalse
+				typConsignment.PricedOK = YesNoType.No
 
 			End If
 
@@ -532,7 +532,7 @@ Public Class clsTransportPricing_FuelDelivery
 			lAgreedFuelPrice = GetAgreedFuelPrice(typConsignment, sMessage)
 			' Failure is detected through PricedOK, which GetAgreedFuelPrice clears, and not
 			' through the returned price.
-			If typConsignment.PricedOK = YesNoType.isFalse Then
+			If typConsignment.PricedOK = YesNoType.No Then
 				typConsignment.ConsignmentCalcDescription.AppendLine(sMessage)
 				Exit Function
 			End If
@@ -551,13 +551,13 @@ Public Class clsTransportPricing_FuelDelivery
 			eRetVal = _typConnection.dbcConnector.DatasetIsEmpty(dsPricingValues)
 
 			Select Case eRetVal
-				Case TrueFalseErrorType.isError
+				Case TrueFalseErrorType.Error
 					_typConnection.chlHandler.Err_Handler(System.Reflection.MethodBase.GetCurrentMethod().Name, _typConnection.dbcConnector.GetErrorException, MsgBoxStyle.Critical)
 					Exit Function
 
-				Case TrueFalseErrorType.isTrue
+				Case TrueFalseErrorType.True
 					sMessage = sMessage & String.Format("No matching Fuel Price Range using {0}{1:n2} ", _sCurrency, lAgreedFuelPrice)
-				Case TrueFalseErrorType.isFalse
+				Case TrueFalseErrorType.False
 
 					With dsPricingValues.Tables(0)
 						If dsPricingValues.Tables(0).Rows.Count >= 1 Then
@@ -591,7 +591,7 @@ Public Class clsTransportPricing_FuelDelivery
 
 		Dim prmPricingCode As cls_Param
 		Dim typPricingSearch As New cls_PricingSearch
-		Dim ePricingFound As TrueFalseErrorType = TrueFalseErrorType.isFalse
+		Dim ePricingFound As TrueFalseErrorType = TrueFalseErrorType.False
 		Dim typCustGroup As cls_Param
 
 		GetAgreedFuelPrice = 0
@@ -606,7 +606,7 @@ Public Class clsTransportPricing_FuelDelivery
 
 			If _typPricingCodeVar.eInternalPricingEnum = enumInternalPricingCode.Undefined Then
 				sMessage = sMessage & String.Format("Internal Pricing Code not found for Agreed Fuel Price.  ")
-				typConsignment.PricedOK = YesNoType.isFalse
+				typConsignment.PricedOK = YesNoType.No
 				Exit Function
 			End If
 
@@ -616,7 +616,7 @@ Public Class clsTransportPricing_FuelDelivery
 			_typPricingCodeVar.AssignToPricingSearch(typPricingSearch)
 			ePricingFound = _typPricingCodeVar.SearchPricingValues(typPricingSearch, True, True, False)
 
-			If ePricingFound = TrueFalseErrorType.isTrue Then
+			If ePricingFound = TrueFalseErrorType.True Then
 
 				GetAgreedFuelPrice = typPricingSearch.VariableValue
 				sMessage = sMessage & String.Format("Agreed Fuel Price found", _typDebtor.DebtorName)
@@ -633,7 +633,7 @@ Public Class clsTransportPricing_FuelDelivery
 
 			Else
 				sMessage = sMessage & String.Format("No Agreed Fuel Price found.  ")
-				typConsignment.PricedOK = YesNoType.isFalse
+				typConsignment.PricedOK = YesNoType.No
 			End If
 
 
@@ -671,7 +671,7 @@ Public Class clsTransportPricing_FuelDelivery
 
 				If prmFreightType.ID = 0 Or prmCalcMethod.ID = 0 Then
 					typConsignment.ConsignmentCalcDescription.AppendLine(String.Format("Freight Type / Pricing Method not found"))
-					typConsignment.PricedOK = YesNoType.isFalse
+					typConsignment.PricedOK = YesNoType.No
 					Exit Function
 				End If
 
@@ -690,7 +690,7 @@ Public Class clsTransportPricing_FuelDelivery
 					With .ConsignmentLines(iConsCntr)
 						' Each line starts as priced. Any check below can clear it for that line
 						' alone.
-						.PricedOK = YesNoType.isTrue
+						.PricedOK = YesNoType.Yes
 
 						sGeneratedDescription = ""
 						sSummaryDescription = ""
@@ -713,20 +713,20 @@ Public Class clsTransportPricing_FuelDelivery
 							Case Else
 								lOriginalValue = 0
 								.CalcDescription.AppendLine("Invalid Pricing Method")
-								.PricedOK = YesNoType.isFalse
+								.PricedOK = YesNoType.No
 						End Select
 
 
 						' Two zero readings flag the consignment rather than the line.
 						If .StartAmount = 0 And .EndAmount = 0 Then
 							typConsignment.ConsignmentCalcDescription.AppendLine(String.Format("Delivery Weight not set on Consignment {0}", typConsignment.Consignment_Number))
-							typConsignment.PricedOK = YesNoType.isFalse
+							typConsignment.PricedOK = YesNoType.No
 						Else
 							If lOriginalValue >= 0 Then
 								lValue = lOriginalValue
 							Else
 								.CalcDescription.AppendLine("Invalid Start / End Values")
-								.PricedOK = YesNoType.isFalse
+								.PricedOK = YesNoType.No
 								lValue = 0
 							End If
 						End If
@@ -741,7 +741,7 @@ Public Class clsTransportPricing_FuelDelivery
 									If lQtDensity <= 0 Then
 										lQtWeight = 0
 										.CalcDescription.AppendLine("Invalid Quote Density Value entered")
-										.PricedOK = YesNoType.isFalse
+										.PricedOK = YesNoType.No
 									Else
 										lQtWeight = lValue * lQtDensity
 									End If
@@ -751,7 +751,7 @@ Public Class clsTransportPricing_FuelDelivery
 								If lDensity <= 0 Then
 									lWeight = 0
 									.CalcDescription.AppendLine("Invalid Density Value entered")
-									.PricedOK = YesNoType.isFalse
+									.PricedOK = YesNoType.No
 								Else
 									' Weight is volume times density. For example, 1000 × 0.84 =
 									' 840.
@@ -803,7 +803,7 @@ Public Class clsTransportPricing_FuelDelivery
 
 							If typCalcVariables.DeliveryCondition = eFD_DeliveryCondition.Undefined Then
 								.CalcDescription.AppendLine("Invalid Delivery Condition")
-								.PricedOK = YesNoType.isFalse
+								.PricedOK = YesNoType.No
 							End If
 
 							'Get Minimum delivery and set charge weight.
@@ -863,8 +863,8 @@ Public Class clsTransportPricing_FuelDelivery
 						End If
 
 
-						If .PricedOK = YesNoType.isFalse Then
-							typConsignment.PricedOK = YesNoType.isFalse
+						If .PricedOK = YesNoType.No Then
+							typConsignment.PricedOK = YesNoType.No
 						Else
 
 							.ChargeQuantity = typCalcVariables.ChargeWeight
@@ -904,7 +904,7 @@ Public Class clsTransportPricing_FuelDelivery
 		Try
 
 			Dim typPricingSearch As New cls_PricingSearch
-			Dim ePricingFound As TrueFalseErrorType = TrueFalseErrorType.isFalse
+			Dim ePricingFound As TrueFalseErrorType = TrueFalseErrorType.False
 			Dim sDescriptionPartText As String = String.Empty
 
 			'Minimum Delivery
@@ -917,7 +917,7 @@ Public Class clsTransportPricing_FuelDelivery
 			_typPricingCodeVar.AssignToPricingSearch(typPricingSearch)
 			ePricingFound = _typPricingCodeVar.SearchPricingValues(typPricingSearch, True, True, False)
 
-			If ePricingFound = TrueFalseErrorType.isTrue Then
+			If ePricingFound = TrueFalseErrorType.True Then
 
 				lMinimumDelivery = typPricingSearch.FixedValue
 
@@ -968,17 +968,17 @@ Public Class clsTransportPricing_FuelDelivery
 			dsConsignmentLines = _typConnection.dbcConnector.GetDataSet(sSQL)
 			Select Case _typConnection.dbcConnector.DatasetIsEmpty(dsConsignmentLines)
 
-				Case TrueFalseErrorType.isError
-					typConsignment.PricedOK = YesNoType.isFalse
+				Case TrueFalseErrorType.Error
+					typConsignment.PricedOK = YesNoType.No
 					_typConnection.chlHandler.Err_Handler(System.Reflection.MethodBase.GetCurrentMethod().Name, _typConnection.dbcConnector.GetErrorException, MsgBoxStyle.Critical)
 
 				' An empty result means the consignment is on no manifest, and it cannot be priced
 				' against one.
-				Case TrueFalseErrorType.isTrue
+				Case TrueFalseErrorType.True
 					typConsignment.ConsignmentCalcDescription.AppendLine(String.Format("Consignment is not on a Manifest"))
-					typConsignment.PricedOK = YesNoType.isFalse
+					typConsignment.PricedOK = YesNoType.No
 
-				Case TrueFalseErrorType.isFalse
+				Case TrueFalseErrorType.False
 
 					With dsConsignmentLines
 
@@ -1016,7 +1016,7 @@ Public Class clsTransportPricing_FuelDelivery
 											Case Else
 												lValue = 0
 												typConsignment.ConsignmentCalcDescription.AppendLine(String.Format("Invalid Pricing Method on Consignment {0}", sPrintNumber))
-												typConsignment.PricedOK = YesNoType.isFalse
+												typConsignment.PricedOK = YesNoType.No
 										End Select
 
 
@@ -1025,13 +1025,13 @@ Public Class clsTransportPricing_FuelDelivery
 										Else
 											If lStartAmount = 0 And lEndAmount = 0 Then
 												typConsignment.ConsignmentCalcDescription.AppendLine(String.Format("Delivery Weight not set on Consignment {0}", sPrintNumber))
-												typConsignment.PricedOK = YesNoType.isFalse
+												typConsignment.PricedOK = YesNoType.No
 											Else
 												If lValue >= 0 Then
 													lValueActual = lValue
 												Else
 													typConsignment.ConsignmentCalcDescription.AppendLine(String.Format("Invalid Start / End Values on Consignment {0}", sPrintNumber))
-													typConsignment.PricedOK = YesNoType.isFalse
+													typConsignment.PricedOK = YesNoType.No
 												End If
 											End If
 										End If
@@ -1043,7 +1043,7 @@ Public Class clsTransportPricing_FuelDelivery
 
 												If lDensity <= 0 Then
 													typConsignment.ConsignmentCalcDescription.AppendLine(String.Format("Invalid Density Value on Consignment {0}", sPrintNumber))
-													typConsignment.PricedOK = YesNoType.isFalse
+													typConsignment.PricedOK = YesNoType.No
 													lOriginalValue = 0
 												Else
 													lOriginalValue = lValueActual * lDensity
@@ -1058,7 +1058,7 @@ Public Class clsTransportPricing_FuelDelivery
 
 									Case Else
 										typConsignment.ConsignmentCalcDescription.AppendLine(String.Format("Consignment {0} is for different Debtor", sPrintNumber))
-										typConsignment.PricedOK = YesNoType.isFalse
+										typConsignment.PricedOK = YesNoType.No
 								End Select
 
 							End If
@@ -1150,7 +1150,7 @@ Public Class clsTransportPricing_FuelDelivery
 
 			With typConsignment
 
-				.ExtraChargesPricedOK = YesNoType.isTrue
+				.ExtraChargesPricedOK = YesNoType.Yes
 				For lLineCounter = 0 To .ExtraChargeLines.Length - 1
 
 					' Lines with ChargeID 0 are skipped entirely.
@@ -1254,7 +1254,7 @@ Public Class clsTransportPricing_FuelDelivery
 						' shown as an override, and Total is kept.
 						lLineCalcD = (.ExtraChargeLines(lLineCounter).Quantity * .ExtraChargeLines(lLineCounter).Rate)
 
-						If .ExtraChargeLines(lLineCounter)._ApplyFuelLevy = YesNoType.isTrue Then
+						If .ExtraChargeLines(lLineCounter)._ApplyFuelLevy = YesNoType.Yes Then
 							lExtraChargesForAllowedLevy = lExtraChargesForAllowedLevy + .ExtraChargeLines(lLineCounter).Total
 						End If
 						lRate = .ExtraChargeLines(lLineCounter).Rate
@@ -1306,8 +1306,8 @@ Public Class clsTransportPricing_FuelDelivery
 				typConsignment.ExtraChargeCalcDescription.AppendLine("* No values found in Pricing. Check values or Pricing Code")
 			End If
 
-			If typConsignment.ExtraChargesPricedOK = YesNoType.isFalse Then
-				typConsignment.PricedOK = YesNoType.isFalse
+			If typConsignment.ExtraChargesPricedOK = YesNoType.No Then
+				typConsignment.PricedOK = YesNoType.No
 			End If
 
 			bAns = True

@@ -64,7 +64,7 @@ Partial Public Class clsTransportPricing_GeneralFreight : Implements IConsignmen
             For Each typExtra As cls_TMS_ConsignmentExtraCharges In typConsignment.ExtraChargeLines
 
                 'Don't apportion any manual charges
-                If typExtra.Override = YesNoType._Yes Then
+                If typExtra.Override = YesNoType.Yes Then
                     For Each typConSpread As DBStructure.cls_TMS_Consignment In typConsignment.ConsolidatedConsignments
                         If typConSpread.ID = typExtra.ConsignmentID Then
                             ReDim Preserve typConSpread.ExtraChargeLines(typConSpread.ExtraChargeLines.Length)
@@ -235,7 +235,7 @@ Partial Public Class clsTransportPricing_GeneralFreight : Implements IConsignmen
                 End If
             Next
             'Work out if there are any charges to be billed for
-            typConsignment.ExtraChargesPricedOK = YesNoType._Yes
+            typConsignment.ExtraChargesPricedOK = YesNoType.Yes
             Call clsTransportPricingCommon.GenerateAutomaticExtraCharges(typConsignment, _typCalc, _typSRDefaults, _glAssocPrcCodes, _typFuelLevyCode, dctCubicConversion, gllChargeableCommodities, _eOverallMethod, _typConnection)
             Call clsTransportPricingCommon.CalcAndDescribeExtraCharges(typConsignment, _typCalc, _typCommodityVar, _glAssocPrcCodes, _typSRDefaults, dctCubicConversion, gllChargeableCommodities, sErrorMessage, _eOverallMethod, _sCubicUOM, _typConnection)
 
@@ -254,8 +254,8 @@ Partial Public Class clsTransportPricing_GeneralFreight : Implements IConsignmen
             typConsignment.PricedOK = AllConsignmentLinesPricedOK(typConsignment)
 
             ' A failed extra charge always fails the consignment, even when every line priced.
-            If typConsignment.ExtraChargesPricedOK = YesNoType._No Then
-                typConsignment.PricedOK = YesNoType._No
+            If typConsignment.ExtraChargesPricedOK = YesNoType.No Then
+                typConsignment.PricedOK = YesNoType.No
             End If
 
         Catch ex As Exception
@@ -294,12 +294,12 @@ Partial Public Class clsTransportPricing_GeneralFreight : Implements IConsignmen
 
             ' An overridden subtotal with at least one line forces PricedOK to Yes, replacing any
             ' earlier result.
-            If typConsignment.OverrideSubTotal = YesNoType._Yes And typConsignment.ConsignmentLines.Count > 0 Then
-                typConsignment.PricedOK = YesNoType._Yes
+            If typConsignment.OverrideSubTotal = YesNoType.Yes And typConsignment.ConsignmentLines.Count > 0 Then
+                typConsignment.PricedOK = YesNoType.Yes
                 typConsignment.ConsignmentCalcDescription.AppendLine("Subtotal overridden")
             End If
 
-            If typConsignment._ChargeOverrideSubtotal = YesNoType._Yes Then
+            If typConsignment._ChargeOverrideSubtotal = YesNoType.Yes Then
                 typConsignment.ConsignmentCalcDescription.AppendLine("Subtotal overridden")
             End If
 
@@ -319,12 +319,12 @@ Partial Public Class clsTransportPricing_GeneralFreight : Implements IConsignmen
                 ' priced.
                 If .ConsignmentLines.Count = 0 Then
                     .ExtraCharges = 0
-                    .ExtraChargesPricedOK = YesNoType._No
+                    .ExtraChargesPricedOK = YesNoType.No
                     .SubTotal = 0
                     .Tax = 0
                     .Total = 0
                     .ConsignmentCalcDescription.AppendLine("No consignment lines")
-                    .PricedOK = YesNoType._No
+                    .PricedOK = YesNoType.No
                 End If
             End With
 
@@ -349,7 +349,7 @@ Partial Public Class clsTransportPricing_GeneralFreight : Implements IConsignmen
                 'Set tax rate
                 decTaxRate = 0
                 ' A tax-exempt customer keeps a rate of 0. This needs Customer to be set.
-                If typConsignment.Customer.TaxExemptFlag = YesNoType._No Then
+                If typConsignment.Customer.TaxExemptFlag = YesNoType.No Then
                     decTaxRate = clsTax.GetDefaultTaxRate(_typConnection)
                 End If
 
@@ -371,19 +371,19 @@ Partial Public Class clsTransportPricing_GeneralFreight : Implements IConsignmen
             With typConsignment
                 ' A manually overridden subtotal is kept, and every other derived figure starts
                 ' from zero.
-                If .OverrideSubTotal = YesNoType._No Then .SubTotal = 0
+                If .OverrideSubTotal = YesNoType.No Then .SubTotal = 0
                 .OrgSubTotal = 0
                 ._OnforwardingSubTotal = 0
                 .CubicWeight = 0
                 .ChargeWeight = 0
-                ._ChargeOverrideSubtotal = YesNoType._No
+                ._ChargeOverrideSubtotal = YesNoType.No
             End With
             'Set the charge required flag for all extra charge to true (unless overriden, then set to false)
             For Each typExtraChargeLine In typConsignment.ExtraChargeLines
                 ' Overridden charge lines are left as they are. Other lines are required only if
                 ' they were not auto-populated.
-                If typExtraChargeLine.Override = YesNoType._No Then
-                    typExtraChargeLine._ChargeRequired = (typExtraChargeLine.AutoPopulated = YesNoType._No)
+                If typExtraChargeLine.Override = YesNoType.No Then
+                    typExtraChargeLine._ChargeRequired = (typExtraChargeLine.AutoPopulated = YesNoType.No)
                 End If
             Next
 
@@ -402,7 +402,7 @@ Partial Public Class clsTransportPricing_GeneralFreight : Implements IConsignmen
 
             With typConsignment
                 ' The computed subtotal is used only when neither override flag is set.
-                If .OverrideSubTotal = YesNoType._No And ._ChargeOverrideSubtotal = YesNoType._No Then _
+                If .OverrideSubTotal = YesNoType.No And ._ChargeOverrideSubtotal = YesNoType.No Then _
                                 .SubTotal = _typCalc.TotalCommodityPrice + _typCalc.TotalWeightPrice + _typCalc.TotalPalletCharges
                 'Check if the conosignment lines have been calculated on Product Rates
                 For Each typConsignmentLine In typConsignment.ConsignmentLines
@@ -528,7 +528,7 @@ Partial Public Class clsTransportPricing_GeneralFreight : Implements IConsignmen
                         typSearch = typPricingCode.AssignValuesToPricingCode(typConsignment, lLineNumber)
                         typPricingCode.SetPricingTableID(enumPricingTableType.Product, lChargeableCommodity)
                         typPricingCode.AssignToPricingSearch(typSearch, enumPricingTableType.None)
-                        bConCubicMetreConvFound = (typPricingCode.SearchPricingValues(typSearch, True, True, False) = TrueFalseErrorType._True)
+                        bConCubicMetreConvFound = (typPricingCode.SearchPricingValues(typSearch, True, True, False) = TrueFalseErrorType.True)
                         Exit For
 
                     Case enumInternalPricingCode.Transport_Line_CubicMetreConversion
@@ -537,7 +537,7 @@ Partial Public Class clsTransportPricing_GeneralFreight : Implements IConsignmen
                         typSearch = typPricingCode.AssignValuesToPricingCode(typConsignment, lLineNumber)
                         typPricingCode.SetPricingTableID(enumPricingTableType.Product, lChargeableCommodity)
                         typPricingCode.AssignToPricingSearch(typSearch, enumPricingTableType.None)
-                        bConCubicMetreConvFound = (typPricingCode.SearchPricingValues(typSearch, True, True, False) = TrueFalseErrorType._True)
+                        bConCubicMetreConvFound = (typPricingCode.SearchPricingValues(typSearch, True, True, False) = TrueFalseErrorType.True)
 
                         Exit For
 

@@ -511,7 +511,7 @@ Implements IConsignmentPricingInterface
 
                   Next
                   ' For example 12 pallets at 35.00 plus a fixed 50.00 gives 470.00.
-                  decPrice = RoundNumber(decPallets * .VariableValue + .FixedValue)
+                  decPrice = gcmlFunction.RoundNumber(decPallets * .VariableValue + .FixedValue)
 
                   If pSearch.FixedValue > 0 Then
                     sFlatExplain = String.Format(" + fixed value of {0}", FormCurrency(.FixedValue))

@@ -162,7 +162,7 @@ Public Class clsWarehouseCosting_CustomerOrder
     End Sub
 
     Public Function CalculateCarrierCost(ByRef typCustomerOrder As cls_CustomerOrder, ByRef typManifest As cls_TMS_Manifest, ByRef decContractorDeliveryCost As Decimal, ByRef decContractorOnforwardingCost As Decimal) As DBConnector.TrueFalseErrorType
-        Dim eReturn As DBConnector.TrueFalseErrorType = TrueFalseErrorType.Undefined
+        Dim eReturn As DBConnector.TrueFalseErrorType = TrueFalseErrorType.Error
         Try
 
             '----------------------------------'-
@@ -271,7 +271,7 @@ Public Class clsWarehouseCosting_CustomerOrder
                     bIgnoreSubcontractorMinimum = True
                 End If
             Else
-                Return TrueFalseErrorType.Error_Occured
+                Return TrueFalseErrorType.Error
             End If
             ' The first searches price a single unit.
             typPricingSearch.SearchQuantity = 1
@@ -653,7 +653,7 @@ Public Class clsWarehouseCosting_CustomerOrder
             ' returns Error_Occured even when minimum, fuel or value-add lines were built. If the
             ' order has no shipment details, it keeps its initial value.
             If eFeedback <> TrueFalseErrorType.True Then
-                eReturn = TrueFalseErrorType.Error_Occured
+                eReturn = TrueFalseErrorType.Error
             End If
 
             ' The charges are written to the order before the totals. If the totals step throws,
@@ -700,7 +700,7 @@ Public Class clsWarehouseCosting_CustomerOrder
             ' The handler reports the error, and the caller gets Error_Occured rather than an
             ' exception.
             _typConnection.chlHandler.Err_Handler(System.Reflection.MethodBase.GetCurrentMethod().Name, ex, MsgBoxStyle.Critical)
-            eReturn = TrueFalseErrorType.Error_Occured
+            eReturn = TrueFalseErrorType.Error
         End Try
         Return eReturn
     End Function

@@ -38,7 +38,7 @@ Public Class clsWarehouseMainPricing
 		Try
 			' When the disable default equals the CALC yes/no value, the order is left untouched
 			' and the call counts as a success.
-			If Val(_typPricingDefaults.GetValue("DISABLE_DOCUMENT_PRICING")) = Val(clsYesNoVar.GetValue(_typConnection, YesNoType.CALC)) Then
+			If Val(_typPricingDefaults.GetValue("DISABLE_DOCUMENT_PRICING")) = Val(clsYesNoVar.GetValue(_typConnection, YesNoType.Yes)) Then
 				bRes = True
 				GoTo CleanUp
 			End If
@@ -64,7 +64,7 @@ CleanUp:
 		Dim objPricing As ICustomerOrderPricingInterface = Nothing
 
 		Try
-			If Val(_typPricingDefaults.GetValue("DISABLE_DOCUMENT_PRICING")) = Val(clsYesNoVar.GetValue(_typConnection, YesNoType.CALC)) Then
+			If Val(_typPricingDefaults.GetValue("DISABLE_DOCUMENT_PRICING")) = Val(clsYesNoVar.GetValue(_typConnection, YesNoType.Yes)) Then
 				bRes = True
 				GoTo CleanUp
 			End If

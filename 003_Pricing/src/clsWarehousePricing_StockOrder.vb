@@ -92,7 +92,7 @@ Public Class clsWarehousePricing_StockOrder
 
             If typNewPricing Is Nothing Then Exit Try
 
-            Dim enumReturn As TrueFalseErrorType = TrueFalseErrorType.FalseValue
+            Dim enumReturn As TrueFalseErrorType = TrueFalseErrorType.False
             Dim decSubTotal As Decimal = 0
             Dim decTotalExtraCharges As Decimal = 0
             Dim decTotalTax As Decimal = 0
@@ -239,7 +239,7 @@ Public Class clsWarehousePricing_StockOrder
                     End If
                     ' The line is rounded through the currency format only after the minimum has
                     ' been applied.
-                    typLine.LineTotal = GetValue(_typConnection.mlpProcessor.FormatNumber((typLine.LineTotal), "Currency"), -1)
+                    typLine.LineTotal = gcmlFunction.GetValue(_typConnection.mlpProcessor.FormatNumber((typLine.LineTotal), "Currency"), -1)
                 End If
                 decSubTotal += typLine.LineTotal
 
@@ -254,7 +254,7 @@ Public Class clsWarehousePricing_StockOrder
                 End If
                 With typStockOrder.StockOrderLines(lAggregateMiniChargeLineNo)
                     .LineTotal += decMinDifference
-                    .LineTotal = GetValue(_typConnection.mlpProcessor.FormatNumber((.LineTotal), "Currency"), -1)
+                    .LineTotal = gcmlFunction.GetValue(_typConnection.mlpProcessor.FormatNumber((.LineTotal), "Currency"), -1)
                 End With
             End If
 
@@ -309,7 +309,7 @@ Public Class clsWarehousePricing_StockOrder
                     typNextPricing.SetPricingTableID(enumPricingTableType.UnitOfMeasure, typExtraCharges.ChargeUOMID)
                     typNextPricing.SetPricingTableID(enumPricingTableType.ServiceCode, typExtraCharges.ChargeID)
 
-                    typPricingSearch.SearchQuantity = GetValue(typExtraCharges.ChargeQuantity, -1)
+                    typPricingSearch.SearchQuantity = gcmlFunction.GetValue(typExtraCharges.ChargeQuantity, -1)
 
                     typNextPricing.AssignToPricingSearch(typPricingSearch, typStockOrder.OrderDate, enumPricingTableType.None)
 
@@ -383,7 +383,7 @@ Public Class clsWarehousePricing_StockOrder
                         typExtraCharges.ChargeRate = typPricingSearch.VariableValue
 
                     End If
-                    typExtraCharges.ChargeTotal = GetValue(_typConnection.mlpProcessor.FormatNumber((typExtraCharges.ChargeTotal), "Currency"), -1)
+                    typExtraCharges.ChargeTotal = gcmlFunction.GetValue(_typConnection.mlpProcessor.FormatNumber((typExtraCharges.ChargeTotal), "Currency"), -1)
 
                 End If
                 decTotalExtraCharges += typExtraCharges.ChargeTotal
@@ -404,12 +404,12 @@ Public Class clsWarehousePricing_StockOrder
                 .SubTotal = decSubTotal
                 .TotalExtraCharges = decTotalExtraCharges
                 .Tax = decTotalTax
-                .SubTotal = GetValue(_typConnection.mlpProcessor.FormatNumber(.SubTotal, "Currency"), -1)
-                .TotalExtraCharges = GetValue(_typConnection.mlpProcessor.FormatNumber(.TotalExtraCharges, "Currency"), -1)
-                .Tax = GetValue(_typConnection.mlpProcessor.FormatNumber(.Tax, "Currency"), -1)
+                .SubTotal = gcmlFunction.GetValue(_typConnection.mlpProcessor.FormatNumber(.SubTotal, "Currency"), -1)
+                .TotalExtraCharges = gcmlFunction.GetValue(_typConnection.mlpProcessor.FormatNumber(.TotalExtraCharges, "Currency"), -1)
+                .Tax = gcmlFunction.GetValue(_typConnection.mlpProcessor.FormatNumber(.Tax, "Currency"), -1)
                 ' The total is built from the components after they have been rounded, so it
                 ' always equals their displayed sum.
-                .TotalAmount = GetValue(_typConnection.mlpProcessor.FormatNumber(.SubTotal + .TotalExtraCharges + .Tax, "Currency"), -1)
+                .TotalAmount = gcmlFunction.GetValue(_typConnection.mlpProcessor.FormatNumber(.SubTotal + .TotalExtraCharges + .Tax, "Currency"), -1)
             End With
 
         Catch ex As Exception
@@ -531,7 +531,7 @@ Public Class clsWarehousePricing_StockOrder
                 ' The rate found is a percentage of the base, and ChargeRate holds the resulting
                 ' amount at a quantity of 1. For example, a base of 200 at 5 gives 10.
                 typFLOC.ChargeRate = typPS.SearchQuantity * (typPS.VariableValue / 100)
-                typFLOC.ChargeTotal = RoundNumber(typPS.SearchQuantity * (typPS.VariableValue / 100), -1)
+                typFLOC.ChargeTotal = gcmlFunction.RoundNumber(typPS.SearchQuantity * (typPS.VariableValue / 100), -1)
                 typFLOC._ChargeCode = typParam.Code
                 typFLOC._ChargeDesc = typParam.Description
                 typFLOC.ChargeQuantity = 1D

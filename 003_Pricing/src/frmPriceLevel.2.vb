@@ -69,11 +69,11 @@ Public Class frmPriceLevel
 
             Dim bcActive As New DataGridBoolCol
             Mod_Common.gcmlFunction.SetGridCol(bcActive, "Active", "Active", 0, HorizontalAlignment.Left, "", 1)
-            bcActive.NullValue = YesNoType.NoValue
+            bcActive.NullValue = YesNoType.NotSet
 
             Dim bcEditable As New DataGridBoolCol
             Mod_Common.gcmlFunction.SetGridCol(bcEditable, "Editable", "", 0, HorizontalAlignment.Left, "", 1)
-            bcEditable.NullValue = YesNoType.NoValue
+            bcEditable.NullValue = YesNoType.NotSet
 
             ' IsDefault is read back by CurrentCellChanged to lock default rows, so this column
             ' must stay in the style even though it has no header.

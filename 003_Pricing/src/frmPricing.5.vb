@@ -113,7 +113,7 @@ Partial Public Class frmPricing
                     Me.lblLastUpdatedDate.Visible = True
                 End If
 
-                chkActive.Checked = .Active = YesNoType.Yes_Value
+                chkActive.Checked = .Active = YesNoType.Yes
 
                 ' Only one leading CRLF pair, two characters, is removed.
                 If .Notes.StartsWith(vbCrLf) Then

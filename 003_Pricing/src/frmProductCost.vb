@@ -565,12 +565,12 @@ Public Class frmProductCost
             ' TrueRecord means the result is empty, so no formula uses these products. A failed
             ' query is reported and treated as no update needed, so the save still goes ahead.
             Select Case _typConnection.dbcConnector.DatasetIsEmpty(dsDataset)
-                Case DBConnector.TrueFalseErrorType.TrueRecord
+                Case DBConnector.TrueFalseErrorType.True
                     Return False
-                Case DBConnector.TrueFalseErrorType.SQLDidntWork
+                Case DBConnector.TrueFalseErrorType.Error
                     _typConnection.chlHandler.Err_Handler(System.Reflection.MethodBase.GetCurrentMethod.Name, _typConnection.dbcConnector.GetErrorException, MsgBoxStyle.Critical)
                     Return False
-                Case DBConnector.TrueFalseErrorType.FalseRecord
+                Case DBConnector.TrueFalseErrorType.False
                     Return True
             End Select
 

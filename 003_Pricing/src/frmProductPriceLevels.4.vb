@@ -16,7 +16,7 @@ Partial Public Class frmProductPriceLevels
         Dim bUseGSTInclusive As Boolean = True
 
         Try
-            If _typDefaultValueVar.GetValue_DefaultValue("PRICE_SALES_AND_ALTSALES_UOM_ONLY") = DBStructure.clsYesNoVar.GetValue(_typConnection, DBConnector.YesNoType.PRICE_SALES_UOM_ONLY_BOO, ManageParameters.ReturnTypes.ID) Then
+            If _typDefaultValueVar.GetValue_DefaultValue("PRICE_SALES_AND_ALTSALES_UOM_ONLY") = DBStructure.clsYesNoVar.GetValue(_typConnection, DBConnector.YesNoType.Yes, ManageParameters.ReturnTypes.ID) Then
                 _bPriceSalesAndAltSalesUOMsOnly = True
             End If
 

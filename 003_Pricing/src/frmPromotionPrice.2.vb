@@ -34,7 +34,7 @@ Partial Public Class frmPromotionPrice
                 ' Any result other than cErrET_False, whether the record is locked elsewhere or
                 ' the check errors, stops the load. The lock held on the record already shown is
                 ' then kept and the form is left unchanged.
-                If clsRecordLock.CheckLock(_lLockTypeID, lPromotionPriceID, False, _typConnection, strReturnCode, "", 0) <> TrueFalseErrorType.cErrET_False Then
+                If clsRecordLock.CheckLock(_lLockTypeID, lPromotionPriceID, False, _typConnection, strReturnCode, "", 0) <> TrueFalseErrorType.False Then
                     _typConnection.chlHandler.MLMsg_Handler("stdRecordLocked", MsgBoxStyle.Exclamation, strReturnCode)
                     Return False
                 End If
@@ -115,7 +115,7 @@ Partial Public Class frmPromotionPrice
 
                 ' The order sets precedence: the multiple flag wins over a group, and a group wins
                 ' over a single customer.
-                If .MultipleCustomersFlag = YesNoType.cYNT_Yes Then
+                If .MultipleCustomersFlag = YesNoType.Yes Then
                     clsCommonFunctions.SetRadioButtonValue(rdoMultiCustomer, True, _typConnection)
 
                 ElseIf .CustomerGroupID > 0 Then
@@ -150,7 +150,7 @@ Partial Public Class frmPromotionPrice
 
 
                 ' Product precedence is multiple, then group, then style, then single product.
-                If .MultipleProductsFlag = YesNoType.cYNT_Yes Then
+                If .MultipleProductsFlag = YesNoType.Yes Then
                     clsCommonFunctions.SetRadioButtonValue(rdoMultiple, True, _typConnection)
 
                 ElseIf .ProductGroupID > 0 Then
@@ -201,7 +201,7 @@ Partial Public Class frmPromotionPrice
                         clsCommonFunctions.SetRadioButtonValue(rdoSupplyAlt, True, _typConnection)
                 End Select
 
-                If .IsPercentageDiscount = YesNoType.cYNT_Yes Then
+                If .IsPercentageDiscount = YesNoType.Yes Then
                     clsCommonFunctions.SetRadioButtonValue(rdoPercentage, True, _typConnection)
                 Else
                     clsCommonFunctions.SetRadioButtonValue(rdoAmount, True, _typConnection)
@@ -212,7 +212,7 @@ Partial Public Class frmPromotionPrice
 
                 ' Same precedence as the main products: multiple, then group, then style, then
                 ' single product.
-                If .MultipleAltProductsFlag = YesNoType.cYNT_Yes Then
+                If .MultipleAltProductsFlag = YesNoType.Yes Then
                     clsCommonFunctions.SetRadioButtonValue(rdoMultiSupply, True, _typConnection)
 
                 ElseIf .SupplyAltProdGroupID > 0 Then
@@ -250,7 +250,7 @@ Partial Public Class frmPromotionPrice
                 End If
 
 
-                If .SupplyAltDiscountPercFlag = YesNoType.cYNT_Yes Then
+                If .SupplyAltDiscountPercFlag = YesNoType.Yes Then
                     clsCommonFunctions.SetRadioButtonValue(rdoSupplyAltPercentage, True, _typConnection)
                 Else
                     clsCommonFunctions.SetRadioButtonValue(rdoSupplyAltAmount, True, _typConnection)
@@ -263,7 +263,7 @@ Partial Public Class frmPromotionPrice
 
                 txtSupplyAltQty.Text = _typConnection.mlpProcessor.FormatNumber(.SupplyAltQty, txtSupplyAltQty.Tag)
 
-                chkActive.Checked = (.Active = YesNoType.cYNT_Yes)
+                chkActive.Checked = (.Active = YesNoType.Yes)
 
                 lblLastUpdatedDate.Text = _typConnection.mlpProcessor.FormatDate(.LastUpdated, lblLastUpdatedDate.Tag)
 
@@ -271,7 +271,7 @@ Partial Public Class frmPromotionPrice
                 ' The same last-updated tooltip is attached to both labels.
                 clsCommonFunctions.ShowLastUpdatedMessage(_ttpLastUpdated, .EnteredByID, .LastUpdatedByID, .EnteredDate, .LastUpdated, lblLastUpdatedDate, _typConnection, False, False)
 
-                chkSupplierInitiated.Checked = (.SupplierInitiatedFlag = YesNoType.cYNT_Yes)
+                chkSupplierInitiated.Checked = (.SupplierInitiatedFlag = YesNoType.Yes)
                 txtSupplier.ID = .SupplierID
                 txtSupplier.PopulateDetails(0)
 
@@ -279,8 +279,8 @@ Partial Public Class frmPromotionPrice
                 txtCreditClaim.PopulateDetails(0)
 
                 ' Both radios are set explicitly so that exactly one reflects the stored flag.
-                rdoAllProducts.Checked = (.AllProductsFlag = YesNoType.cYNT_Yes)
-                rdoAnyProducts.Checked = (.AllProductsFlag <> YesNoType.cYNT_Yes)
+                rdoAllProducts.Checked = (.AllProductsFlag = YesNoType.Yes)
+                rdoAnyProducts.Checked = (.AllProductsFlag <> YesNoType.Yes)
 
             End With
 
@@ -341,7 +341,7 @@ Partial Public Class frmPromotionPrice
                 ' In edit mode the save proceeds only if the lock check returns cErrET_True. Any
                 ' other result aborts before anything is written.
                 If clsRecordLock.CheckLock(_lLockTypeID,
-                                                _typPromotionPrice.ID, True, _typConnection, "", "", 0) <> TrueFalseErrorType.cErrET_True Then
+                                                _typPromotionPrice.ID, True, _typConnection, "", "", 0) <> TrueFalseErrorType.True Then
                     _typConnection.chlHandler.MLMsg_Handler("stdNotLockedError", MsgBoxStyle.Exclamation)
                     Exit Sub
                 End If

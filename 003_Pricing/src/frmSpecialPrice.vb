@@ -399,7 +399,7 @@ Public Class frmSpecialPrice
             ' When the dataset is empty, unknown or failed, the clause stays empty and no UOM
             ' filter is applied.
             Select Case eTrueFalseError
-                Case DBConnector.TrueFalseErrorType.Unknown
+                Case DBConnector.TrueFalseErrorType.Error
                     'Do nothing
                 Case DBConnector.TrueFalseErrorType.True
                 Case DBConnector.TrueFalseErrorType.False

@@ -1,5 +1,4 @@
 Imports System.Configuration
-Imports System.Data.Common
 
 Namespace Pricing
     ''' <summary>
@@ -38,7 +37,7 @@ Namespace Pricing
         ''' </summary>
         Public Function OpenDatabase() As DBConnector.clsDBConnector
             Dim cssPricing = ConfigurationManager.ConnectionStrings("Pricing")
-            Dim csbConnection As New DbConnectionStringBuilder With {.ConnectionString = cssPricing.ConnectionString}
+            Dim csbConnection As New Common.DbConnectionStringBuilder With {.ConnectionString = cssPricing.ConnectionString}
             Dim sFile = IO.Path.Combine(AppDomain.CurrentDomain.BaseDirectory, CStr(csbConnection("Data Source")))
             csbConnection("Data Source") = sFile
             Dim bCreate = Not IO.File.Exists(sFile)

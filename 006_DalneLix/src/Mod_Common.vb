@@ -34,4 +34,14 @@ Module Mod_Common
     ''' </summary>
     Public gcmlFunction As New CommonLibrary.CommonFunctions
 
+    ''' <summary>gcmlFunction.RoundNumber, for the callers that import this module to call it unqualified.</summary>
+    Public Function RoundNumber(ByVal decValue As Decimal, Optional ByVal iDecimals As Integer = -1) As Decimal
+        Return gcmlFunction.RoundNumber(decValue, iDecimals)
+    End Function
+
+    ''' <summary>gcmlFunction.GetValue (text to number, rounded), for the callers that import this module.</summary>
+    Public Function GetValue(ByVal oText As Object, Optional ByVal iDecimals As Integer = -1) As Decimal
+        Return gcmlFunction.GetValue(oText, iDecimals)
+    End Function
+
 End Module

@@ -55,7 +55,7 @@ Public Class TransportPricingPrinting
                 ' Only a False result reads rows. An empty result leaves the table empty, so every
                 ' lookup returns Nothing.
                 Select Case .DatasetIsEmpty(ds)
-                    Case TrueFalseErrorType.ErrException
+                    Case TrueFalseErrorType.Error
                         _typConnection.chlHandler.Err_Handler(System.Reflection.MethodInfo.GetCurrentMethod.Name, .GetErrorException, vbCritical)
                     Case TrueFalseErrorType.False
                         Dim tbl As DataTable
@@ -122,7 +122,7 @@ Public Class TransportPricingPrinting
                 SetCondition(sSQLStr, lCustomerID, dteEffectiveDate)
                 ds = .GetDataSet(sSQLStr)
                 Select Case .DatasetIsEmpty(ds)
-                    Case TrueFalseErrorType.ErrException
+                    Case TrueFalseErrorType.Error
                         _typConnection.chlHandler.Err_Handler(System.Reflection.MethodInfo.GetCurrentMethod.Name, .GetErrorException, vbCritical)
                     Case TrueFalseErrorType.False
                         Dim tbl As DataTable
@@ -138,7 +138,7 @@ Public Class TransportPricingPrinting
                 SetCondition(sSQLStr, lCustomerID, dteEffectiveDate)
                 ds = .GetDataSet(sSQLStr)
                 Select Case .DatasetIsEmpty(ds)
-                    Case TrueFalseErrorType.ErrException
+                    Case TrueFalseErrorType.Error
                         _typConnection.chlHandler.Err_Handler(System.Reflection.MethodInfo.GetCurrentMethod.Name, .GetErrorException, vbCritical)
                     Case TrueFalseErrorType.False
                         Dim tbl As DataTable
@@ -204,7 +204,7 @@ Public Class TransportPricingPrinting
                 SetCondition(sSQLStr, lCustomerID, dteEffectiveDate)
                 ds = .GetDataSet(sSQLStr)
                 Select Case .DatasetIsEmpty(ds)
-                    Case TrueFalseErrorType.ErrException
+                    Case TrueFalseErrorType.Error
                         _typConnection.chlHandler.Err_Handler(System.Reflection.MethodInfo.GetCurrentMethod.Name, .GetErrorException, vbCritical)
                     Case TrueFalseErrorType.False
                         Dim tbl As DataTable
@@ -244,7 +244,7 @@ Public Class TransportPricingPrinting
                 SetCondition(sSQLStr, lCustomerID, dteEffectiveDate)
                 ds = .GetDataSet(sSQLStr)
                 Select Case .DatasetIsEmpty(ds)
-                    Case TrueFalseErrorType.ErrException
+                    Case TrueFalseErrorType.Error
                         _typConnection.chlHandler.Err_Handler(System.Reflection.MethodInfo.GetCurrentMethod.Name, .GetErrorException, vbCritical)
                     Case TrueFalseErrorType.False
 
@@ -352,7 +352,7 @@ Public Class TransportPricingPrinting
                 SetCondition(sSQLStr, lCustomerID, dteEffectiveDate)
                 ds = .GetDataSet(sSQLStr)
                 Select Case .DatasetIsEmpty(ds)
-                    Case TrueFalseErrorType.ErrException
+                    Case TrueFalseErrorType.Error
                         _typConnection.chlHandler.Err_Handler(System.Reflection.MethodInfo.GetCurrentMethod.Name, .GetErrorException, vbCritical)
                     Case TrueFalseErrorType.False
                         sPage = sPageHeader
@@ -441,7 +441,7 @@ Public Class TransportPricingPrinting
                 SetCondition(sSQL, lCustomerID, dteEffectiveDate)
                 ds = .GetDataSet(sSQL)
                 Select Case .DatasetIsEmpty(ds)
-                    Case TrueFalseErrorType.ErrException
+                    Case TrueFalseErrorType.Error
                         _typConnection.chlHandler.Err_Handler(System.Reflection.MethodInfo.GetCurrentMethod.Name, .GetErrorException, vbCritical)
                     Case TrueFalseErrorType.False
                         Dim tbl As DataTable

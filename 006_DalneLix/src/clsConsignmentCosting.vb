@@ -35,7 +35,7 @@ Class clsConsignmentCosting
             End If
 
             Dim typSearch As cls_PricingSearch
-            If typConsignment.ConsignmentCosts.OverrideOnforwardCost = eNo Then
+            If typConsignment.ConsignmentCosts.OverrideOnforwardCost = DBConnector.YesNoType.No Then
                 typSearch = New cls_PricingSearch
                 With typSearch
                     .PricingCodeID = typCost.OnforwardingCostID
@@ -66,7 +66,7 @@ Class clsConsignmentCosting
                 With typConsignment.ConsignmentCosts
                     ' VariableValue and MinimumValue are read from typSearch only after the lookup
                     ' returns IsTrue.
-                    If typCost.GetOnforwardingCost(typSearch) = IsTrue Then
+                    If typCost.GetOnforwardingCost(typSearch) = DBConnector.TrueFalseErrorType.True Then
                         ' Quantity times rate, raised to the table minimum. For example, 150 kg at
                         ' 0.40 gives 60, but a minimum of 75 gives 75.
                         .OnforwardCost = typSearch.SearchQuantity * typSearch.VariableValue
@@ -81,7 +81,7 @@ Class clsConsignmentCosting
 
             ' Keyed on the preforwarder and sender area instead of the onforwarder and receiver
             ' area.
-            If typConsignment.ConsignmentCosts.OverridePreforwardCost = eNo Then
+            If typConsignment.ConsignmentCosts.OverridePreforwardCost = DBConnector.YesNoType.No Then
                 typSearch = New cls_PricingSearch
                 With typSearch
                     .PricingCodeID = typCost.OnforwardingCostID
@@ -105,7 +105,7 @@ Class clsConsignmentCosting
                 End With
 
                 With typConsignment.ConsignmentCosts
-                    If typCost.GetOnforwardingCost(typSearch) = IsTrue Then
+                    If typCost.GetOnforwardingCost(typSearch) = DBConnector.TrueFalseErrorType.True Then
                         .PreForwardCost = typSearch.SearchQuantity * typSearch.VariableValue
                         If .PreForwardCost < typSearch.MinimumValue Then
                             .PreForwardCost = typSearch.MinimumValue

@@ -29,15 +29,15 @@ Class clsDebtor
                 Dim dtsDebtor As DataSet = .dbcConnector.GetDataSet(strSQL)
 
                 Select Case .dbcConnector.DatasetIsEmpty(dtsDebtor)
-                    Case DBConnector.TrueFalseErrorType.IsFalse
+                    Case DBConnector.TrueFalseErrorType.False
                         With dtsDebtor.Tables(0).Rows(0)
                             ' Appending "" turns a DBNull value into an empty string, so Val gives
                             ' 0 instead of throwing.
                             lngID = Val(.Item("DebtorPricingMethod") & "")
                         End With
-                    Case DBConnector.TrueFalseErrorType.ErrorOccurred
+                    Case DBConnector.TrueFalseErrorType.Error
                         .chlHandler.Err_Handler(MethodBase.GetCurrentMethod.Name, .dbcConnector.GetErrorException(), MsgBoxStyle.Critical)
-                    Case DBConnector.TrueFalseErrorType.IsTrue
+                    Case DBConnector.TrueFalseErrorType.True
                         ' Do nothing
                 End Select
             End With

@@ -138,10 +138,17 @@ Namespace CentralHandlerLibrary
         End Sub
 
         ''' <summary>A message's arguments as text: an array (String(), Object() ...), one value, or none.</summary>
-        Private Shared Function Arguments(ByVal oArgument As Object) As String()
+        Private Function Arguments(ByVal oArgument As Object) As String()
             If oArgument Is Nothing Then Return New String() {}
-            If TypeOf oArgument Is String OrElse Not TypeOf oArgument Is IEnumerable Then Return New String() {CStr(oArgument)}
-            Return (From oItem As Object In CType(oArgument, IEnumerable) Select If(oItem Is Nothing, "", CStr(oItem))).ToArray
+            If TypeOf oArgument Is String OrElse Not TypeOf oArgument Is IEnumerable Then Return New String() {ArgumentText(oArgument)}
+            Return (From oItem As Object In CType(oArgument, IEnumerable) Select ArgumentText(oItem)).ToArray
+        End Function
+
+        ''' <summary>An argument as text; a date in the user's short date format.</summary>
+        Private Function ArgumentText(ByVal oItem As Object) As String
+            If oItem Is Nothing OrElse IsDBNull(oItem) Then Return ""
+            If TypeOf oItem Is Date Then Return MultiLingualObject.FormatDate(CDate(oItem), "Date_Short")
+            Return CStr(oItem)
         End Function
 
         ''' <summary>The answer of a message box's default button (DefaultButton1/2/3 of its buttons).</summary>

@@ -23,13 +23,6 @@ Namespace DBConnector
         [Error] = 2
     End Enum
 
-    ''' <summary>What a query gave, in DatasetIsEmpty's numbers.</summary>
-    Public Enum ExecuteSQL
-        DataReturned = TrueFalseErrorType.False
-        NoDataReturned = TrueFalseErrorType.True
-        ErrorOnExecute = TrueFalseErrorType.Error
-    End Enum
-
     Public Class clsConnector
         ''' <summary>Whether a data set is empty, in DatasetIsEmpty's numbers.</summary>
         Public Enum Enum_DatasetEmpty

@@ -1,27 +1,24 @@
-Imports System.Data.Common
-Imports System.Globalization
-
 Namespace DBConnector
 
     ''' <summary>
     ''' The database connection behind iDatabaseInterface, through any ADO.NET provider: the provider's
-    ''' invariant name (a DbProviderFactories entry, e.g. in App.config) or its factory, and a connection
+    ''' invariant name (a Common.DbProviderFactories entry, e.g. in App.config) or its factory, and a connection
     ''' string. The connection stays open; a failed call keeps its exception (GetErrorException) and
     ''' returns Nothing or False.
     ''' </summary>
     Public Class clsDBConnector
         Implements iDatabaseInterface
 
-        Private ReadOnly _dpfFactory As DbProviderFactory
-        Private ReadOnly _conConnection As DbConnection
-        Private _trnTransaction As DbTransaction
+        Private ReadOnly _dpfFactory As Common.DbProviderFactory
+        Private ReadOnly _conConnection As Common.DbConnection
+        Private _trnTransaction As Common.DbTransaction
         Private _excError As Exception
 
         Public Sub New(ByVal sProviderInvariantName As String, ByVal sConnectionString As String)
-            Me.New(DbProviderFactories.GetFactory(sProviderInvariantName), sConnectionString)
+            Me.New(Common.DbProviderFactories.GetFactory(sProviderInvariantName), sConnectionString)
         End Sub
 
-        Public Sub New(ByVal dpfFactory As DbProviderFactory, ByVal sConnectionString As String)
+        Public Sub New(ByVal dpfFactory As Common.DbProviderFactory, ByVal sConnectionString As String)
             _dpfFactory = dpfFactory
             _conConnection = dpfFactory.CreateConnection()
             _conConnection.ConnectionString = sConnectionString
@@ -30,7 +27,7 @@ Namespace DBConnector
 
 #Region "Running SQL"
 
-        Private Function NewCommand(ByVal sSQL As String, ByVal oParameters() As Object) As DbCommand
+        Private Function NewCommand(ByVal sSQL As String, ByVal oParameters() As Object) As Common.DbCommand
             Dim cmd = _conConnection.CreateCommand()
             cmd.CommandText = sSQL
             cmd.Transaction = _trnTransaction
@@ -183,14 +180,14 @@ Namespace DBConnector
         ''' <summary>A date as a quoted SQL literal 'yyyy-MM-dd HH:mm:ss' (the time kept); NULL for no date.</summary>
         Public Function Date2SQL(ByVal dDate As Date) As String Implements iDatabaseInterface.Date2SQL
             If dDate = Date.MinValue Then Return "NULL"
-            Return "'" & dDate.ToString("yyyy-MM-dd HH:mm:ss", CultureInfo.InvariantCulture) & "'"
+            Return "'" & dDate.ToString("yyyy-MM-dd HH:mm:ss", Globalization.CultureInfo.InvariantCulture) & "'"
         End Function
 
         ''' <summary>A value as a quoted SQL text literal, quotes doubled; NULL for DBNull.</summary>
         Public Function Str2SQL(ByVal oValue As Object) As String Implements iDatabaseInterface.Str2SQL
             If oValue IsNot Nothing AndAlso IsDBNull(oValue) Then Return "NULL"
             If TypeOf oValue Is Date Then Return Date2SQL(CDate(oValue))
-            Return "'" & Convert.ToString(oValue, CultureInfo.InvariantCulture).Replace("'", "''") & "'"
+            Return "'" & Convert.ToString(oValue, Globalization.CultureInfo.InvariantCulture).Replace("'", "''") & "'"
         End Function
 
         ''' <summary>True for a data set without rows, False for one with rows, Error when there is none (the query failed).</summary>

@@ -136,6 +136,7 @@ Namespace DBStructure
         Public _ParentWarehouseID As Long
         Public ChargeTypeID As Long
         Public ChargeZoneID As Long
+        Public OperationalStatusID As Long
         Public DestinationID As Long
         Public DestinationAddressID As Long
         Public DestinationAddress As New cls_Address
@@ -181,26 +182,38 @@ Namespace DBStructure
             End Get
         End Property
 
-        ''' <summary>The quantity column that is charged: shipped once anything has shipped, else ordered.</summary>
+        ''' <summary>
+        ''' The quantity column that is charged: "QtyShipped" when the order's status (Param row
+        ''' OperationalStatusID) is flagged as shipped (FlagField1), else "QtyOrdered". An order without a
+        ''' status counts as shipped once any line has shipped.
+        ''' </summary>
         Public Function StatusQuantity(ByVal typConnection As clsConnectionVars) As String
             _typConnection = typConnection
-            Return If(CustomerOrderLines IsNot Nothing AndAlso CustomerOrderLines.Any(Function(l) l.QtyShipped <> 0), "QtyShipped", "QtyOrdered")
+            Dim bShipped As Boolean
+            If OperationalStatusID = 0 Then
+                bShipped = CustomerOrderLines IsNot Nothing AndAlso CustomerOrderLines.Any(Function(l) l.QtyShipped <> 0)
+            Else
+                bShipped = clsOrderFunctions.IsStatusFlagged(OperationalStatusID, typConnection)
+            End If
+            Return If(bShipped, "QtyShipped", "QtyOrdered")
         End Function
 
-        Private Function LineQty(ByVal typLine As cls_CustomerOrderLine, ByVal typConnection As clsConnectionVars) As Decimal
-            Return If(StatusQuantity(typConnection) = "QtyShipped", typLine.QtyShipped, typLine.QtyOrdered)
+        ''' <summary>The charged quantity of each line times its unit's measure (sColumn of ProdAltUOM; "" = 1).</summary>
+        Private Function GetTotal(ByVal sColumn As String, ByVal typConnection As clsConnectionVars) As Decimal
+            Dim bShipped As Boolean = (StatusQuantity(typConnection) = "QtyShipped")
+            Return CustomerOrderLines.Sum(Function(l) If(bShipped, l.QtyShipped, l.QtyOrdered) * If(sColumn = "", 1D, clsOrderFunctions.GetUOMMeasure(l.ProductUOMID, sColumn, typConnection)))
         End Function
 
         Public Function GetTotalItems(ByVal typConnection As clsConnectionVars) As Decimal
-            Return CustomerOrderLines.Sum(Function(l) LineQty(l, typConnection))
+            Return GetTotal("", typConnection)
         End Function
 
         Public Function GetTotalWeight(ByVal typConnection As clsConnectionVars) As Decimal
-            Return CustomerOrderLines.Sum(Function(l) LineQty(l, typConnection) * clsOrderFunctions.GetUOMMeasure(l.ProductUOMID, "Weight", typConnection))
+            Return GetTotal("Weight", typConnection)
         End Function
 
         Public Function GetTotalCubic(ByVal typConnection As clsConnectionVars) As Decimal
-            Return CustomerOrderLines.Sum(Function(l) LineQty(l, typConnection) * clsOrderFunctions.GetUOMMeasure(l.ProductUOMID, "Volume", typConnection))
+            Return GetTotal("Volume", typConnection)
         End Function
     End Class
 
@@ -298,6 +311,7 @@ Namespace DBStructure
         Public ChargeTypeID As Long
         Public ChargeZoneID As Long
         Public FinancialStatusID As Long
+        Public OperationalStatusID As Long
         Public SubTotal As Decimal
         Public TotalExtraCharges As Decimal
         Public Tax As Decimal
@@ -306,29 +320,36 @@ Namespace DBStructure
         Public StockOrderExtraCharges As cls_StockOrderExtraCharges() = New cls_StockOrderExtraCharges() {}
 
         ''' <summary>
-        ''' The quantity column that is charged: received once anything (on line iLine, or on any
-        ''' line when iLine is -1) has been received, else ordered.
+        ''' The quantity column that is charged: "QtyReceived" when the status lStatusID (-1 = the order's
+        ''' OperationalStatusID; a Param row) is flagged as received (FlagField1), else "QtyOrdered". An
+        ''' order without a status counts as received once any line has been received.
         ''' </summary>
-        Public Function StatusQuantity(ByVal typConnection As clsConnectionVars, Optional ByVal iLine As Integer = -1) As String
-            Dim lstLines As IEnumerable(Of cls_StockOrderLine) = If(StockOrderLines, New cls_StockOrderLine() {})
-            If iLine >= 0 AndAlso iLine < lstLines.Count Then lstLines = {StockOrderLines(iLine)}
-            Return If(lstLines.Any(Function(l) l.QtyReceived <> 0), "QtyReceived", "QtyOrdered")
+        Public Function StatusQuantity(ByVal typConnection As clsConnectionVars, Optional ByVal lStatusID As Long = -1) As String
+            If lStatusID = -1 Then lStatusID = OperationalStatusID
+            Dim bReceived As Boolean
+            If lStatusID = 0 Then
+                bReceived = StockOrderLines IsNot Nothing AndAlso StockOrderLines.Any(Function(l) l.QtyReceived <> 0)
+            Else
+                bReceived = clsOrderFunctions.IsStatusFlagged(lStatusID, typConnection)
+            End If
+            Return If(bReceived, "QtyReceived", "QtyOrdered")
         End Function
 
-        Private Function LineQty(ByVal typLine As cls_StockOrderLine, ByVal typConnection As clsConnectionVars) As Decimal
-            Return If(StatusQuantity(typConnection) = "QtyReceived", typLine.QtyReceived, typLine.QtyOrdered)
+        Private Function GetTotal(ByVal sColumn As String, ByVal typConnection As clsConnectionVars) As Decimal
+            Dim bReceived As Boolean = (StatusQuantity(typConnection) = "QtyReceived")
+            Return StockOrderLines.Sum(Function(l) If(bReceived, l.QtyReceived, l.QtyOrdered) * If(sColumn = "", 1D, clsOrderFunctions.GetUOMMeasure(l.ProductUOMID, sColumn, typConnection)))
         End Function
 
         Public Function GetTotalItems(ByVal typConnection As clsConnectionVars) As Decimal
-            Return StockOrderLines.Sum(Function(l) LineQty(l, typConnection))
+            Return GetTotal("", typConnection)
         End Function
 
         Public Function GetTotalWeight(ByVal typConnection As clsConnectionVars) As Decimal
-            Return StockOrderLines.Sum(Function(l) LineQty(l, typConnection) * clsOrderFunctions.GetUOMMeasure(l.ProductUOMID, "Weight", typConnection))
+            Return GetTotal("Weight", typConnection)
         End Function
 
         Public Function GetTotalCubic(ByVal typConnection As clsConnectionVars) As Decimal
-            Return StockOrderLines.Sum(Function(l) LineQty(l, typConnection) * clsOrderFunctions.GetUOMMeasure(l.ProductUOMID, "Volume", typConnection))
+            Return GetTotal("Volume", typConnection)
         End Function
     End Class
 
@@ -418,6 +439,12 @@ Namespace DBStructure
             Dim typZone As New cls_TMS_SubcontractorZone
             clsDocumentFunctions.PopulateFromRow(typZone, clsDocumentFunctions.FirstRow(clsDocumentFunctions.GetData(sSQL, typConnection, "GetSubcontractorZone", lAddressID, lSubcontractorID)))
             Return typZone
+        End Function
+
+        ''' <summary>Whether the status (a Param row) has FlagField1 set.</summary>
+        Friend Shared Function IsStatusFlagged(ByVal lStatusID As Long, ByVal typConnection As clsConnectionVars) As Boolean
+            Dim drRow As DataRow = clsDocumentFunctions.FirstRow(clsDocumentFunctions.GetData("SELECT FlagField1 FROM [Param] WHERE [ID] = @p0", typConnection, "IsStatusFlagged", lStatusID))
+            Return drRow IsNot Nothing AndAlso Not IsDBNull(drRow(0)) AndAlso Convert.ToInt64(drRow(0)) = YesNoType.Yes
         End Function
 
         Friend Shared Function GetPrincipal(ByVal lPrincipalID As Long, ByVal typConnection As clsConnectionVars) As cls_Principal

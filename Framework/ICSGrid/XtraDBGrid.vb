@@ -344,8 +344,7 @@ Namespace ICSGrid
                 SQL_Statement = "SELECT ID, Code, Description, NumField1 AS NumericValue FROM Param WHERE Param = %ParamName% AND Active = 1 %InnerSQL%"
                 SQLValues("%ParamName%") = ParamName
             ElseIf SQL_Statement = "" Then
-                dtDefinition = ReadDefinition("SELECT SQLStatement FROM GridDefinition WHERE GridName = @p0", sGridName)
-                If dtDefinition IsNot Nothing AndAlso dtDefinition.Rows.Count > 0 Then SQL_Statement = dtDefinition.Rows(0)("SQLStatement").ToString()
+                SQL_Statement = GetDefinitionSQL(dbcDatabase, chlHandler, sGridName)
             End If
             If AutoFillGridColumnInfo Then
                 dtDefinition = ReadDefinition("SELECT FieldName, HeaderText, ColWidth, Position, Alignment, FieldType, Format, ReadOnlyFlag, Visible" &
@@ -362,12 +361,41 @@ Namespace ICSGrid
         End Sub
 
         Private Function ReadDefinition(ByVal sSQL As String, ByVal sGridName As String) As DataTable
-            Dim dsDefinition As DataSet = _dbcDatabase.GetDataSet(sSQL, sGridName)
+            Return ReadDefinition(_dbcDatabase, _chlHandler, sSQL, sGridName)
+        End Function
+
+        Private Shared Function ReadDefinition(ByVal dbcDatabase As DBConnector.iDatabaseInterface, ByVal chlHandler As CentralHandlerLibrary.Handler,
+                                               ByVal sSQL As String, ByVal sGridName As String) As DataTable
+            Dim dsDefinition As DataSet = dbcDatabase.GetDataSet(sSQL, sGridName)
             If dsDefinition Is Nothing OrElse dsDefinition.Tables.Count = 0 Then
-                _chlHandler?.Err_Handler("XtraDBGrid.InitialiseGrid", _dbcDatabase.GetErrorException(), MsgBoxStyle.Critical)
+                chlHandler?.Err_Handler("XtraDBGrid.InitialiseGrid", dbcDatabase.GetErrorException(), MsgBoxStyle.Critical)
                 Return Nothing
             End If
             Return dsDefinition.Tables(0)
+        End Function
+
+        ''' <summary>The SQL of the grid definition named sGridName, "" when there is none.</summary>
+        Friend Shared Function GetDefinitionSQL(ByVal dbcDatabase As DBConnector.iDatabaseInterface, ByVal chlHandler As CentralHandlerLibrary.Handler,
+                                                ByVal sGridName As String) As String
+            Dim dtDefinition As DataTable = ReadDefinition(dbcDatabase, chlHandler, "SELECT SQLStatement FROM GridDefinition WHERE GridName = @p0", sGridName)
+            Return If(dtDefinition IsNot Nothing AndAlso dtDefinition.Rows.Count > 0, dtDefinition.Rows(0)("SQLStatement").ToString(), "")
+        End Function
+
+        ''' <summary>
+        ''' Puts the SQL variables (text) and the SQL values (bound parameters @p0, @p1 ... appended to
+        ''' lstValues) in place of their tokens.
+        ''' </summary>
+        Friend Shared Function ApplyTokens(ByVal sSQL As String, ByVal dicVariables As IDictionary(Of String, String),
+                                           ByVal dicValues As IDictionary(Of String, Object), ByVal lstValues As List(Of Object)) As String
+            For Each kvpToken As KeyValuePair(Of String, String) In dicVariables
+                sSQL = Replace(sSQL, kvpToken.Key, kvpToken.Value, , , CompareMethod.Text)
+            Next
+            For Each kvpValue As KeyValuePair(Of String, Object) In dicValues
+                If sSQL.IndexOf(kvpValue.Key, StringComparison.OrdinalIgnoreCase) < 0 Then Continue For
+                sSQL = Replace(sSQL, kvpValue.Key, "@p" & lstValues.Count, , , CompareMethod.Text)
+                lstValues.Add(If(kvpValue.Value, DBNull.Value))
+            Next
+            Return sSQL
         End Function
 
         ''' <summary>
@@ -381,16 +409,8 @@ Namespace ICSGrid
             If bKeepPosition AndAlso iOldRow >= 0 AndAlso DataRows.Table.Columns.Contains("ID") Then oKey = DataRows(iOldRow)("ID")
 
             Dim sWhere As String = If(QueryObject Is Nothing, "", QueryObject.Generate_Where())
-            Dim sSQL As String = SQL_Statement
-            For Each kvpToken As KeyValuePair(Of String, String) In _dicSQLVariables
-                sSQL = Replace(sSQL, kvpToken.Key, kvpToken.Value, , , CompareMethod.Text)
-            Next
             Dim lstValues As New List(Of Object)
-            For Each kvpValue As KeyValuePair(Of String, Object) In SQLValues
-                If sSQL.IndexOf(kvpValue.Key, StringComparison.OrdinalIgnoreCase) < 0 Then Continue For
-                sSQL = Replace(sSQL, kvpValue.Key, "@p" & lstValues.Count, , , CompareMethod.Text)
-                lstValues.Add(If(kvpValue.Value, DBNull.Value))
-            Next
+            Dim sSQL As String = ApplyTokens(SQL_Statement, _dicSQLVariables, SQLValues, lstValues)
             If sWhere.Trim() <> "" Then sSQL = "SELECT * FROM (" & sSQL & ") AS tblGrid WHERE " & sWhere
 
             Dim swTimer As Stopwatch = Stopwatch.StartNew()

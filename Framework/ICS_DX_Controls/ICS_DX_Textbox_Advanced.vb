@@ -3,7 +3,8 @@ Imports AdvancedTextBox
 Namespace ICS_DX_Controls
     ''' <summary>
     ''' The look-up box: it stands for one record (ID, Code, Description). Typed text is looked up by code,
-    ''' then by description, through the DetailsObject (or the Param rows of ParamName); when nothing matches
+    ''' then by description, through the DetailsObject (or the Param rows of ParamName, or the rows of the
+    ''' MenuName's listing); when nothing matches
     ''' exactly, or on browse, the listing of MenuName opens to pick the record. ID_Changed is raised when
     ''' the record changes.
     ''' </summary>
@@ -155,10 +156,11 @@ Namespace ICS_DX_Controls
             If DetailsObject IsNot Nothing Then
                 Return DetailsObject.GetDetails(lID, sCode, sDescription, SearchField1Value, SearchField2Value, eSearch, CentralHandler)
             End If
-            If ParamName = "" OrElse CentralHandler Is Nothing Then Return False
+            If CentralHandler Is Nothing Then Return False
+            Dim dbcDatabase As DBConnector.iDatabaseInterface = CentralHandler.DatabaseObject
+            If ParamName = "" Then Return FindListingRecord(dbcDatabase, lID, sCode, sDescription, eSearch)
 
             ' A Param record: by ID whatever its Active flag, by code or description only when active.
-            Dim dbcDatabase As DBConnector.iDatabaseInterface = CentralHandler.DatabaseObject
             Dim sSQL As String = "SELECT ID, Code, Description, NumField1 FROM Param WHERE Param = @p0"
             Dim oValue As Object
             Select Case eSearch
@@ -179,6 +181,36 @@ Namespace ICS_DX_Controls
             sCode = drParam("Code").ToString()
             sDescription = drParam("Description").ToString()
             NumericValue = Val(drParam("NumField1").ToString())
+            Return True
+        End Function
+
+        ''' <summary>The record among the rows of the MenuName's listing (its grid definition), by ID, Code or Description.</summary>
+        Private Function FindListingRecord(ByVal dbcDatabase As DBConnector.iDatabaseInterface, ByRef lID As Long, ByRef sCode As String,
+                                           ByRef sDescription As String, ByVal eSearch As eSearchField) As Boolean
+            If MenuName = "" Then Return False
+            Dim sSQL As String = ICSGrid.XtraDBGrid.GetDefinitionSQL(dbcDatabase, CentralHandler, MenuName)
+            If sSQL = "" Then Return False
+            Dim sInnerSQL As String = CStr(SearchCondition("INNERSQL") & "").Trim()
+            Dim lstValues As New List(Of Object)
+            sSQL = ICSGrid.XtraDBGrid.ApplyTokens(sSQL,
+                New Dictionary(Of String, String) From {{"%InnerSQL%", If(sInnerSQL = "", "", " AND (" & sInnerSQL & ")")}, {"%GenerateWhere%", ""}},
+                New Dictionary(Of String, Object) From {{"%SearchField1%", SearchField1Value}, {"%SearchField2%", SearchField2Value}}, lstValues)
+            Select Case eSearch
+                Case eSearchField.Code : sSQL = "SELECT * FROM (" & sSQL & ") AS tblLookup WHERE Code = @p" & lstValues.Count : lstValues.Add(sCode)
+                Case eSearchField.Description : sSQL = "SELECT * FROM (" & sSQL & ") AS tblLookup WHERE Description = @p" & lstValues.Count : lstValues.Add(sDescription)
+                Case Else : sSQL = "SELECT * FROM (" & sSQL & ") AS tblLookup WHERE ID = @p" & lstValues.Count : lstValues.Add(lID)
+            End Select
+            Dim dsFound As DataSet = dbcDatabase.GetDataSet(sSQL, lstValues.ToArray())
+            If dsFound Is Nothing OrElse dsFound.Tables.Count = 0 Then
+                CentralHandler.Err_Handler("ICS_DX_Textbox_Advanced.FindListingRecord", dbcDatabase.GetErrorException(), MsgBoxStyle.Critical)
+                Return False
+            End If
+            If dsFound.Tables(0).Rows.Count <> 1 Then Return False
+            Dim drFound As DataRow = dsFound.Tables(0).Rows(0)
+            lID = CLng(drFound("ID"))
+            sCode = drFound("Code").ToString()
+            sDescription = drFound("Description").ToString()
+            If drFound.Table.Columns.Contains("NumericValue") Then NumericValue = Val(drFound("NumericValue").ToString())
             Return True
         End Function
 

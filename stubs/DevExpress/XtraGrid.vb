@@ -71,7 +71,12 @@ Namespace DevExpress.XtraGrid
             If _dtCache IsNot drvRow.Row.Table OrElse _iCacheVersion <> iVersion Then
                 _dtCache = drvRow.Row.Table
                 _iCacheVersion = iVersion
-                _hsMatches = New HashSet(Of DataRow)(_dtCache.Select(_sExpression))
+                Try
+                    _hsMatches = New HashSet(Of DataRow)(_dtCache.Select(_sExpression))
+                Catch ex As Exception
+                    ' An expression the table cannot evaluate (unknown field, bad syntax) matches no row.
+                    _hsMatches = New HashSet(Of DataRow)
+                End Try
             End If
             Return _hsMatches.Contains(drvRow.Row)
         End Function
@@ -324,6 +329,11 @@ Namespace DevExpress.XtraGrid
         Protected Overrides Sub OnBindingContextChanged(e As EventArgs)
             MyBase.OnBindingContextChanged(e)
             View?.OnDataRefreshed()
+        End Sub
+
+        Protected Overrides Sub OnDataBindingComplete(e As DataGridViewBindingCompleteEventArgs)
+            MyBase.OnDataBindingComplete(e)
+            View?.OnGridRowsBound()
         End Sub
 
         Protected Overrides Sub OnCellFormatting(e As DataGridViewCellFormattingEventArgs)

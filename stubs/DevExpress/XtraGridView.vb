@@ -294,6 +294,7 @@ Namespace DevExpress.XtraGrid.Views.Grid
             RaiseEvent RowStyle(Me, New RowStyleEventArgs(e.RowIndex, apAppearance))
             If colColumn IsNot Nothing Then RaiseEvent RowCellStyle(Me, New RowCellStyleEventArgs(e.RowIndex, colColumn, GetRowCellValue(e.RowIndex, colColumn), apAppearance))
             apAppearance.ApplyTo(e.CellStyle)
+            ApplyFocusLook(e)
         End Sub
 
         Friend Sub OnRowClick(e As DataGridViewCellMouseEventArgs)

@@ -135,6 +135,7 @@ Namespace DevExpress.XtraGrid.Views.Base
         Private _blList As IBindingList
         Private _bSyncing As Boolean
         Private _bAutoColumns As Boolean
+        Private _bFocusPending As Boolean
         Private _bShownPending As Boolean
         Private _sActiveFilterString As String = ""
         Private _bActiveFilterEnabled As Boolean = True
@@ -364,7 +365,9 @@ Namespace DevExpress.XtraGrid.Views.Base
             Set(value As Integer)
                 If Not IsValidRowHandle(value) Then Exit Property
                 _iFocusedRow = value
-                If Grid IsNot Nothing AndAlso value < Grid.Rows.Count Then
+                ' Rows not shown yet: the grid focuses this row once it has them.
+                _bFocusPending = Grid Is Nothing OrElse value >= Grid.Rows.Count
+                If Not _bFocusPending Then
                     Dim iColumn As Integer = Grid.CurrentCellAddress.X
                     If iColumn < 0 OrElse Not Grid.Columns(iColumn).Visible Then iColumn = FirstVisibleGridColumn()
                     If iColumn >= 0 Then Grid.CurrentCell = Grid.Rows(value).Cells(iColumn)
@@ -390,6 +393,11 @@ Namespace DevExpress.XtraGrid.Views.Base
                 If iRow >= 0 AndAlso iRow < Grid.Rows.Count Then Grid.CurrentCell = Grid.Rows(iRow).Cells(value._dgcColumn.Index)
             End Set
         End Property
+
+        ''' <summary>The grid has made its rows: a row focused before that gets the focus now.</summary>
+        Friend Sub OnGridRowsBound()
+            If _bFocusPending AndAlso _iFocusedRow < Grid.Rows.Count Then FocusedRowHandle = _iFocusedRow
+        End Sub
 
         ''' <summary>Raises FocusedRowChanged when the focused row differs from the last one reported.</summary>
         Friend Sub CheckFocusedRowChanged()
@@ -447,7 +455,7 @@ Namespace DevExpress.XtraGrid.Views.Base
         Public Sub UpdateCurrentRow()
             CloseEditor()
             Dim drvRow As DataRowView = TryCast(GetRow(FocusedRowHandle), DataRowView)
-            If drvRow IsNot Nothing AndAlso drvRow.IsEdit Then drvRow.EndEdit()
+            If drvRow IsNot Nothing AndAlso (drvRow.IsEdit OrElse drvRow.IsNew) Then drvRow.EndEdit()
             If Grid IsNot Nothing AndAlso Grid.DataSource IsNot Nothing AndAlso Grid.BindingContext IsNot Nothing Then
                 Grid.BindingContext(Grid.DataSource, Grid.DataMember).EndCurrentEdit()
             End If
@@ -697,9 +705,7 @@ Namespace DevExpress.XtraGrid.Views.Base
                 .AllowUserToResizeColumns = _typOptionsCustomization.AllowColumnResizing
                 .AllowUserToResizeRows = _typOptionsCustomization.AllowRowSizing
                 .StandardTab = Not _typOptionsNavigation.UseTabKey
-                Dim bFocusLook As Boolean = _typOptionsSelection.EnableAppearanceFocusedRow OrElse _typOptionsSelection.EnableAppearanceFocusedCell
-                .DefaultCellStyle.SelectionBackColor = If(bFocusLook, SystemColors.Highlight, SystemColors.Window)
-                .DefaultCellStyle.SelectionForeColor = If(bFocusLook, SystemColors.HighlightText, SystemColors.ControlText)
+                .Invalidate()
             End With
             For Each colColumn As GridColumn In _colColumns
                 If colColumn._dgcColumn IsNot Nothing Then colColumn.OnChanged(False)
@@ -728,6 +734,17 @@ Namespace DevExpress.XtraGrid.Views.Base
                     sfcCondition.Appearance.ApplyTo(e.CellStyle)
                 End If
             Next
+        End Sub
+
+        ''' <summary>
+        ''' Without EnableAppearanceFocusedRow the focused row keeps its own look, all but the focused cell
+        ''' (while EnableAppearanceFocusedCell); rows selected by multi-selection stay marked.
+        ''' </summary>
+        Friend Sub ApplyFocusLook(e As DataGridViewCellFormattingEventArgs)
+            If _typOptionsSelection.EnableAppearanceFocusedRow OrElse _typOptionsSelection.MultiSelect Then Exit Sub
+            If _typOptionsSelection.EnableAppearanceFocusedCell AndAlso Grid.CurrentCellAddress = New Point(e.ColumnIndex, e.RowIndex) Then Exit Sub
+            e.CellStyle.SelectionBackColor = e.CellStyle.BackColor
+            e.CellStyle.SelectionForeColor = e.CellStyle.ForeColor
         End Sub
 
         Friend ReadOnly Property DataVersion As Integer

@@ -1,8 +1,6 @@
 ' Stands in for the SQL Server database server as its programs reach it: an ADO.NET provider
 ' (factory, connection, command, transaction, data adapter) whose commands carry T-SQL, run by
 ' TSqlSession on the SQLite file that the connection string names ("Data Source=/path/pricing.db").
-Imports System.Data.Common
-Imports Mono.Data.Sqlite
 
 Namespace SqlServer
 

@@ -1,6 +1,6 @@
 ' Stands in for the SQL Server database server: writes one statement or expression of T-SQL (parsed by
 ' ScriptDom) as the SQLite SQL that does the same, so that SQLite can run it.
-Imports System.Globalization
+
 Imports Microsoft.SqlServer.TransactSql.ScriptDom
 
 Namespace SqlServer

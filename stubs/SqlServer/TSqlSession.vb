@@ -1,10 +1,8 @@
 ' Stands in for the SQL Server database server: runs T-SQL batches (parsed by ScriptDom) on a SQLite
 ' database - statements one by one, variables, IF/WHILE, cursors, table variables, EXEC of procedures
 ' and of strings, and the CREATE TABLE/PROCEDURE/FUNCTION of the database's scripts.
-Imports System.Globalization
-Imports System.IO
+
 Imports Microsoft.SqlServer.TransactSql.ScriptDom
-Imports Mono.Data.Sqlite
 
 Namespace SqlServer
 
@@ -309,6 +307,7 @@ Namespace SqlServer
                     Case "DECIMAL", "NUMERIC", "MONEY", "SMALLMONEY" : sColumn &= "DECIMAL"
                     Case "FLOAT", "REAL" : sColumn &= "FLOAT"
                     Case "DATETIME", "DATE", "SMALLDATETIME", "DATETIME2" : sColumn &= "DATETIME"
+                    Case "VARBINARY", "BINARY", "IMAGE" : sColumn &= "BLOB"
                     Case Else
                         If Not IsCharTypeName(sType) Then Throw New NotSupportedException("Column type " & sType & " is not supported by the SQL Server stand-in.")
                         ' SQL Server's default collation ignores case.
@@ -318,6 +317,8 @@ Namespace SqlServer
                     sColumn &= " PRIMARY KEY AUTOINCREMENT"
                 ElseIf cdf.Constraints.OfType(Of UniqueConstraintDefinition).Any(Function(u) u.IsPrimaryKey) Then
                     sColumn &= " PRIMARY KEY"
+                ElseIf cdf.Constraints.OfType(Of UniqueConstraintDefinition).Any Then
+                    sColumn &= " UNIQUE"
                 End If
                 If cdf.Constraints.OfType(Of NullableConstraintDefinition).Any(Function(n) Not n.Nullable) Then sColumn &= " NOT NULL"
                 If cdf.DefaultConstraint IsNot Nothing Then sColumn &= " DEFAULT (" & New TSqlRenderer(Me, tscScope).Render(cdf.DefaultConstraint.Expression) & ")"
