@@ -241,7 +241,7 @@ Public Class clsTransportPricing_FuelDelivery
 			Else
 				eOverallMethod = Val(clsParamVar.GetEnum(typConnection, "CON_OVERALL_PRICING_METHOD", typDebtor.ConsignmentPricingMethod))
 			End If
-			sDecribeOverallPricingMethod = clsParamVar.GetValue(typConnection, "CON_OVERALL_PRICING_METHOD", , eOverallMethod)
+			sDecribeOverallPricingMethod = clsParamVar.GetValue(typConnection, "CON_OVERALL_PRICING_METHOD", ManageParameters.ReturnTypes.NumField1, CInt(eOverallMethod), ManageParameters.ReturnTypes.Description)
 
 		Catch ex As Exception
 			typConnection.chlHandler.Err_Handler(System.Reflection.MethodBase.GetCurrentMethod().Name, ex, MsgBoxStyle.Critical)

@@ -44,7 +44,7 @@ Namespace AdvancedSearch
                                                                       .Anchor = AnchorStyles.Top Or AnchorStyles.Right}
         Protected Friend WithEvents dgListing As New ICSGrid.XtraDBGrid With {.Location = New Point(8, 96), .Size = New Size(821, 356), .ReadOnly = True,
                                                                               .SelectFullRow = True, .Anchor = AnchorStyles.Top Or AnchorStyles.Bottom Or AnchorStyles.Left Or AnchorStyles.Right}
-        Protected Friend WithEvents pnButtons As New ICS_DX_Panel With {.Dock = DockStyle.Bottom, .Height = 40}
+        Protected Friend WithEvents pnButtons As New ICS_DX_Panel With {.Size = New Size(837, 40), .Dock = DockStyle.Bottom}
         Protected Friend WithEvents btnSelect As New ICS_DX_Button With {.Text = "Select", .Location = New Point(527, 8), .Size = New Size(75, 25), .Anchor = AnchorStyles.Top Or AnchorStyles.Right}
         Protected Friend WithEvents btnExport As New ICS_DX_Button With {.Text = "Export", .Location = New Point(604, 8), .Size = New Size(75, 25), .Anchor = AnchorStyles.Top Or AnchorStyles.Right}
         Protected Friend WithEvents btnReport As New ICS_DX_Button With {.Text = "Report", .Location = New Point(681, 8), .Size = New Size(75, 25), .Anchor = AnchorStyles.Top Or AnchorStyles.Right}

@@ -53,15 +53,22 @@ Namespace CommonLibrary
 
         ''' <summary>A money amount with at least iMinDecimals and at most iMaxDecimals decimals (currency sign, group separators).</summary>
         Public Function FormatCurrency(ByVal decValue As Decimal, ByVal iMinDecimals As Integer, ByVal iMaxDecimals As Integer) As String
-            Return Globalization.NumberFormatInfo.CurrentInfo.CurrencySymbol & FormatQuantity(decValue, 1, iMinDecimals, iMaxDecimals)
+            Return If(decValue < 0, "-", "") & Globalization.NumberFormatInfo.CurrentInfo.CurrencySymbol & NumberText(Math.Abs(decValue), iMinDecimals, iMaxDecimals)
         End Function
 
-        ''' <summary>A number with group separators, at least iMinIntegers integer digits and iMinDecimals to iMaxDecimals decimals.</summary>
-        Public Function FormatQuantity(ByVal decValue As Decimal, ByVal iMinIntegers As Integer, ByVal iMinDecimals As Integer, ByVal iMaxDecimals As Integer) As String
-            Dim sFormat As String = If(iMinIntegers <= 0, "#,###", "#,##" & New String("0"c, iMinIntegers))
-            If iMaxDecimals > 0 Then sFormat &= "." & New String("0"c, Math.Min(iMinDecimals, iMaxDecimals)) & New String("#"c, Math.Max(iMaxDecimals - iMinDecimals, 0))
-            Dim sResult As String = RoundNumber(decValue, Math.Max(iMaxDecimals, 0)).ToString(sFormat)
-            Return If(sResult = "", "0", sResult)
+        ''' <summary>A quantity: a whole number with iWholeDecimals decimals, any other with iMinDecimals to iMaxDecimals.</summary>
+        Public Function FormatQuantity(ByVal decValue As Decimal, ByVal iWholeDecimals As Integer, ByVal iMinDecimals As Integer, ByVal iMaxDecimals As Integer) As String
+            Dim decRounded As Decimal = RoundNumber(decValue, Math.Max(iMaxDecimals, 0))
+            If decRounded = Math.Truncate(decRounded) Then Return NumberText(decRounded, iWholeDecimals, iWholeDecimals)
+            Return NumberText(decRounded, iMinDecimals, iMaxDecimals)
+        End Function
+
+        ''' <summary>A number with group separators and iMinDecimals to iMaxDecimals decimals.</summary>
+        Private Function NumberText(ByVal decValue As Decimal, ByVal iMinDecimals As Integer, ByVal iMaxDecimals As Integer) As String
+            iMaxDecimals = Math.Max(iMaxDecimals, 0)
+            iMinDecimals = Math.Max(Math.Min(iMinDecimals, iMaxDecimals), 0)
+            Dim sFormat As String = "#,##0" & If(iMaxDecimals > 0, "." & New String("0"c, iMinDecimals) & New String("#"c, iMaxDecimals - iMinDecimals), "")
+            Return RoundNumber(decValue, iMaxDecimals).ToString(sFormat)
         End Function
 #End Region
 

@@ -144,11 +144,14 @@ Namespace DBStructure
             Return ""
         End Function
 
-        ''' <summary>One column of the row found by eSearchBy = oSearchValue (default: the row's ID).</summary>
-        Public Shared Function GetValue(ByVal typConnection As clsConnectionVars, ByVal sParam As String, ByVal eSearchBy As [Enum], ByVal oSearchValue As Object, Optional ByVal eReturn As [Enum] = Nothing, Optional ByVal bActiveOnly As Boolean = False, Optional ByVal bShowError As Boolean = False) As String
+        ''' <summary>
+        ''' One column (eReturn, default the ID) of the row found by eSearchBy = oSearchValue; without
+        ''' eSearchBy the row is found by its enum value (NumField1).
+        ''' </summary>
+        Public Shared Function GetValue(ByVal typConnection As clsConnectionVars, ByVal sParam As String, Optional ByVal eSearchBy As [Enum] = Nothing, Optional ByVal oSearchValue As Object = Nothing, Optional ByVal eReturn As [Enum] = Nothing, Optional ByVal bActiveOnly As Boolean = False, Optional ByVal bShowError As Boolean = False) As String
             Try
                 Dim sColumn As String = ParamColumn(eReturn)
-                Return ColumnText(FindRow(typConnection, sParam, ParamColumn(eSearchBy), oSearchValue, bActiveOnly, bShowError), sColumn)
+                Return ColumnText(FindRow(typConnection, sParam, If(eSearchBy Is Nothing, "NumField1", ParamColumn(eSearchBy)), oSearchValue, bActiveOnly, bShowError), sColumn)
             Catch ex As Exception
                 typConnection.chlHandler.Err_Handler(Reflection.MethodBase.GetCurrentMethod.Name, ex)
             End Try

@@ -24,6 +24,7 @@ Namespace ICSGrid
         Friend ReadOnly SQLValues As New Dictionary(Of String, Object)(StringComparer.OrdinalIgnoreCase)
         Private ReadOnly _dicColourValues As New Dictionary(Of String, Color)
         Private _mnuGrid As ContextMenuStrip
+        Private ReadOnly _dicMenuActions As New Dictionary(Of ToolStripItem, Action)
 
         Public ReadOnly Property TableStyles As GridTableStyleCollection
         Public Property GridColumnInfo As TB_GridColumnInfoType()
@@ -441,7 +442,7 @@ Namespace ICSGrid
                               ByVal hdlClick As DevExpress.XtraBars.ItemClickEventHandler, ByVal bBeginGroup As Boolean,
                               ByVal sShortcutKeys As String, ByVal bCheckOnClick As Boolean)
             Dim itmMenu As ToolStripItem = NewMenuItem(sCaption, sMenuName, sSecurityKey, bVisible, bBeginGroup, sShortcutKeys, bCheckOnClick)
-            If hdlClick IsNot Nothing Then AddHandler itmMenu.Click, Sub(oSender, e) hdlClick.Invoke(oSender, New DevExpress.XtraBars.ItemClickEventArgs(Nothing, Nothing))
+            If hdlClick IsNot Nothing Then SetMenuAction(itmMenu, Sub() hdlClick.Invoke(itmMenu, New DevExpress.XtraBars.ItemClickEventArgs(itmMenu, Nothing)))
         End Sub
 
         ''' <summary>
@@ -453,7 +454,12 @@ Namespace ICSGrid
                               ByVal sKeyField As String, ByVal bRefreshAfter As Boolean, ByVal bBeginGroup As Boolean,
                               ByVal sShortcutKeys As String, ByVal bCheckOnClick As Boolean)
             Dim itmMenu As ToolStripItem = NewMenuItem(sCaption, sMenuName, sSecurityKey, bVisible, bBeginGroup, sShortcutKeys, bCheckOnClick)
-            If sCaption <> "-" Then AddHandler itmMenu.Click, Sub() OpenMenuForm(sMenuName, sKeyField, bRefreshAfter)
+            If sCaption <> "-" Then SetMenuAction(itmMenu, Sub() OpenMenuForm(sMenuName, sKeyField, bRefreshAfter))
+        End Sub
+
+        Private Sub SetMenuAction(ByVal itmMenu As ToolStripItem, ByVal actClick As Action)
+            _dicMenuActions(itmMenu) = actClick
+            AddHandler itmMenu.Click, Sub() actClick()
         End Sub
 
         Private Function NewMenuItem(ByVal sCaption As String, ByVal sMenuName As String, ByVal sSecurityKey As String, ByVal bVisible As Boolean,
@@ -503,9 +509,9 @@ Namespace ICSGrid
             If _mnuGrid Is Nothing OrElse CurrentRowIndex < 0 Then Return False
             OnMenuOpening(_mnuGrid, New System.ComponentModel.CancelEventArgs)
             Dim itmFirst As ToolStripItem = _mnuGrid.Items.Cast(Of ToolStripItem).FirstOrDefault(
-                Function(itm) TypeOf itm Is ToolStripMenuItem AndAlso itm.Visible AndAlso itm.Enabled)
+                Function(itm) itm.Available AndAlso itm.Enabled AndAlso _dicMenuActions.ContainsKey(itm))
             If itmFirst Is Nothing Then Return False
-            itmFirst.PerformClick()
+            _dicMenuActions(itmFirst).Invoke()
             Return True
         End Function
 

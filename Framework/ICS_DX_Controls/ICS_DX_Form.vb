@@ -15,6 +15,10 @@ Namespace ICS_DX_Controls
         Private _eTheme As enumTheme = enumTheme.Blue
         Private ReadOnly _cmlFunction As New CommonLibrary.CommonFunctions
 
+        Public Sub New()
+            Theme = enumTheme.Blue
+        End Sub
+
         Public Property Theme As enumTheme
             Get
                 Return _eTheme

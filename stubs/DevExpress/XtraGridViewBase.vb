@@ -136,6 +136,9 @@ Namespace DevExpress.XtraGrid.Views.Base
         Private _bSyncing As Boolean
         Private _bAutoColumns As Boolean
         Private _bFocusPending As Boolean
+        Private _bFocusDeferred As Boolean
+        Private _colFocusPending As GridColumn
+        Private _iPosting As Integer
         Private _bShownPending As Boolean
         Private _sActiveFilterString As String = ""
         Private _bActiveFilterEnabled As Boolean = True
@@ -359,40 +362,61 @@ Namespace DevExpress.XtraGrid.Views.Base
         Public Property FocusedRowHandle As Integer
             Get
                 If RowCount = 0 Then Return GridControl.InvalidRowHandle
-                If Grid IsNot Nothing AndAlso Grid.CurrentCellAddress.Y >= 0 Then Return Grid.CurrentCellAddress.Y
+                If Not _bFocusDeferred AndAlso Grid IsNot Nothing AndAlso Grid.CurrentCellAddress.Y >= 0 Then Return Grid.CurrentCellAddress.Y
                 Return Math.Min(Math.Max(_iFocusedRow, 0), RowCount - 1)
             End Get
             Set(value As Integer)
                 If Not IsValidRowHandle(value) Then Exit Property
-                _iFocusedRow = value
-                ' Rows not shown yet: the grid focuses this row once it has them.
-                _bFocusPending = Grid Is Nothing OrElse value >= Grid.Rows.Count
-                If Not _bFocusPending Then
-                    Dim iColumn As Integer = Grid.CurrentCellAddress.X
-                    If iColumn < 0 OrElse Not Grid.Columns(iColumn).Visible Then iColumn = FirstVisibleGridColumn()
-                    If iColumn >= 0 Then Grid.CurrentCell = Grid.Rows(value).Cells(iColumn)
-                End If
-                CheckFocusedRowChanged()
+                SetFocusedCell(value, _colFocusPending)
             End Set
         End Property
+
+        ''' <summary>The column of the focused cell (the first shown column when no cell is focused).</summary>
+        Public Property FocusedColumn As GridColumn
+            Get
+                If _colFocusPending IsNot Nothing Then Return _colFocusPending
+                If Grid IsNot Nothing AndAlso Grid.CurrentCell IsNot Nothing Then Return TryCast(Grid.CurrentCell.OwningColumn.Tag, GridColumn)
+                Return VisibleColumns.FirstOrDefault()
+            End Get
+            Set(value As GridColumn)
+                If value Is Nothing OrElse Not value.Visible OrElse Grid Is Nothing Then Exit Property
+                SetFocusedCell(FocusedRowHandle, value)
+            End Set
+        End Property
+
+        ''' <summary>
+        ''' Focuses a cell. Rows the grid has not made yet are focused once it has them; while the grid posts
+        ''' a cell value (inside CellValueChanged) the move waits until the post is over, as the grid cannot
+        ''' move its current cell then.
+        ''' </summary>
+        Private Sub SetFocusedCell(iRow As Integer, colColumn As GridColumn)
+            _iFocusedRow = iRow
+            _bFocusPending = Grid Is Nothing OrElse iRow < 0 OrElse iRow >= Grid.Rows.Count
+            If Not _bFocusPending Then
+                If _iPosting > 0 AndAlso Grid.IsHandleCreated Then
+                    _colFocusPending = colColumn
+                    If Not _bFocusDeferred Then Grid.BeginInvoke(New MethodInvoker(AddressOf ApplyDeferredFocus))
+                    _bFocusDeferred = True
+                    Exit Sub
+                End If
+                Dim iColumn As Integer = If(colColumn Is Nothing OrElse colColumn._dgcColumn Is Nothing OrElse colColumn._dgcColumn.DataGridView IsNot Grid, Grid.CurrentCellAddress.X, colColumn._dgcColumn.Index)
+                If iColumn < 0 OrElse Not Grid.Columns(iColumn).Visible Then iColumn = FirstVisibleGridColumn()
+                _colFocusPending = Nothing
+                If iColumn >= 0 Then Grid.CurrentCell = Grid.Rows(iRow).Cells(iColumn)
+            End If
+            CheckFocusedRowChanged()
+        End Sub
+
+        Private Sub ApplyDeferredFocus()
+            If Not _bFocusDeferred Then Exit Sub
+            _bFocusDeferred = False
+            If _iFocusedRow < RowCount Then SetFocusedCell(_iFocusedRow, _colFocusPending)
+        End Sub
 
         Private Function FirstVisibleGridColumn() As Integer
             Dim dgcFirst As DataGridViewColumn = Grid.Columns.GetFirstColumn(DataGridViewElementStates.Visible)
             Return If(dgcFirst Is Nothing, -1, dgcFirst.Index)
         End Function
-
-        ''' <summary>The column of the focused cell (the first shown column when no cell is focused).</summary>
-        Public Property FocusedColumn As GridColumn
-            Get
-                If Grid IsNot Nothing AndAlso Grid.CurrentCell IsNot Nothing Then Return TryCast(Grid.CurrentCell.OwningColumn.Tag, GridColumn)
-                Return VisibleColumns.FirstOrDefault()
-            End Get
-            Set(value As GridColumn)
-                If value Is Nothing OrElse value._dgcColumn Is Nothing OrElse Not value.Visible OrElse Grid Is Nothing Then Exit Property
-                Dim iRow As Integer = FocusedRowHandle
-                If iRow >= 0 AndAlso iRow < Grid.Rows.Count Then Grid.CurrentCell = Grid.Rows(iRow).Cells(value._dgcColumn.Index)
-            End Set
-        End Property
 
         ''' <summary>The grid has made its rows: a row focused before that gets the focus now.</summary>
         Friend Sub OnGridRowsBound()
@@ -441,14 +465,19 @@ Namespace DevExpress.XtraGrid.Views.Base
 
         ''' <summary>Opens the editor of the focused cell.</summary>
         Public Sub ShowEditor()
-            If Grid Is Nothing OrElse Grid.CurrentCell Is Nothing Then Exit Sub
+            If Grid Is Nothing Then Exit Sub
+            If (_iPosting > 0 OrElse _bFocusDeferred) AndAlso Grid.IsHandleCreated Then
+                Grid.BeginInvoke(New MethodInvoker(AddressOf ShowEditor))
+                Exit Sub
+            End If
+            If Grid.CurrentCell Is Nothing Then Exit Sub
             Grid.BeginEdit(True)
             RaiseShownEditor()
         End Sub
 
         ''' <summary>Posts the editor's value to the row and closes the editor.</summary>
         Public Sub CloseEditor()
-            If Grid IsNot Nothing AndAlso Grid.IsCurrentCellInEditMode Then Grid.EndEdit()
+            If _iPosting = 0 AndAlso Grid IsNot Nothing AndAlso Grid.IsCurrentCellInEditMode Then Grid.EndEdit()
         End Sub
 
         ''' <summary>Closes the editor and ends the row's edit, so its values reach the data source.</summary>
@@ -495,7 +524,12 @@ Namespace DevExpress.XtraGrid.Views.Base
                 chkEditor.CheckState = riCheck.GetCheckState(oValue)
                 riCheck.RaiseCheckedChanged(chkEditor)
             End If
-            RaiseEvent CellValueChanged(Me, New CellValueChangedEventArgs(iRow, colColumn, oValue))
+            _iPosting += 1
+            Try
+                RaiseEvent CellValueChanged(Me, New CellValueChangedEventArgs(iRow, colColumn, oValue))
+            Finally
+                _iPosting -= 1
+            End Try
         End Sub
 
         ''' <summary>Draws a check editor's cell: the check box in the state its value stands for.</summary>
