@@ -41,12 +41,12 @@ Public Class clsCommodityFunction
             ' looked up fresh. sCommodityCode is left untouched in that case.
             If Not lCommodityID = lCommodity_Temp Then
                 typCommodityChargeDetail.ChargeableCommodityID = lCommodity_Temp
-                typCommodityChargeDetail.ChargeableCommodityCode = typCommodityVar.GetCommodity(lCommodity_Temp, ManageParameters.ReturnTypes.Code)
+                typCommodityChargeDetail.ChargeableCommodityCode = typCommodityVar.GetCommodity(lCommodity_Temp, ManageParameters.ReturnTypes.CODE)
             Else
                 typCommodityChargeDetail.ChargeableCommodityID = lCommodityID
 
                 If sCommodityCode = "" Then
-                    sCommodityCode = typCommodityVar.GetCommodity(lCommodity_Temp, ManageParameters.ReturnTypes.Code)
+                    sCommodityCode = typCommodityVar.GetCommodity(lCommodity_Temp, ManageParameters.ReturnTypes.CODE)
                 End If
 
                 typCommodityChargeDetail.ChargeableCommodityCode = sCommodityCode

@@ -29,7 +29,7 @@ Namespace Pricing
             Dim typResults As New cls_PricingHeader
             Try
                 Select Case typConnection.chlHandler.DatabaseObject.DatasetIsEmpty(dtsDataset)
-                    Case DBConnector.TrueFalseErrorType.False
+                    Case DBConnector.TrueFalseErrorType.FALSE
                         ' lRow is narrowed with CInt. A row index outside the table throws, is
                         ' reported by the Catch, and leaves the header partly filled.
                         With dtsDataset.Tables(0).Rows(CInt(lRow))
@@ -68,7 +68,7 @@ Namespace Pricing
                             End If
                             typResults.PricingTypeID = CType(.Item("PricingTypeID"), Long)
                         End With
-                    Case DBConnector.TrueFalseErrorType.Error
+                    Case DBConnector.TrueFalseErrorType.ERROR
                         typConnection.chlHandler.Err_Handler(Reflection.MethodBase.GetCurrentMethod().Name, typConnection.chlHandler.DatabaseObject.GetErrorException(), MsgBoxStyle.Critical)
                 End Select
             Catch ex As Exception
@@ -664,7 +664,7 @@ Namespace Pricing
                 typPriceHeader.PricingEffectiveDate.QuantityBreak.Clear()
 
                 Select Case typConnection.chlHandler.DatabaseObject.DatasetIsEmpty(dtsResults)
-                    Case DBConnector.TrueFalseErrorType.False
+                    Case DBConnector.TrueFalseErrorType.FALSE
                         tblPricing = dtsResults.Tables(0)
                         ' Only the first row's header ID and LastUpdated are used, while
                         ' Populate_PricingEffectiveDate is given the whole dataset.
@@ -673,7 +673,7 @@ Namespace Pricing
                         typPriceHeader.PricingEffectiveDate = clsPricingEffectiveDate.Populate_PricingEffectiveDate(dtsResults, typConnection)
                         tblPricing = Nothing
 
-                    Case DBConnector.TrueFalseErrorType.Error
+                    Case DBConnector.TrueFalseErrorType.ERROR
                         typConnection.chlHandler.Err_Handler(Reflection.MethodBase.GetCurrentMethod().Name, typConnection.chlHandler.DatabaseObject.GetErrorException(), MsgBoxStyle.Critical)
 
                     ' The empty result resets IDs and values but keeps the header dimensions and
@@ -689,7 +689,7 @@ Namespace Pricing
                         typPriceHeader.PricingEffectiveDate.ID = 0
                         ' Unlike GetPricingDetail_WithPricingEffectiveDateID, SupplierID and
                         ' ClaimAmount are not reset here.
-                        typPriceHeader.PricingEffectiveDate.Active = DBConnector.YesNoType.Yes
+                        typPriceHeader.PricingEffectiveDate.Active = DBConnector.YesNoType.YES
                 End Select
             Catch ex As Exception
                 typConnection.chlHandler.Err_Handler(Reflection.MethodBase.GetCurrentMethod().Name, ex, MsgBoxStyle.Critical)
@@ -721,14 +721,14 @@ Namespace Pricing
                 typPriceHeader.PricingEffectiveDate.QuantityBreak.Clear()
 
                 Select Case typConnection.chlHandler.DatabaseObject.DatasetIsEmpty(dtsResults)
-                    Case DBConnector.TrueFalseErrorType.False
+                    Case DBConnector.TrueFalseErrorType.FALSE
                         tblPricing = dtsResults.Tables(0)
                         typPriceHeader.ID = CType(tblPricing.Rows(0).Item("PricingHeaderID"), Long)
                         typPriceHeader.LastUpdated = CType(tblPricing.Rows(0).Item("LastUpdated"), Date)
                         typPriceHeader.PricingEffectiveDate = clsPricingEffectiveDate.Populate_PricingEffectiveDate(dtsResults, typConnection)
                         tblPricing = Nothing
 
-                    Case DBConnector.TrueFalseErrorType.Error
+                    Case DBConnector.TrueFalseErrorType.ERROR
                         typConnection.chlHandler.Err_Handler(Reflection.MethodBase.GetCurrentMethod().Name, typConnection.chlHandler.DatabaseObject.GetErrorException(), MsgBoxStyle.Critical)
 
                     Case Else
@@ -739,7 +739,7 @@ Namespace Pricing
                         typPriceHeader.PricingEffectiveDate.EndDate = Nothing
                         typPriceHeader.PricingEffectiveDate.ReviewDate = Nothing
                         typPriceHeader.PricingEffectiveDate.ID = 0
-                        typPriceHeader.PricingEffectiveDate.Active = DBConnector.YesNoType.Yes
+                        typPriceHeader.PricingEffectiveDate.Active = DBConnector.YesNoType.YES
                         typPriceHeader.PricingEffectiveDate.SupplierID = 0
                         typPriceHeader.PricingEffectiveDate.ClaimAmount = 0
                 End Select
@@ -778,7 +778,7 @@ Namespace Pricing
                 Dim typDBConnection As DBConnector.iDatabaseInterface = typConnection.chlHandler.DatabaseObject
                 dtsResults = typDBConnection.GetDataSet(sSQLString)
                 Select Case typDBConnection.DatasetIsEmpty(dtsResults)
-                    Case DBConnector.TrueFalseErrorType.False
+                    Case DBConnector.TrueFalseErrorType.FALSE
 
                         'update typPricing with values found
                         lPricingHeaderID = CType(dtsResults.Tables(0).Rows(0).Item("PricingHeaderID"), Long)
@@ -788,7 +788,7 @@ Namespace Pricing
                         typPricing.Pricing.PricingEffectiveDate.ID = lPricingEffectiveDateID
                         bResults = True
 
-                    Case DBConnector.TrueFalseErrorType.Error
+                    Case DBConnector.TrueFalseErrorType.ERROR
                         typConnection.chlHandler.Err_Handler(Reflection.MethodBase.GetCurrentMethod().Name, typDBConnection.GetErrorException(), MsgBoxStyle.Critical)
                         ' A query error also returns True, so callers prompt as they would for an
                         ' existing price. The IDs are left unchanged in that case.
@@ -835,12 +835,12 @@ Namespace Pricing
                 Dim typDBConnection As DBConnector.iDatabaseInterface = typConnection.chlHandler.DatabaseObject
                 dtsResults = typDBConnection.GetDataSet(sSQLString)
                 Select Case typDBConnection.DatasetIsEmpty(dtsResults)
-                    Case DBConnector.TrueFalseErrorType.False
+                    Case DBConnector.TrueFalseErrorType.FALSE
                         ' Val of an empty string is 0, so a NULL result counts as no overlap. Any
                         ' value above 0 counts as an overlap.
                         bResults = (Val(dtsResults.Tables(0).Rows(0).Item("ID").ToString) > 0)
 
-                    Case DBConnector.TrueFalseErrorType.Error
+                    Case DBConnector.TrueFalseErrorType.ERROR
                         typConnection.chlHandler.Err_Handler(Reflection.MethodBase.GetCurrentMethod().Name, typDBConnection.GetErrorException(), MsgBoxStyle.Critical)
 
                 End Select
@@ -906,10 +906,10 @@ Namespace Pricing
                 Dim typDBConnection As DBConnector.iDatabaseInterface = typConnection.chlHandler.DatabaseObject
                 dtsResults = typDBConnection.GetDataSet(sSQLString)
                 Select Case typDBConnection.DatasetIsEmpty(dtsResults)
-                    Case DBConnector.TrueFalseErrorType.False
+                    Case DBConnector.TrueFalseErrorType.FALSE
                         Return CType(dtsResults.Tables(0).Rows(0).Item("ID"), Long)
 
-                    Case DBConnector.TrueFalseErrorType.Error
+                    Case DBConnector.TrueFalseErrorType.ERROR
                         typConnection.chlHandler.Err_Handler(Reflection.MethodBase.GetCurrentMethod().Name, typDBConnection.GetErrorException(), MsgBoxStyle.Critical)
 
                 End Select
@@ -938,13 +938,13 @@ Namespace Pricing
                 Dim typDBConnection As DBConnector.iDatabaseInterface = typConnection.chlHandler.DatabaseObject
                 dtsResults = typDBConnection.GetDataSet(sSQLString)
                 Select Case typDBConnection.DatasetIsEmpty(dtsResults)
-                    Case DBConnector.TrueFalseErrorType.False
+                    Case DBConnector.TrueFalseErrorType.FALSE
                         ' The ID column here comes from PED.*, so this returns the
                         ' PricingEffectiveDate ID of the first match, not the header ID. The
                         ' header ID would be in PricingHeaderID.
                         Return CType(dtsResults.Tables(0).Rows(0).Item("ID"), Long)
 
-                    Case DBConnector.TrueFalseErrorType.Error
+                    Case DBConnector.TrueFalseErrorType.ERROR
                         typConnection.chlHandler.Err_Handler(Reflection.MethodBase.GetCurrentMethod().Name, typDBConnection.GetErrorException(), MsgBoxStyle.Critical)
 
                 End Select
@@ -997,7 +997,7 @@ Namespace Pricing
             ' Returns TRUE with typResult holding the breaks. Returns FALSE with an empty array
             ' when no effective date is found or breaks are off for the code, and ERROR after an
             ' exception.
-            Dim bResults As DBConnector.TrueFalseErrorType = DBConnector.TrueFalseErrorType.True
+            Dim bResults As DBConnector.TrueFalseErrorType = DBConnector.TrueFalseErrorType.TRUE
             Try
                 Dim typFlagCode As New ManageParameters.cls_Param
                 Dim typPED As cls_PricingEffectiveDate
@@ -1016,7 +1016,7 @@ Namespace Pricing
                 typPED = clsPricingEffectiveDate.GetPricingEffectiveDate(typPricingSearch, typConnection)
 
                 If typPED.ID < 1 Or typFlagCode.FlagField1 = 0 Then
-                    bResults = DBConnector.TrueFalseErrorType.False
+                    bResults = DBConnector.TrueFalseErrorType.FALSE
                     Return bResults
                 End If
 
@@ -1027,7 +1027,7 @@ Namespace Pricing
 
             Catch ex As Exception
                 typConnection.chlHandler.Err_Handler(Reflection.MethodBase.GetCurrentMethod().Name, ex, MsgBoxStyle.Critical)
-                bResults = DBConnector.TrueFalseErrorType.Error
+                bResults = DBConnector.TrueFalseErrorType.ERROR
             End Try
             Return bResults
         End Function
@@ -1039,7 +1039,7 @@ Namespace Pricing
             ' The effective date comes from the GetDebtorPricingHeader table function. It receives
             ' only the code, the twelve table IDs and SearchDate, with no table type IDs;
             ' arguments are positional, so their order must match the function.
-            Dim bResults As DBConnector.TrueFalseErrorType = DBConnector.TrueFalseErrorType.True
+            Dim bResults As DBConnector.TrueFalseErrorType = DBConnector.TrueFalseErrorType.TRUE
             Try
                 Dim typFlagCode As New ManageParameters.cls_Param
                 Dim typPED As cls_PricingEffectiveDate
@@ -1076,7 +1076,7 @@ Namespace Pricing
                 typPED = clsPricingEffectiveDate.Populate_PricingEffectiveDate(typConnection.dbcConnector.GetDataSet(sSQLString), typConnection)
 
                 If typPED.ID < 1 Or typFlagCode.FlagField1 = 0 Then
-                    bResults = DBConnector.TrueFalseErrorType.False
+                    bResults = DBConnector.TrueFalseErrorType.FALSE
                     Return bResults
                 End If
 
@@ -1090,7 +1090,7 @@ Namespace Pricing
 
             Catch ex As Exception
                 typConnection.chlHandler.Err_Handler(Reflection.MethodBase.GetCurrentMethod().Name, ex, MsgBoxStyle.Critical)
-                bResults = DBConnector.TrueFalseErrorType.Error
+                bResults = DBConnector.TrueFalseErrorType.ERROR
             End Try
             Return bResults
         End Function
@@ -1108,14 +1108,14 @@ Namespace Pricing
         Public Shared Function GetPricingValues(ByRef typPricingSearch As cls_PricingSearch, typConnection As DBStructure.clsConnectionVars) As DBConnector.TrueFalseErrorType
             ' Wrapper that discards the header found. bResults is returned only after an
             ' exception, since the Try returns directly.
-            Dim bResults As DBConnector.TrueFalseErrorType = DBConnector.TrueFalseErrorType.True
+            Dim bResults As DBConnector.TrueFalseErrorType = DBConnector.TrueFalseErrorType.TRUE
             Try
                 Dim typOtherPriceHeader As New cls_PricingHeader
                 Return GetPricingValues(typPricingSearch, typOtherPriceHeader, typConnection)
 
             Catch ex As Exception
                 typConnection.chlHandler.Err_Handler(Reflection.MethodBase.GetCurrentMethod().Name, ex, MsgBoxStyle.Critical)
-                bResults = DBConnector.TrueFalseErrorType.Error
+                bResults = DBConnector.TrueFalseErrorType.ERROR
             End Try
             Return bResults
         End Function
@@ -1136,7 +1136,7 @@ Namespace Pricing
             ' Returns TRUE when a value was set. Returns FALSE when no effective date exists, or
             ' when breaks are on and no break covers SearchQuantity; in that second case
             ' CopyFoundValues has still updated the search object.
-            Dim bResults As DBConnector.TrueFalseErrorType = DBConnector.TrueFalseErrorType.True
+            Dim bResults As DBConnector.TrueFalseErrorType = DBConnector.TrueFalseErrorType.TRUE
             Try
                 Dim typFlagCode As New ManageParameters.cls_Param
                 Dim typPED As cls_PricingEffectiveDate
@@ -1147,7 +1147,7 @@ Namespace Pricing
                 If typPricingSearch.IsQuantityBreak = ICSControls.BooleanFlags.None Then
                     ' Only FlagField1 = 1 turns breaks on here. GetPricingValues_QtyBreak instead
                     ' treats any non-zero flag as on.
-                    bIsQuantityBreak = (DBStructure.clsParamVar.GetClass(typConnection, "PRICING_CODE", icsEnums.CodeFlagFields.FLAG1, typPricingSearch.PricingCodeID).FlagField1 = 1)
+                    bIsQuantityBreak = (DBStructure.clsParamVar.GetClass(typConnection, "PRICING_CODE", typPricingSearch.PricingCodeID).FlagField1 = 1)
                 Else
                     ' Only CheckState.Checked turns breaks on; any other value except None turns
                     ' them off.
@@ -1157,7 +1157,7 @@ Namespace Pricing
                 'Get effective date for searched price
                 typPED = clsPricingEffectiveDate.GetPricingEffectiveDate(typPricingSearch, typConnection)
                 If typPED.ID < 1 Then
-                    bResults = DBConnector.TrueFalseErrorType.False
+                    bResults = DBConnector.TrueFalseErrorType.FALSE
                     Return bResults
                 End If
 
@@ -1178,9 +1178,9 @@ Namespace Pricing
                     ' Without a match, the values copied above come from a break object with no
                     ' ID.
                     If typPQB.ID > 0 Then
-                        bResults = DBConnector.TrueFalseErrorType.True
+                        bResults = DBConnector.TrueFalseErrorType.TRUE
                     Else
-                        bResults = DBConnector.TrueFalseErrorType.False
+                        bResults = DBConnector.TrueFalseErrorType.FALSE
                     End If
                 Else
                     typPricingSearch.VariableValue = 0         'price per unit values always zero when query breaks are not to be calculated
@@ -1193,7 +1193,7 @@ Namespace Pricing
 
             Catch ex As Exception
                 typConnection.chlHandler.Err_Handler(Reflection.MethodBase.GetCurrentMethod().Name, ex, MsgBoxStyle.Critical)
-                bResults = DBConnector.TrueFalseErrorType.Error
+                bResults = DBConnector.TrueFalseErrorType.ERROR
             End Try
             Return bResults
         End Function
@@ -1271,7 +1271,7 @@ Namespace Pricing
         ''' Catch reports through chlHandler.
         ''' </summary>
         Public Shared Function GetDebtorPricingValues(typPricingSearch As cls_PricingSearch, chlHandler As CentralHandlerLibrary.Handler, prmParameters As ManageParameters.clsManageParameters) As DBConnector.TrueFalseErrorType
-            Dim bResults As DBConnector.TrueFalseErrorType = DBConnector.TrueFalseErrorType.True
+            Dim bResults As DBConnector.TrueFalseErrorType = DBConnector.TrueFalseErrorType.TRUE
             Try
                 Dim typFlagCode As New ManageParameters.cls_Param
                 Dim typPED As cls_PricingEffectiveDate
@@ -1308,7 +1308,7 @@ Namespace Pricing
                 typPED = clsPricingEffectiveDate.Populate_PricingEffectiveDate(typConnection.dbcConnector.GetDataSet(sSQLString), typConnection)
 
                 If typPED.ID < 1 Then
-                    bResults = DBConnector.TrueFalseErrorType.False
+                    bResults = DBConnector.TrueFalseErrorType.FALSE
                     Return bResults
                 End If
 
@@ -1331,7 +1331,7 @@ Namespace Pricing
 
             Catch ex As Exception
                 chlHandler.Err_Handler(Reflection.MethodBase.GetCurrentMethod().Name, ex, MsgBoxStyle.Critical)
-                bResults = DBConnector.TrueFalseErrorType.Error
+                bResults = DBConnector.TrueFalseErrorType.ERROR
             End Try
             Return bResults
         End Function
@@ -1362,7 +1362,7 @@ Namespace Pricing
                     ' The successor is the earliest active entry of the same header starting
                     ' strictly after this one.
                     typSucc = clsPricingEffectiveDate.GetPricingEffectiveDate("WHERE EffectiveDate > " & typConnection.chlHandler.DatabaseObject.Date2SQL(.EffectiveDate) &
-                                                                          " AND Active = " & DBConnector.YesNoType.Yes &
+                                                                          " AND Active = " & DBConnector.YesNoType.YES &
                                                                           " AND PricingHeaderID = " & typPricing.Pricing.ID &
                                                                           " ORDER BY EffectiveDate ", typConnection)
                     If typSucc.ID > 0 Then
@@ -1393,7 +1393,7 @@ Namespace Pricing
                     ' The predecessor is the latest active entry of the same header starting
                     ' strictly before this one.
                     typPred = clsPricingEffectiveDate.GetPricingEffectiveDate("WHERE EffectiveDate < " & typConnection.chlHandler.DatabaseObject.Date2SQL(.EffectiveDate) &
-                                                                          " AND Active = " & DBConnector.YesNoType.Yes &
+                                                                          " AND Active = " & DBConnector.YesNoType.YES &
                                                                           " AND PricingHeaderID = " & typPricing.Pricing.ID &
                                                                           " ORDER BY EffectiveDate DESC", typConnection)
 
@@ -1404,7 +1404,7 @@ Namespace Pricing
                         ' An active new entry ends the predecessor where it starts. An inactive
                         ' one does not cut the predecessor short: it bridges to the successor's
                         ' start or becomes open-ended.
-                        If .Active = DBConnector.YesNoType.Yes Then
+                        If .Active = DBConnector.YesNoType.YES Then
                             typPred.EndDate = .EffectiveDate.Date
                         ElseIf typSucc.ID > 0 Then
                             typPred.EndDate = typSucc.EffectiveDate.Date
@@ -1944,7 +1944,7 @@ Namespace Pricing
                                          "WHERE PricingHeaderID = " & typPH.ID
                             sSQLSearch &= " AND EffectiveDate > "
                             sSQLSearch &= typConnection.chlHandler.DatabaseObject.Date2SQL(typPH.PricingEffectiveDate.EffectiveDate)
-                            sSQLSearch &= " AND Active = " & DBConnector.YesNoType.Yes
+                            sSQLSearch &= " AND Active = " & DBConnector.YesNoType.YES
                             sSQLSearch &= " ORDER BY EffectiveDate "
 
                             Dim dtsResults As DataSet = typConnection.dbcConnector.GetDataSet(sSQLSearch)
@@ -1952,10 +1952,10 @@ Namespace Pricing
 
                             typErrorType = typConnection.dbcConnector.DatasetIsEmpty(dtsResults)
                             Select Case typErrorType
-                                Case DBConnector.TrueFalseErrorType.False
+                                Case DBConnector.TrueFalseErrorType.FALSE
                                     'Get Date when End Date
                                     dateNewEndDate = CDate(dtsResults.Tables(0).Rows(0).Item("EffectiveDate"))
-                                Case DBConnector.TrueFalseErrorType.Error
+                                Case DBConnector.TrueFalseErrorType.ERROR
                                     typConnection.chlHandler.Err_Handler(Reflection.MethodBase.GetCurrentMethod().Name, typConnection.dbcConnector.GetErrorException(), MsgBoxStyle.Critical)
                                     ' Returning here also discards the SQL built for earlier IDs
                                     ' in the loop. Nothing has been executed yet, so no entry
@@ -1969,11 +1969,11 @@ Namespace Pricing
                             "WHERE PricingHeaderID = " & typPH.ID
                             sSQLSearch &= " AND EffectiveDate < "
                             sSQLSearch &= typConnection.chlHandler.DatabaseObject.Date2SQL(typPH.PricingEffectiveDate.EffectiveDate)
-                            sSQLSearch &= " AND Active = " & DBConnector.YesNoType.Yes
+                            sSQLSearch &= " AND Active = " & DBConnector.YesNoType.YES
                             sSQLSearch &= " ORDER BY EffectiveDate DESC"
                             dtsResults = typConnection.dbcConnector.GetDataSet(sSQLSearch)
                             Select Case typConnection.dbcConnector.DatasetIsEmpty(dtsResults)
-                                Case DBConnector.TrueFalseErrorType.False
+                                Case DBConnector.TrueFalseErrorType.FALSE
                                     'Get End Date when update End Date
                                     If Not (bAsActive) Then
                                         ' Deactivating, so the previous active entry is stretched
@@ -1996,7 +1996,7 @@ Namespace Pricing
                                     End If
 
 
-                                Case DBConnector.TrueFalseErrorType.Error
+                                Case DBConnector.TrueFalseErrorType.ERROR
                                     typConnection.chlHandler.Err_Handler(Reflection.MethodBase.GetCurrentMethod().Name, typConnection.dbcConnector.GetErrorException(), MsgBoxStyle.Critical)
                                     Return False
                             End Select

@@ -44,7 +44,7 @@ Class clsSpecialPrice
             With typConnection.dbcConnector
                 dtsDataset = .GetDataSet(sSQL)
                 Select Case .DatasetIsEmpty(dtsDataset)
-                    Case TrueFalseErrorType.False
+                    Case TrueFalseErrorType.FALSE
                         With dtsDataset.Tables(0).Rows(0)
                             ' A null Price comes through ToString as an empty string, and Val
                             ' turns that into 0.
@@ -115,7 +115,7 @@ Class clsSpecialPrice
             ' An empty dataset returns the new, unfilled object. An error is reported and also
             ' returns that object.
             Select Case typConnection.dbcConnector.DatasetIsEmpty(dtsDataset)
-                Case TrueFalseErrorType.False
+                Case TrueFalseErrorType.FALSE
                     ' lRow must be within Int32 range and below the row count, or the exception is
                     ' caught and reported.
                     With dtsDataset.Tables(0).Rows(CInt(lRow))
@@ -449,7 +449,7 @@ Class clsSpecialPrice
             With typConnection.dbcConnector
                 dtsDataset = .GetDataSet(sSQL)
                 Select Case .DatasetIsEmpty(dtsDataset)
-                    Case TrueFalseErrorType.False
+                    Case TrueFalseErrorType.FALSE
                         GetSpecialPrice = Populate_SpecialPrice(dtsDataset, typConnection, 0)
                     Case TrueFalseErrorType.Error
                         'Error
@@ -520,7 +520,7 @@ Class clsSpecialPrice
             With typConnection.dbcConnector
                 dtsDataset = .GetDataSet(sSQL)
                 Select Case .DatasetIsEmpty(dtsDataset)
-                    Case TrueFalseErrorType.True
+                    Case TrueFalseErrorType.TRUE
                         IsExistSpecialPrice = False
                     Case TrueFalseErrorType.Error
                         'Error
@@ -588,9 +588,9 @@ Class clsSpecialPrice
             ' Later changes to USE_ALT_SALES_UOM are not seen until the process restarts.
             If _ynUseAltSalesUOM = YesNoType.NotSet Then
                 If clsClientPreferences.GetClientPrefDefaultID("USE_ALT_SALES_UOM", typConnection) = clsYesNoVar.Yes(typConnection) Then
-                    _ynUseAltSalesUOM = YesNoType.Yes
+                    _ynUseAltSalesUOM = YesNoType.YES
                 Else
-                    _ynUseAltSalesUOM = YesNoType.No
+                    _ynUseAltSalesUOM = YesNoType.NO
                 End If
             End If
 
@@ -601,7 +601,7 @@ Class clsSpecialPrice
                 dtsSearchSpecialPricing = .GetDataSet(sSQL)
                 Dim tfeResult As TrueFalseErrorType = .DatasetIsEmpty(dtsSearchSpecialPricing)
                 Select Case tfeResult
-                    Case TrueFalseErrorType.False
+                    Case TrueFalseErrorType.FALSE
                         With dtsSearchSpecialPricing.Tables(0).Rows(0)
                             ' As above, a null Price reads as 0 through Val.
                             SearchSpecialPrice.UnitPrice = CDec(Val(.Item("Price").ToString))
@@ -614,9 +614,9 @@ Class clsSpecialPrice
                                 SearchSpecialPrice.Message &= " Effective Date " & typConnection.chlHandler.MultiLingualObject.FormatDate(SearchSpecialPrice.UnitPriceEffectiveDate, "Date_Short")
                             End If
                         End With
-                    Case TrueFalseErrorType.True
+                    Case TrueFalseErrorType.TRUE
                         'Now Try Search with Alt Sales UOMID - No Need to try for PriceRuleResult.UnitDeliveryCharge
-                        If _ynUseAltSalesUOM = YesNoType.Yes Then
+                        If _ynUseAltSalesUOM = YesNoType.YES Then
                             Dim lRequestedUOMID As Long = typPriceDetail.UnitOfMeasureID
                             Dim lAltSalesParamUOMID As Long = clsProdAltUOM.GetAltSalesParamUOMID(typPriceDetail.ProductID, typPriceDetail.UnitOfMeasureID, typConnection)
                             ' An alternate unit of 0 or less means there is none, and the result
@@ -633,7 +633,7 @@ Class clsSpecialPrice
                                 ' Only a found row changes the result. An empty second search
                                 ' leaves UnitPriceFound unset.
                                 Select Case typConnection.dbcConnector.DatasetIsEmpty(dtsSearchSpecialPricing)
-                                    Case TrueFalseErrorType.False
+                                    Case TrueFalseErrorType.FALSE
                                         With dtsSearchSpecialPricing.Tables(0).Rows(0)
                                             SearchSpecialPrice.UnitPrice = CDec(Val(.Item("Price").ToString))
                                             SearchSpecialPrice.UnitPriceFound = True

@@ -52,7 +52,7 @@ Public Class clsTransportMainPricing
             Dim typPricing As IConsignmentPricingInterface = Nothing
             ' When DISABLE_TMS_PRICING equals the numeric value of Yes, nothing is priced and the
             ' call reports success.
-            If Val(_typPricingDefaults.GetValue("DISABLE_TMS_PRICING", clsDefaultValueVar.EnumReturnValue.VALUE)) = Val(clsYesNoVar.GetValue(_typConnection, DBConnector.YesNoType.Yes, ManageParameters.ReturnTypes.NumField1)) Then
+            If Val(_typPricingDefaults.GetValue("DISABLE_TMS_PRICING", clsDefaultValueVar.EnumReturnValue.VALUE)) = Val(clsYesNoVar.GetValue(_typConnection, DBConnector.YesNoType.YES, ManageParameters.ReturnTypes.NUMFIELD1)) Then
                 bReturn = True
             Else
                 ' Highest, zone and distance codes have no case here. A sales order under them
@@ -86,7 +86,7 @@ Public Class clsTransportMainPricing
 
             ' A Nothing consignment returns False.
             If (typConsignment IsNot Nothing) Then
-                If Val(_typPricingDefaults.GetValue("DISABLE_TMS_PRICING", clsDefaultValueVar.EnumReturnValue.VALUE)) = Val(clsYesNoVar.GetValue(_typConnection, DBConnector.YesNoType.Yes, ManageParameters.ReturnTypes.NumField1)) Then
+                If Val(_typPricingDefaults.GetValue("DISABLE_TMS_PRICING", clsDefaultValueVar.EnumReturnValue.VALUE)) = Val(clsYesNoVar.GetValue(_typConnection, DBConnector.YesNoType.YES, ManageParameters.ReturnTypes.NUMFIELD1)) Then
                     bReturn = True
                 Else
 
@@ -215,7 +215,7 @@ Public Class clsTransportMainPricing
             End If
 
             ' Tax-exempt customers pay no tax whatever the rate.
-            If typConsignment.Customer.TaxExemptFlag = DBConnector.YesNoType.Yes Then
+            If typConsignment.Customer.TaxExemptFlag = DBConnector.YesNoType.YES Then
                 dTaxRate = 0
             End If
 

@@ -47,7 +47,7 @@ Partial Public Class clsTransportPricing_GeneralFreight
                 Else
                     typLine.CalcDescription.AppendLine(sFailureMessage)
                 End If
-                typLine.PricedOK = YesNoType.No
+                typLine.PricedOK = YesNoType.NO
             Next
             ' Consignment-level messages are set once after all lines, whether or not any line was
             ' marked.
@@ -65,16 +65,16 @@ Partial Public Class clsTransportPricing_GeneralFreight
     ''' <remarks></remarks>
     Private Function AllConsignmentLinesPricedOK(ByVal typConsignment As cls_TMS_Consignment) As YesNoType
         Try
-            AllConsignmentLinesPricedOK = YesNoType.Yes
+            AllConsignmentLinesPricedOK = YesNoType.YES
             ' A consignment with no lines counts as not priced.
             If typConsignment.ConsignmentLines.Count = 0 Then
-                AllConsignmentLinesPricedOK = YesNoType.No
+                AllConsignmentLinesPricedOK = YesNoType.NO
                 Exit Function
             End If
             ' There is no early exit, and a single NO line is enough to make the result NO.
             For Each typLine In typConsignment.ConsignmentLines
-                If typLine.PricedOK = YesNoType.No Then
-                    AllConsignmentLinesPricedOK = YesNoType.No
+                If typLine.PricedOK = YesNoType.NO Then
+                    AllConsignmentLinesPricedOK = YesNoType.NO
                 End If
             Next
         Catch ex As Exception

@@ -31,8 +31,8 @@ Public Class WMS_ServiceRate_Pricing
             Me._typPricingCodeInfo = New PricingCodeInformation(typConnection.chlHandler, typConnection.prmParameters)
             Me._typServiceCodeType = New clsServiceCodeTypeVar(typConnection)
             ' Val turns a non-numeric lookup result into 0 instead of failing.
-            Me._lPricingCodeID_ServiceCharge = Val(Me._typPricingCodeInfo.GetData("SR", ManageParameters.ReturnTypes.ID).ToString)
-            Me._lPricingCodeID_TransportServiceCharge = Val(Me._typPricingCodeInfo.GetData("TSR", ManageParameters.ReturnTypes.ID).ToString)
+            Me._lPricingCodeID_ServiceCharge = Val(Me._typPricingCodeInfo.GetData("SR", ManageParameters.ReturnTypes.id).ToString)
+            Me._lPricingCodeID_TransportServiceCharge = Val(Me._typPricingCodeInfo.GetData("TSR", ManageParameters.ReturnTypes.id).ToString)
 
             Me._typMainServiceCharge = clsPricingCode.GetPricingCodeVars(Me._lPricingCodeID_ServiceCharge, _typConnection.chlHandler, _typConnection.prmParameters, False)
             Me._typTMSServiceCharge = clsPricingCode.GetPricingCodeVars(Me._lPricingCodeID_TransportServiceCharge, _typConnection.chlHandler, _typConnection.prmParameters, False)
@@ -54,7 +54,7 @@ Public Class WMS_ServiceRate_Pricing
     Private Function GetChargingServiceType(ByVal lServiceCodeID As Long) As enumWMS_ServicePricingType
         Dim eReturnValue As enumWMS_ServicePricingType = enumWMS_ServicePricingType.Warehouse_Services
         Try
-            Dim lServiceType As Long = Val(clsParamVar.GetValue(Me._typConnection, "SERVICE_CODE", ManageParameters.ReturnTypes.ID,
+            Dim lServiceType As Long = Val(clsParamVar.GetValue(Me._typConnection, "SERVICE_CODE", ManageParameters.ReturnTypes.id,
                                                                 lServiceCodeID, ManageParameters.ReturnTypes.NumField3, False, False).ToString)
 
             If lServiceType = Me._typServiceCodeType.lTransportServices Then
@@ -133,7 +133,7 @@ Public Class WMS_ServiceRate_Pricing
 
             ' A pricing code set on the service code itself overrides the warehouse or transport
             ' default chosen above.
-            Dim lServiceWMSPricingCodePricingCodeID As Long = Val(clsParamVar.GetValue(Me._typConnection, "SERVICE_CODE", ManageParameters.ReturnTypes.ID,
+            Dim lServiceWMSPricingCodePricingCodeID As Long = Val(clsParamVar.GetValue(Me._typConnection, "SERVICE_CODE", ManageParameters.ReturnTypes.id,
                                                                                        typPricingDetail.ServiceCodeID, ManageParameters.ReturnTypes.NumField1, False, False))
             If lServiceWMSPricingCodePricingCodeID > 0 Then
                 typPricingCodeToUse = clsPricingCode.GetPricingCodeVars(lServiceWMSPricingCodePricingCodeID,
@@ -295,7 +295,7 @@ Public Class WMS_ServiceRate_Pricing
                                 Dim lMatchedUOM As Long = 0
                                 If typPricingCodeToUse.GetMatchedTableID(enumPricingTableType.UnitOfMeasure, typPrimarySearchResult, lMatchedUOM) Then
                                     .ChargeUOMID = lMatchedUOM
-                                    .ChargeUOMCode = clsParamVar.GetValue(Me._typConnection, "UNIT_OF_MEASURE", ManageParameters.ReturnTypes.ID, lMatchedUOM, ManageParameters.ReturnTypes.Code, False, False)
+                                    .ChargeUOMCode = clsParamVar.GetValue(Me._typConnection, "UNIT_OF_MEASURE", ManageParameters.ReturnTypes.id, lMatchedUOM, ManageParameters.ReturnTypes.Code, False, False)
                                 End If
                             End If
 
@@ -394,7 +394,7 @@ Public Class WMS_ServiceRate_Pricing
 
             For Each typChargeLine As cls_WMS_ServiceChargeLine In lstExtraChargeLines
                 typChargeLine._ApplyFuelLevy = clsParamVar.GetFlag(Me._typConnection, "SERVICE_CODE",
-                                                                   ReturnTypes.ID, typChargeLine.ChargeTypeID, ReturnTypes.FlagField2, False)
+                                                                   ReturnTypes.id, typChargeLine.ChargeTypeID, ReturnTypes.FlagField2, False)
                 If typChargeLine._ApplyFuelLevy Then
                     decTotalChargeAmount = decTotalChargeAmount + typChargeLine.LineTotal
                 End If
@@ -411,7 +411,7 @@ Public Class WMS_ServiceRate_Pricing
 
                 Dim typWMSServiceChargeLine As New cls_WMS_ServiceChargeLine
                 Dim typParam As cls_Param = clsParamVar.GetClass(Me._typConnection, "SERVICE_CODE",
-                                                                 ReturnTypes.ID, Me._lFuelLevyChargeID, False)
+                                                                 ReturnTypes.id, Me._lFuelLevyChargeID, False)
 
 
                 With typWMSServiceChargeLine

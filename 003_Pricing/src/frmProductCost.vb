@@ -430,7 +430,7 @@ Public Class frmProductCost
                             End If
                         End If
 
-                        typProductCost.ReferenceTypeID = DBStructure.clsParamVar.GetID(_typConnection, "PRODUCT_COST_TYPE", enumParameters_Types.PRODUCT_COST_TYPE, CType(4, ManageParameters.ReturnTypes), False)
+                        typProductCost.ReferenceTypeID = DBStructure.clsParamVar.GetID(_typConnection, "PRODUCT_COST_TYPE", enumParameters_Types.PRODUCT_COST_TYPE, ManageParameters.ReturnTypes.NumField1, False)
                         typProductCost.ReferenceID = 0
 
                         typProductCost.FloorCost = gcmlFunction.GetValue(.Item(i, .ColIndex("FloorCost")).ToString(), 6)

@@ -166,7 +166,7 @@ Public Class Consignment
 
 			' OrgSubTotal is always reset, so it keeps the computed price even when the user has
 			' overridden SubTotal.
-			If typConsignment.OverrideSubTotal = DBConnector.YesNoType.No Then typConsignment.SubTotal = 0
+			If typConsignment.OverrideSubTotal = DBConnector.YesNoType.NO Then typConsignment.SubTotal = 0
 			typConsignment.OrgSubTotal = 0
 			typConsignment._OnforwardingSubTotal = 0
 			' When the transport mode ignores lines, no freight is charged and SubTotal stays 0
@@ -210,7 +210,7 @@ Public Class Consignment
 			' Commodity line-haul is added only after Charge_ByWeight has run, because
 			' Charge_ByWeight clears SubTotal, OrgSubTotal and _OnforwardingSubTotal first. Adding
 			' it any earlier would lose it.
-			If typConsignment.OverrideSubTotal = DBConnector.YesNoType.No Then typConsignment.SubTotal += typCalc.TotalCommodityPrice_LineHaul
+			If typConsignment.OverrideSubTotal = DBConnector.YesNoType.NO Then typConsignment.SubTotal += typCalc.TotalCommodityPrice_LineHaul
 			typConsignment.OrgSubTotal += typCalc.TotalCommodityPrice_LineHaul
 			typConsignment._OnforwardingSubTotal += typCalc.TotalCommodityPrice_Onforwarding
 
@@ -239,12 +239,12 @@ Public Class Consignment
 			' were found. Missing extra-charge rates only add to the message.
 			If bChargePriceFound And bCommodityPriceFound Then
 				typConsignment.FinancialStatusID = _lConsignFinancialStatusID_Price
-				typConsignment.PricedOK = DBConnector.YesNoType.Yes
-				typConsignment.ExtraChargesPricedOK = DBConnector.YesNoType.Yes
+				typConsignment.PricedOK = DBConnector.YesNoType.YES
+				typConsignment.ExtraChargesPricedOK = DBConnector.YesNoType.YES
 			Else
 				typConsignment.FinancialStatusID = _lConsignFinancialStatusID_Enter
-				typConsignment.PricedOK = DBConnector.YesNoType.No
-				typConsignment.ExtraChargesPricedOK = DBConnector.YesNoType.No
+				typConsignment.PricedOK = DBConnector.YesNoType.NO
+				typConsignment.ExtraChargesPricedOK = DBConnector.YesNoType.NO
 			End If
 
 			' On-forwarding cost uses dead weight and both converted on-forwarding weights.
@@ -343,7 +343,7 @@ Public Class Consignment
 					' transport mode's own charge, or it is demurrage. While either forwarding
 					' flag is set, every row is kept. All other rows are dropped and rebuilt
 					' below.
-					If Not (typConExtraCharge.Override <> DBConnector.YesNoType.Yes _
+					If Not (typConExtraCharge.Override <> DBConnector.YesNoType.YES _
 								And typConsignment._SenderAreaIsPreforwarding = False _
 								And typConsignment._ReceiverAreaIsOnforwarding = False _
 								And typConExtraCharge._ChargeCode <> "HD" _
@@ -395,7 +395,7 @@ Public Class Consignment
 						OrElse (.ExtraChargeLines(lLine).ChargeID > 0 _
 						AndAlso lLine <> iFuelLevyLineNo _
 						AndAlso .ExtraChargeLines(lLine).Total <> 0) _
-						OrElse (.ExtraChargeLines(lLine).Override = DBConnector.YesNoType.Yes AndAlso lLine <> iFuelLevyLineNo) _
+						OrElse (.ExtraChargeLines(lLine).Override = DBConnector.YesNoType.YES AndAlso lLine <> iFuelLevyLineNo) _
 						OrElse ((typConsignment._SenderAreaIsPreforwarding OrElse typConsignment._ReceiverAreaIsOnforwarding) _
 						AndAlso lLine = iOnforwardingPalletRateRowIndex) _
 						OrElse (.ExtraChargeLines(lLine)._ChargeCode = typPrcCodeVar.prmHomeDelivery.Code AndAlso .ExtraChargeLines(lLine)._ChargeCode <> "") _
@@ -487,7 +487,7 @@ Public Class Consignment
 					For lConLine = 0 To .ConsignmentLines.Length - 1
 						With .ConsignmentLines(lConLine)
 							' Dangerous goods totals include every flagged line, commodity or not.
-							If .DGFreightFlag = DBConnector.YesNoType.Yes Then
+							If .DGFreightFlag = DBConnector.YesNoType.YES Then
 								typCalc.TotalDangerousGoodsWeight += CDbl(.QtWeight)
 								typCalc.TotalDangerousGoodsCubic += CDbl(.QtCubic)
 							End If
@@ -552,7 +552,7 @@ Public Class Consignment
 				Else
 					For lConLine = 0 To .ConsignmentLines.Length - 1
 						With .ConsignmentLines(lConLine)
-							If .DGFreightFlag = DBConnector.YesNoType.Yes Then
+							If .DGFreightFlag = DBConnector.YesNoType.YES Then
 								typCalc.TotalDangerousGoodsWeight += CDbl(.Weight)
 								typCalc.TotalDangerousGoodsCubic += CDbl(.Cubic)
 							End If
@@ -720,7 +720,7 @@ Public Class Consignment
 				' A missing rate is reported only when SubTotal is not overridden. It also marks
 				' the consignment unpriced through bCommodityPriceFound.
 				If iPricingResp <> DBConnector.TrueFalseErrorType.True _
-					And .OverrideSubTotal = DBConnector.YesNoType.No Then
+					And .OverrideSubTotal = DBConnector.YesNoType.NO Then
 
 					sErrorMessage &= _typConnection.chlHandler.GetMLMessage("frmConsignment_46", {sCommodityCode}) _
 											   & vbCrLf
@@ -819,7 +819,7 @@ Public Class Consignment
 		Charge_ByWeight = False
 		Try
 			With typConsignment
-				If typConsignment.OverrideSubTotal = DBConnector.YesNoType.No Then .SubTotal = 0
+				If typConsignment.OverrideSubTotal = DBConnector.YesNoType.NO Then .SubTotal = 0
 				.OrgSubTotal = 0
 				._OnforwardingSubTotal = 0
 				Dim typPricingSearch As New Pricing.cls_PricingSearch
@@ -890,7 +890,7 @@ Public Class Consignment
 							End If
 						End With
 					Next lBreakLine
-					If .OverrideSubTotal = DBConnector.YesNoType.No Then
+					If .OverrideSubTotal = DBConnector.YesNoType.NO Then
 						.SubTotal += Mod_Common.gcmlFunction.RoundNumber(decTotalCharge, -1)
 					End If
 					.OrgSubTotal += Mod_Common.gcmlFunction.RoundNumber(decTotalCharge, -1)
@@ -898,7 +898,7 @@ Public Class Consignment
 
 					iPricingResp = GetDebtorPricing_AreaToArea(typPricingSearch)
 
-					If .OverrideSubTotal = DBConnector.YesNoType.No Then
+					If .OverrideSubTotal = DBConnector.YesNoType.NO Then
 						.SubTotal += Mod_Common.gcmlFunction.RoundNumber((CDbl(decWeight) * typPricingSearch.VariableValue) + typPricingSearch.FixedValue, -1)
 					End If
 					.OrgSubTotal += Mod_Common.gcmlFunction.RoundNumber((CDbl(decWeight) * typPricingSearch.VariableValue) + typPricingSearch.FixedValue, -1)
@@ -908,7 +908,7 @@ Public Class Consignment
 				End If
 				' The minimum lifts SubTotal only when SubTotal is not overridden, but it always
 				' lifts OrgSubTotal.
-				If .OverrideSubTotal = DBConnector.YesNoType.No Then
+				If .OverrideSubTotal = DBConnector.YesNoType.NO Then
 					If .SubTotal < typPricingSearch.MinimumValue Then
 						.SubTotal = typPricingSearch.MinimumValue
 						' MinChargeAmt is recorded only when the minimum actually raises SubTotal.
@@ -918,7 +918,7 @@ Public Class Consignment
 				If .OrgSubTotal < typPricingSearch.MinimumValue Then .OrgSubTotal = typPricingSearch.MinimumValue
 				' A missing rate returns False and leaves the computed SubTotal in place. With an
 				' overridden SubTotal, a missing rate is not treated as a failure.
-				If iPricingResp <> DBConnector.TrueFalseErrorType.True And .OverrideSubTotal = DBConnector.YesNoType.No Then
+				If iPricingResp <> DBConnector.TrueFalseErrorType.True And .OverrideSubTotal = DBConnector.YesNoType.NO Then
 					sErrorMessage &= _typConnection.chlHandler.GetMLMessage("Pricing_Consignment_3", {._SenderAreaCode, ._ReceiverAreaCode}) _
 											   & vbCrLf
 					Exit Function
@@ -946,7 +946,7 @@ Public Class Consignment
 				With typConsignment.ExtraChargeLines(iExtraChargeLine)
 					' A non-overridden row with no quantity defaults to 1, so quantity-times-rate
 					' charges such as DEM and TAXI are not zero.
-					If .Override = DBConnector.YesNoType.No _
+					If .Override = DBConnector.YesNoType.NO _
 						 AndAlso .Quantity = 0 Then .Quantity = 1
 				End With
 
@@ -1095,7 +1095,7 @@ Public Class Consignment
 								ReDim Preserve ExtraCharges(ExtraCharges.Length)
 								ExtraCharges(ExtraCharges.Length - 1) = .ExtraChargeLines(lLine)
 							Case Else
-								If .ExtraChargeLines(lLine).Override = DBConnector.YesNoType.Yes _
+								If .ExtraChargeLines(lLine).Override = DBConnector.YesNoType.YES _
 									 Or Not bMinInvAmt_Added Then
 									ReDim Preserve ExtraCharges(ExtraCharges.Length)
 									ExtraCharges(ExtraCharges.Length - 1) = .ExtraChargeLines(lLine)
@@ -1121,7 +1121,7 @@ Public Class Consignment
 			With typConsignment
 				With .ExtraChargeLines(iFuelLevyLineNo)
 					' An overridden fuel levy total is left unchanged.
-					If .Override = DBConnector.YesNoType.No Then
+					If .Override = DBConnector.YesNoType.NO Then
 						.Total = Mod_Common.gcmlFunction.RoundNumber(decFuelLevyAmount, -1)
 					End If
 				End With
@@ -1241,7 +1241,7 @@ Public Class Consignment
 					.Total = 0
 
 					._ChargeCode = ""
-					._ApplyFuelLevy = DBConnector.YesNoType.No
+					._ApplyFuelLevy = DBConnector.YesNoType.NO
 				End With
 			End If
 
@@ -1310,7 +1310,7 @@ Public Class Consignment
 					._ApplyFuelLevy = typExtraCharge.ApplyFuelLevy
 					._ChargeCode = prmOverlengthCharge.Code
 					.Description = prmOverlengthCharge.Description
-					If .Override = DBConnector.YesNoType.No Then
+					If .Override = DBConnector.YesNoType.NO Then
 						.Quantity = CDbl(typCalc.TotalOverlengthItems)
 						.Total = Mod_Common.gcmlFunction.RoundNumber(typCalc.TotalOverlengthCharges, -1)
 					End If
@@ -1354,7 +1354,7 @@ Public Class Consignment
 					._ApplyFuelLevy = typExtraCharge.ApplyFuelLevy
 					._ChargeCode = prmConsignmentFee.Code
 					.Description = prmConsignmentFee.Description
-					If .Override = DBConnector.YesNoType.No Then
+					If .Override = DBConnector.YesNoType.NO Then
 						' The fixed fee is stored unrounded here; RemoveDeletedExtraCharges rounds
 						' it.
 						.Total = typPricingSearch.FixedValue
@@ -1382,7 +1382,7 @@ Public Class Consignment
 			For lLine = 0 To typExtraCharges.Length - 1
 				With typExtraCharges(lLine)
 					If lLine <> iFuelLevyRowIndex AndAlso _
-						._ApplyFuelLevy = DBConnector.YesNoType.Yes Then
+						._ApplyFuelLevy = DBConnector.YesNoType.YES Then
 						decTotalCharge += .Total
 					End If
 				End With
@@ -1427,7 +1427,7 @@ Public Class Consignment
 					._ApplyFuelLevy = typExtraCharge.ApplyFuelLevy
 					._ChargeCode = prmExpressCharges.Code
 					.Description = prmExpressCharges.Description
-					If .Override = DBConnector.YesNoType.No Then
+					If .Override = DBConnector.YesNoType.NO Then
 						.Total = typPricingSearch.FixedValue
 					End If
 				End With
@@ -1463,7 +1463,7 @@ Public Class Consignment
 			End With
 			' Demurrage by freight type is tried first, then the debtor's generic rate with
 			' freight type 0.
-			If GetDebtorPricing(typPricingSearch) = DBConnector.TrueFalseErrorType.False Then
+			If GetDebtorPricing(typPricingSearch) = DBConnector.TrueFalseErrorType.FALSE Then
 				With typPricingSearch
 					.PricingCodeID = prmDemurrage.ID
 					.IsQuantityBreak = prmDemurrage.FlagField1
@@ -1482,7 +1482,7 @@ Public Class Consignment
 					._ApplyFuelLevy = typExtraCharge.ApplyFuelLevy
 					._ChargeCode = prmDemurrage.Code
 					.Description = prmDemurrage.Description
-					If .Override = DBConnector.YesNoType.No Then
+					If .Override = DBConnector.YesNoType.NO Then
 						.Rate = typPricingSearch.FixedValue
 						' Demurrage is quantity × rate, with quantity defaulting to 1 in
 						' CalculateExtraChargeLine.
@@ -1508,7 +1508,7 @@ Public Class Consignment
 		'Comments: N/A
 
 		Try
-			Dim iPricingResp As DBConnector.TrueFalseErrorType = DBConnector.TrueFalseErrorType.False
+			Dim iPricingResp As DBConnector.TrueFalseErrorType = DBConnector.TrueFalseErrorType.FALSE
 			Dim typPricingSearch As New Pricing.cls_PricingSearch
 			Dim prmHomeDelivery As ManageParameters.cls_Param
 
@@ -1517,7 +1517,7 @@ Public Class Consignment
 				' The lookup order is debtor with sender and receiver, then debtor with receiver,
 				' then sender with receiver for any debtor, then receiver only. A step runs only
 				' if the one before did not return OK.
-				If .ExtraChargeLines(iLineNo).Override = DBConnector.YesNoType.No Then
+				If .ExtraChargeLines(iLineNo).Override = DBConnector.YesNoType.NO Then
 					With typPricingSearch
 						.PricingCodeID = prmHomeDelivery.ID
 						.IsQuantityBreak = prmHomeDelivery.FlagField1
@@ -1573,7 +1573,7 @@ Public Class Consignment
 					._ApplyFuelLevy = typExtraCharge.ApplyFuelLevy
 					._ChargeCode = prmHomeDelivery.Code
 					.Description = prmHomeDelivery.Description
-					If .Override = DBConnector.YesNoType.No Then
+					If .Override = DBConnector.YesNoType.NO Then
 						.Quantity = 1
 
 						' Home delivery FixedValue is a percentage of SubTotal as it stands when
@@ -1620,14 +1620,14 @@ Public Class Consignment
 		'Comments: N/A
 
 		Try
-			Dim iPricingResp As DBConnector.TrueFalseErrorType = DBConnector.TrueFalseErrorType.False
+			Dim iPricingResp As DBConnector.TrueFalseErrorType = DBConnector.TrueFalseErrorType.FALSE
 			Dim typPricingSearch As New Pricing.cls_PricingSearch
 			Dim prmTaxiTruckRate As ManageParameters.cls_Param
 
 			prmTaxiTruckRate = typPrcCodeVar.prmTaxiTruckRate
 
 			With typConsignment
-				If .ExtraChargeLines(iLineNo).Override = DBConnector.YesNoType.No Then
+				If .ExtraChargeLines(iLineNo).Override = DBConnector.YesNoType.NO Then
 					With typPricingSearch
 						.PricingCodeID = prmTaxiTruckRate.ID
 						.IsQuantityBreak = prmTaxiTruckRate.FlagField1
@@ -1656,7 +1656,7 @@ Public Class Consignment
 					._ApplyFuelLevy = typExtraCharge.ApplyFuelLevy
 					._ChargeCode = prmTaxiTruckRate.Code
 					.Description = prmTaxiTruckRate.Description
-					If .Override = DBConnector.YesNoType.No Then
+					If .Override = DBConnector.YesNoType.NO Then
 						.Total = (.Quantity * typPricingSearch.FixedValue)
 						' Below the minimum, both Rate and Total take the minimum amount.
 						If .Total < typPricingSearch.MinimumValue Then
@@ -1692,7 +1692,7 @@ Public Class Consignment
 		'Outputs : N/A
 		'Returns : N/A
 		'Comments: Delivery Field1 - TmsDelivery Table
-		Dim iPricingResp As DBConnector.TrueFalseErrorType = DBConnector.TrueFalseErrorType.False
+		Dim iPricingResp As DBConnector.TrueFalseErrorType = DBConnector.TrueFalseErrorType.FALSE
 
 		Try
 			Dim typPricingSearch As New Pricing.cls_PricingSearch
@@ -1701,7 +1701,7 @@ Public Class Consignment
 			prmFuelLevy = typPrcCodeVar.prmFuelLevy
 			decFuelLevyRate = 0
 			With typConsignment
-				If .ExtraChargeLines(iLineNo).Override = DBConnector.YesNoType.No Then
+				If .ExtraChargeLines(iLineNo).Override = DBConnector.YesNoType.NO Then
 					With typPricingSearch
 						.PricingCodeID = prmFuelLevy.ID
 						.IsQuantityBreak = prmFuelLevy.FlagField1
@@ -1733,7 +1733,7 @@ Public Class Consignment
 					.GLAccountID = typExtraCharge.GLAccountID
 					._ApplyFuelLevy = typExtraCharge.ApplyFuelLevy
 					._ChargeCode = prmFuelLevy.Code
-					If .Override = DBConnector.YesNoType.No Then
+					If .Override = DBConnector.YesNoType.NO Then
 						.Description = prmFuelLevy.Description
 						bOverrideFuelLevy = False
 						Dim decBaseAmount As Decimal = GetConsignmentTotalAmount_ForFuelLevy(typConsignment.ExtraChargeLines, iLineNo)
@@ -1743,7 +1743,7 @@ Public Class Consignment
 						' to the raised SubTotal, counts only through the ApplyFuelLevy sum if its
 						' charge carries the levy.
 						If iMinInvAmtLineNo < 0 Then
-							If DBStructure.clsExtraCharge.GetExtraCharge_Code(typPrcCodeVar.prmFreightAreaToAreaDirect.Code, _typConnection).ApplyFuelLevy = DBConnector.YesNoType.Yes Then
+							If DBStructure.clsExtraCharge.GetExtraCharge_Code(typPrcCodeVar.prmFreightAreaToAreaDirect.Code, _typConnection).ApplyFuelLevy = DBConnector.YesNoType.YES Then
 								decBaseAmount += typConsignment.SubTotal
 							End If
 						End If
@@ -1800,7 +1800,7 @@ Public Class Consignment
 					._ApplyFuelLevy = typExtraCharge.ApplyFuelLevy
 					._ChargeCode = prmNonOnlinePOD.Code
 					.Description = prmNonOnlinePOD.Description
-					If .Override = DBConnector.YesNoType.No Then
+					If .Override = DBConnector.YesNoType.NO Then
 						.Total = Mod_Common.gcmlFunction.RoundNumber((.Quantity * typPricingSearch.FixedValue), -1)
 					End If
 				End With
@@ -1845,7 +1845,7 @@ Public Class Consignment
 					._ChargeCode = prmDamageWaiver.Code
 					.Description = prmDamageWaiver.Description
 
-					If .Override = DBConnector.YesNoType.No Then
+					If .Override = DBConnector.YesNoType.NO Then
 						' A percentage waiver is charged on SubTotal plus on-forwarding subtotal;
 						' any other type is a fixed amount per quantity.
 						Select Case typConsignment.Customer.InsuranceChargeType
@@ -1905,7 +1905,7 @@ Public Class Consignment
 				._ApplyFuelLevy = typExtraCharge.ApplyFuelLevy
 				._ChargeCode = prmDangerousGoods.Code
 				.Description = prmDangerousGoods.Description
-				If .Override = DBConnector.YesNoType.No Then
+				If .Override = DBConnector.YesNoType.NO Then
 					Select Case typConsignment.Customer.ApplyDGRateChargeType
 						Case _lPricingCalcType_Percentage
 							.Quantity = 1
@@ -1941,7 +1941,7 @@ Public Class Consignment
 		'Outputs : N/A
 		'Returns : N/A
 		'Comments: N/A
-		Dim iPricingResp As DBConnector.TrueFalseErrorType = DBConnector.TrueFalseErrorType.False
+		Dim iPricingResp As DBConnector.TrueFalseErrorType = DBConnector.TrueFalseErrorType.FALSE
 		Try
 			Dim typPricingSearch As New Pricing.cls_PricingSearch
 			Dim prmMinimumInvoiceValue As ManageParameters.cls_Param
@@ -1949,7 +1949,7 @@ Public Class Consignment
 			prmMinimumInvoiceValue = typPrcCodeVar.prmMinimumInvoiceValue
 			With typConsignment
 				If Not ._TransportMode_IgnoreLinesForPricing _
-				 AndAlso .ExtraChargeLines(iLineNo).Override = DBConnector.YesNoType.No Then
+				 AndAlso .ExtraChargeLines(iLineNo).Override = DBConnector.YesNoType.NO Then
 					With typPricingSearch
 						.PricingCodeID = prmMinimumInvoiceValue.ID
 						.IsQuantityBreak = prmMinimumInvoiceValue.FlagField1
@@ -2014,7 +2014,7 @@ Public Class Consignment
 					._ApplyFuelLevy = typExtraCharge.ApplyFuelLevy
 					._ChargeCode = prmMinimumInvoiceValue.Code
 					Dim decMinInvValue As Decimal
-					If .Override = DBConnector.YesNoType.No Then
+					If .Override = DBConnector.YesNoType.NO Then
 
 						decMinInvValue = Mod_Common.gcmlFunction.RoundNumber(typPricingSearch.FixedValue, -1)
 						.Description = prmMinimumInvoiceValue.Description
@@ -2089,7 +2089,7 @@ Public Class Consignment
 					._ApplyFuelLevy = typExtraCharge.ApplyFuelLevy
 					._ChargeCode = prmOnforwardingMinimumInvoiceValue.Code
 					.Description = prmOnforwardingMinimumInvoiceValue.Description
-					If .Override = DBConnector.YesNoType.No Then
+					If .Override = DBConnector.YesNoType.NO Then
 						.Quantity = 1
 						.Total = Mod_Common.gcmlFunction.RoundNumber(typPricingSearch_Sender.FixedValue, -1)
 						.Total += Mod_Common.gcmlFunction.RoundNumber(typPricingSearch_Receiver.FixedValue, -1)
@@ -2151,7 +2151,7 @@ Public Class Consignment
 					._ApplyFuelLevy = typExtraCharge.ApplyFuelLevy
 					._ChargeCode = prmOnforwardingConsignmentFee.Code
 					.Description = prmOnforwardingConsignmentFee.Description
-					If .Override = DBConnector.YesNoType.No Then
+					If .Override = DBConnector.YesNoType.NO Then
 						.Quantity = 1
 						.Total = Mod_Common.gcmlFunction.RoundNumber(typPricingSearch_Sender.FixedValue, -1)
 						.Total += Mod_Common.gcmlFunction.RoundNumber(typPricingSearch_Receiver.FixedValue, -1)
@@ -2192,7 +2192,7 @@ Public Class Consignment
 						._ApplyFuelLevy = typExtraCharge.ApplyFuelLevy
 						._ChargeCode = prmOnforwardingLineHaulCharge.Code
 						.Description = prmOnforwardingLineHaulCharge.Description
-						If .Override = DBConnector.YesNoType.No Then
+						If .Override = DBConnector.YesNoType.NO Then
 							.Quantity = 1
 							.Total = typConsignment._OnforwardingSubTotal
 						End If
@@ -2221,7 +2221,7 @@ Public Class Consignment
 		Try
 			' An overridden pallet rate row is left completely untouched, including its ChargeID
 			' and description.
-			If typConsignment.ExtraChargeLines(iLineNo).Override = DBConnector.YesNoType.Yes Then Exit Sub
+			If typConsignment.ExtraChargeLines(iLineNo).Override = DBConnector.YesNoType.YES Then Exit Sub
 			Dim typPricingSearch As New Pricing.cls_PricingSearch
 			Dim decSenderAreaPrice, decReceiverAreaPrice As Decimal
 			Dim prmOnforwardingPalletRate As ManageParameters.cls_Param
@@ -2318,7 +2318,7 @@ Public Class Consignment
 			iPricingResp = Pricing.clsPricing.GetPricingValues(typPricingSearch, _typConnection)
 			' A debtor-specific AQIS rate is retried with debtor 0 only when the first lookup
 			' returns FALSE. Any other result is used as it is.
-			If iPricingResp <> DBConnector.TrueFalseErrorType.False Then
+			If iPricingResp <> DBConnector.TrueFalseErrorType.FALSE Then
 			Else
 				typPricingSearch.PricingTableID_1 = 0
 				Pricing.clsPricing.GetPricingValues(typPricingSearch, _typConnection)
@@ -2333,7 +2333,7 @@ Public Class Consignment
 					.GLAccountID = typExtraCharge.GLAccountID
 					._ApplyFuelLevy = typExtraCharge.ApplyFuelLevy
 					._ChargeCode = prmAQIS.Code
-					If .Override = DBConnector.YesNoType.No Then
+					If .Override = DBConnector.YesNoType.NO Then
 						.Description = prmAQIS.Description
 						.Quantity = 1
 						.Total = Mod_Common.gcmlFunction.RoundNumber(typPricingSearch.FixedValue, -1)
@@ -2385,7 +2385,7 @@ Public Class Consignment
 								Case Else
 							End Select
 							decTotalOtherExtraCharges += .ExtraChargeLines(lLine).Total
-							If .ExtraChargeLines(lLine).Override = DBConnector.YesNoType.Yes Then
+							If .ExtraChargeLines(lLine).Override = DBConnector.YesNoType.YES Then
 								decTotalOtherExtraCharges_Override += .ExtraChargeLines(lLine).Total
 							End If
 					End Select
@@ -2435,10 +2435,10 @@ Public Class Consignment
 	''' </summary>
 	Private Function GetDebtorPricing(ByRef typPricingSearch As Pricing.cls_PricingSearch) As DBConnector.TrueFalseErrorType
 
-		GetDebtorPricing = DBConnector.TrueFalseErrorType.False
+		GetDebtorPricing = DBConnector.TrueFalseErrorType.FALSE
 		Try
 			GetDebtorPricing = Pricing.clsPricing.GetPricingValues(typPricingSearch, _typConnection)
-			If GetDebtorPricing = DBConnector.TrueFalseErrorType.False Then
+			If GetDebtorPricing = DBConnector.TrueFalseErrorType.FALSE Then
 				typPricingSearch.PricingTableID_1 = 0
 				GetDebtorPricing = Pricing.clsPricing.GetDebtorPricingValues(typPricingSearch, _typConnection.chlHandler, _typConnection.prmParameters)
 			End If
@@ -2461,7 +2461,7 @@ Public Class Consignment
 		'Outputs : typPricingSearch - Pricing Condition Structure
 		'Comments: N/A
 
-		GetDebtorPricing_AreaToArea = DBConnector.TrueFalseErrorType.False
+		GetDebtorPricing_AreaToArea = DBConnector.TrueFalseErrorType.FALSE
 		Try
 			Dim typPricingSearch_Clone As Pricing.cls_PricingSearch
 
@@ -2476,7 +2476,7 @@ Public Class Consignment
 			'- Get Debtor & Area Price
 			'---------------------------------------------------------------------
 			GetDebtorPricing_AreaToArea = Pricing.clsPricing.GetPricingValues(typPricingSearch, _typConnection)
-			If GetDebtorPricing_AreaToArea = DBConnector.TrueFalseErrorType.False Then
+			If GetDebtorPricing_AreaToArea = DBConnector.TrueFalseErrorType.FALSE Then
 
 
 				'---------------------------------------------------------------------
@@ -2485,7 +2485,7 @@ Public Class Consignment
 				typPricingSearch.PricingTableID_2 = 0
 				GetDebtorPricing_AreaToArea = Pricing.clsPricing.GetDebtorPricingValues( _
 									typPricingSearch, _typConnection.chlHandler, _typConnection.prmParameters)
-				If GetDebtorPricing_AreaToArea = DBConnector.TrueFalseErrorType.False Then
+				If GetDebtorPricing_AreaToArea = DBConnector.TrueFalseErrorType.FALSE Then
 
 					'---------------------------------------------------------------------
 					'- Get Area Price Only
@@ -2494,7 +2494,7 @@ Public Class Consignment
 					typPricingSearch.PricingTableID_1 = 0
 					GetDebtorPricing_AreaToArea = Pricing.clsPricing.GetDebtorPricingValues( _
 										 typPricingSearch, _typConnection.chlHandler, _typConnection.prmParameters)
-					If GetDebtorPricing_AreaToArea = DBConnector.TrueFalseErrorType.False Then
+					If GetDebtorPricing_AreaToArea = DBConnector.TrueFalseErrorType.FALSE Then
 
 						'---------------------------------------------------------------------
 						'- Get System Price
@@ -2524,7 +2524,7 @@ Public Class Consignment
 		'Outputs : typPricingSearch - Pricing Condition Structure
 		'Comments: N/A
 
-		GetDebtorPricingValues_QtyBreak_AreaToArea = DBConnector.TrueFalseErrorType.False
+		GetDebtorPricingValues_QtyBreak_AreaToArea = DBConnector.TrueFalseErrorType.FALSE
 		Try
 			Dim typPricingSearch_Clone As Pricing.cls_PricingSearch
 
@@ -2540,7 +2540,7 @@ Public Class Consignment
 			'---------------------------------------------------------------------
 			GetDebtorPricingValues_QtyBreak_AreaToArea = Pricing.clsPricing.GetDebtorPricingValues_QtyBreak( _
 								typPricingSearch, typResult, _typConnection)
-			If GetDebtorPricingValues_QtyBreak_AreaToArea = DBConnector.TrueFalseErrorType.False Then
+			If GetDebtorPricingValues_QtyBreak_AreaToArea = DBConnector.TrueFalseErrorType.FALSE Then
 
 
 				'---------------------------------------------------------------------
@@ -2549,7 +2549,7 @@ Public Class Consignment
 				typPricingSearch.PricingTableID_2 = 0
 				GetDebtorPricingValues_QtyBreak_AreaToArea = Pricing.clsPricing.GetDebtorPricingValues_QtyBreak( _
 									typPricingSearch, typResult, _typConnection)
-				If GetDebtorPricingValues_QtyBreak_AreaToArea = DBConnector.TrueFalseErrorType.False Then
+				If GetDebtorPricingValues_QtyBreak_AreaToArea = DBConnector.TrueFalseErrorType.FALSE Then
 
 					'---------------------------------------------------------------------
 					'- Get Area Price Only
@@ -2558,7 +2558,7 @@ Public Class Consignment
 					typPricingSearch.PricingTableID_1 = 0
 					GetDebtorPricingValues_QtyBreak_AreaToArea = Pricing.clsPricing.GetDebtorPricingValues_QtyBreak( _
 										 typPricingSearch, typResult, _typConnection)
-					If GetDebtorPricingValues_QtyBreak_AreaToArea = DBConnector.TrueFalseErrorType.False Then
+					If GetDebtorPricingValues_QtyBreak_AreaToArea = DBConnector.TrueFalseErrorType.FALSE Then
 
 						'---------------------------------------------------------------------
 						'- Get System Price
@@ -2586,7 +2586,7 @@ Public Class Consignment
 																			ByVal decLineQty As Decimal) As DBConnector.TrueFalseErrorType
 
 
-		GetPricingBreakQty = DBConnector.TrueFalseErrorType.False
+		GetPricingBreakQty = DBConnector.TrueFalseErrorType.FALSE
 		Try
 			Dim typConsignmentLine As DBStructure.cls_TMS_ConsignmentLine = typConsignment.ConsignmentLines(lThisConLine)
 			Dim decTotalQty_CommodityCharge_Items As Decimal

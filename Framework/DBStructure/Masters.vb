@@ -261,9 +261,10 @@ Namespace DBStructure
             MyBase.New("TMS_Depot", "ID", "Code", "Name", "Active")
         End Sub
 
-        Public Shared Function GetTMS_Depot(ByVal lDepotID As Long, ByVal typConnection As clsConnectionVars, Optional ByVal bShowError As Boolean = False) As cls_TMS_Depot
+        ''' <summary>The depot with this ID (only an active one when bActiveOnly); an empty one (ID 0) when there is none.</summary>
+        Public Shared Function GetTMS_Depot(ByVal lDepotID As Long, ByVal typConnection As clsConnectionVars, Optional ByVal bActiveOnly As Boolean = False) As cls_TMS_Depot
             Try
-                Return Load(Of cls_TMS_Depot)("SELECT * FROM TMS_Depot WHERE ID = " & lDepotID, typConnection, "GetTMS_Depot", bShowError)
+                Return Load(Of cls_TMS_Depot)("SELECT * FROM TMS_Depot WHERE ID = " & lDepotID & If(bActiveOnly, " AND Active = 1", ""), typConnection, "GetTMS_Depot")
             Catch ex As Exception
                 typConnection.chlHandler.Err_Handler(Reflection.MethodBase.GetCurrentMethod.Name, ex)
             End Try

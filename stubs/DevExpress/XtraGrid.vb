@@ -351,15 +351,27 @@ Namespace DevExpress.XtraGrid
             If e.RowIndex >= 0 AndAlso e.ColumnIndex >= 0 AndAlso Not e.ParsingApplied Then View?.ParseCell(e)
         End Sub
 
+        ''' <summary>The cell and value last posted in the current edit: one edit raises one CellValueChanged.</summary>
+        Private _oLastPosted As Tuple(Of Integer, Integer, Object)
+
+        Protected Overrides Sub OnCellBeginEdit(e As DataGridViewCellCancelEventArgs)
+            _oLastPosted = Nothing
+            MyBase.OnCellBeginEdit(e)
+        End Sub
+
         Protected Overrides Sub OnCellValueChanged(e As DataGridViewCellEventArgs)
             MyBase.OnCellValueChanged(e)
-            If e.RowIndex >= 0 AndAlso e.ColumnIndex >= 0 Then
-                Rows(e.RowIndex).Cells(e.ColumnIndex).ErrorText = ""
-                View?.OnGridCellValueChanged(e.RowIndex, Columns(e.ColumnIndex))
-            End If
+            If e.RowIndex < 0 OrElse e.ColumnIndex < 0 Then Exit Sub
+            Dim oValue As Object = Rows(e.RowIndex).Cells(e.ColumnIndex).Value
+            ' Some toolkits post an edited cell again when the edit ends later; that is the same edit.
+            If _oLastPosted IsNot Nothing AndAlso _oLastPosted.Item1 = e.RowIndex AndAlso _oLastPosted.Item2 = e.ColumnIndex AndAlso Object.Equals(_oLastPosted.Item3, oValue) Then Exit Sub
+            _oLastPosted = Tuple.Create(e.RowIndex, e.ColumnIndex, oValue)
+            Rows(e.RowIndex).Cells(e.ColumnIndex).ErrorText = ""
+            View?.OnGridCellValueChanged(e.RowIndex, Columns(e.ColumnIndex))
         End Sub
 
         Protected Overrides Sub OnCurrentCellChanged(e As EventArgs)
+            _oLastPosted = Nothing
             MyBase.OnCurrentCellChanged(e)
             View?.CheckFocusedRowChanged()
         End Sub

@@ -361,16 +361,27 @@ Namespace DevExpress.XtraGrid.Views.Grid
             GridControl?.ClearSelection()
         End Sub
 
-        ''' <summary>Adds a new row to the data source and focuses it.</summary>
+        ''' <summary>
+        ''' Adds a new row to the data source and focuses it. Table data gets a committed blank row (the grid
+        ''' shows it once); other lists take the list's own new item.
+        ''' </summary>
         Public Sub AddNewRow()
             If GridControl Is Nothing OrElse GridControl.DataSource Is Nothing Then Exit Sub
             CloseEditor()
-            If GridControl.BindingContext IsNot Nothing Then
-                GridControl.BindingContext(GridControl.DataSource, GridControl.DataMember).AddNew()
-            Else
-                TryCast(GetList(), System.ComponentModel.IBindingList)?.AddNew()
+            Dim dvRows As DataView = TryCast(GetList(), DataView)
+            If dvRows IsNot Nothing Then
+                Dim drNew As DataRow = dvRows.Table.NewRow()
+                dvRows.Table.Rows.Add(drNew)
+                For iRow As Integer = dvRows.Count - 1 To 0 Step -1
+                    If dvRows(iRow).Row Is drNew Then FocusedRowHandle = iRow : Exit Sub
+                Next
+                Exit Sub
             End If
-            FocusedRowHandle = RowCount - 1
+            Dim blList As System.ComponentModel.IBindingList = TryCast(GetList(), System.ComponentModel.IBindingList)
+            If blList Is Nothing OrElse Not blList.AllowNew Then Exit Sub
+            Dim oNew As Object = blList.AddNew()
+            TryCast(blList, System.ComponentModel.ICancelAddNew)?.EndNew(blList.IndexOf(oNew))
+            FocusedRowHandle = blList.IndexOf(oNew)
         End Sub
 
         ''' <summary>

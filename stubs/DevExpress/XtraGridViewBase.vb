@@ -139,6 +139,7 @@ Namespace DevExpress.XtraGrid.Views.Base
         Private _bFocusDeferred As Boolean
         Private _colFocusPending As GridColumn
         Private _iPosting As Integer
+        Private _bRepairQueued As Boolean
         Private _bShownPending As Boolean
         Private _sActiveFilterString As String = ""
         Private _bActiveFilterEnabled As Boolean = True
@@ -477,7 +478,10 @@ Namespace DevExpress.XtraGrid.Views.Base
 
         ''' <summary>Posts the editor's value to the row and closes the editor.</summary>
         Public Sub CloseEditor()
-            If _iPosting = 0 AndAlso Grid IsNot Nothing AndAlso Grid.IsCurrentCellInEditMode Then Grid.EndEdit()
+            If _iPosting = 0 AndAlso Grid IsNot Nothing AndAlso Grid.IsCurrentCellInEditMode Then
+                Grid.EndEdit()
+                RepairGridRows()
+            End If
         End Sub
 
         ''' <summary>Closes the editor and ends the row's edit, so its values reach the data source.</summary>
@@ -646,7 +650,27 @@ Namespace DevExpress.XtraGrid.Views.Base
 
         Private Sub List_ListChanged(sender As Object, e As ListChangedEventArgs)
             _iDataVersion += 1
+            If Not _bRepairQueued AndAlso Grid IsNot Nothing AndAlso Grid.IsHandleCreated Then
+                _bRepairQueued = True
+                Grid.BeginInvoke(New MethodInvoker(AddressOf RepairGridRows))
+            End If
             If e.ListChangedType = ListChangedType.Reset OrElse e.ListChangedType = ListChangedType.ItemDeleted OrElse e.ListChangedType = ListChangedType.ItemAdded Then CheckFocusedRowChanged()
+        End Sub
+
+        ''' <summary>
+        ''' Makes the grid show the list's rows again when its row count no longer matches the list (a row
+        ''' added while a sorted field is being edited can leave some toolkits' grids with repeated rows).
+        ''' </summary>
+        Friend Sub RepairGridRows()
+            _bRepairQueued = False
+            If Grid Is Nothing OrElse Grid.DataSource Is Nothing OrElse Grid.BindingContext Is Nothing OrElse Grid.IsCurrentCellInEditMode Then Exit Sub
+            Dim lstList As IList = GetList()
+            If lstList Is Nothing Then Exit Sub
+            Dim iShown As Integer = Grid.Rows.Count - If(Grid.AllowUserToAddRows AndAlso Grid.NewRowIndex >= 0, 1, 0)
+            If iShown = lstList.Count Then Exit Sub
+            Dim iRow As Integer = FocusedRowHandle
+            TryCast(Grid.BindingContext(Grid.DataSource, Grid.DataMember), CurrencyManager)?.Refresh()
+            If IsValidRowHandle(iRow) Then FocusedRowHandle = iRow
         End Sub
 
         ''' <summary>Makes the grid's columns anew from the view's columns.</summary>
