@@ -10,6 +10,7 @@ Namespace Pricing
         Public ReadOnly Property Handler As CentralHandlerLibrary.Handler
         Private ReadOnly _cmlFunction As CommonLibrary.CommonFunctions
         Private ReadOnly _prmParameters As ManageParameters.clsManageParameters
+        Private ReadOnly _typConnection As DBStructure.clsConnectionVars
         Private ReadOnly _mnuPricing As New ToolStripMenuItem("&Pricing")
 
         ''' <summary>Menu key and caption of each screen on the menu, in menu order.</summary>
@@ -19,6 +20,7 @@ Namespace Pricing
             Handler = chlHandler
             _cmlFunction = cmlFunction
             _prmParameters = prmParameters
+            _typConnection = DBStructure.clsCommonFunctions.InitialiseConnectionVar(chlHandler, chlHandler.DatabaseObject, chlHandler.MultiLingualObject, prmParameters)
 
             Text = "Pricing"
             IsMdiContainer = True
@@ -62,10 +64,60 @@ Namespace Pricing
             Return GetMenuForm(sMenuKey, False)
         End Function
 
+        '''<summary>A new screen for the menu key; the _Entry, _Edit and _View keys open it in that mode.</summary>
         Private Function CreateForm(ByVal sMenuKey As String) As Form
-            Select Case sMenuKey.ToLowerInvariant()
+            Dim sKey As String = sMenuKey.ToLowerInvariant()
+            Dim eMode As ICS_Enums.enumFormOpeningMode = ICS_Enums.enumFormOpeningMode.Entry
+            If sKey.EndsWith("_edit") Then eMode = ICS_Enums.enumFormOpeningMode.Edit
+            If sKey.EndsWith("_view") Then eMode = ICS_Enums.enumFormOpeningMode.View
+            Dim sScreen As String = If(sKey.Contains("_"), sKey.Substring(0, sKey.LastIndexOf("_")), sKey)
+
+            Select Case sScreen
+                Case "mnupricing", "mnucosting", "mnuwmspricing", "mnuwmscosting"
+                    Dim ePricingType As enumPricingType = GetPricingType(sScreen)
+                    If sKey.EndsWith("_listing") Then
+                        Return New frmPricing_Listing(_typConnection) With {.PricingType = ePricingType}
+                    End If
+                    ' The type is set before the mode; callers that open a rate to edit set the mode themselves.
+                    Dim frmRate As New frmPricing(Handler, _cmlFunction, _prmParameters) With {.PricingType = ePricingType}
+                    If eMode = ICS_Enums.enumFormOpeningMode.Entry Then frmRate.Mode = eMode
+                    Return frmRate
+                Case "mnupricelevel"
+                    Return New frmPriceLevel(_typConnection)
+                Case "mnupricingmethodpriority"
+                    Return New frmPricingMethodPriority(_typConnection) With {.Mode = ICS_Enums.enumFormOpeningMode.Edit}
+                Case "mnurounding"
+                    Return New frmRounding(_typConnection)
+                Case "mnuproductpricelevels"
+                    If sKey.EndsWith("_listbox") Then Return New frmProductPriceLevelsListing(_typConnection) With {.Mode = ICS_Enums.enumFormOpeningMode.Listing}
+                    Return New frmProductPriceLevels(_typConnection) With {.Mode = eMode}
+                Case "mnuproductgrouppricelevels"
+                    Return New frmProductGroupPriceLevels(_typConnection)
+                Case "mnuproductcost"
+                    If sKey.EndsWith("_listbox") Then Return New frmProductCostListing(_typConnection) With {.Mode = ICS_Enums.enumFormOpeningMode.Listing}
+                    Return New frmProductCost(_typConnection) With {.EnquiryMode = sKey.EndsWith("_enquiry")}
+                Case "mnucustomerproductcost"
+                    Return New frmCustomerProductCost(_typConnection) With {.EnquiryMode = sKey.EndsWith("_enquiry")}
+                Case "mnuproductlistpricedate"
+                    Return New frmProductListPriceDateListing(_typConnection) With {.Mode = ICS_Enums.enumFormOpeningMode.Listbox}
+                Case "mnupromotionpricing", "mnupurchasepromotionprice"
+                    Dim ePriceType As ePromotionPriceType = If(sScreen = "mnupromotionpricing", ePromotionPriceType.SalesOrder, ePromotionPriceType.PurchaseOrder)
+                    If sKey.EndsWith("_listbox") Then Return New frmPromotionPriceListing(_typConnection) With {.PriceType = ePriceType, .Mode = ICS_Enums.enumFormOpeningMode.Listing}
+                    Return New frmPromotionPrice(_typConnection) With {.PriceType = ePriceType, .Mode = eMode}
+                Case "mnuspecialprice"
+                    If sKey.EndsWith("_listbox") Then Return New frmSpecialPriceListing(_typConnection) With {.Mode = ICS_Enums.enumFormOpeningMode.Listing}
+                    Return New frmSpecialPrice(_typConnection) With {.Mode = eMode}
             End Select
             Return Nothing
+        End Function
+
+        Private Shared Function GetPricingType(ByVal sScreen As String) As enumPricingType
+            Select Case sScreen
+                Case "mnucosting" : Return enumPricingType.TMS_Costing
+                Case "mnuwmspricing" : Return enumPricingType.WMS_Pricing
+                Case "mnuwmscosting" : Return enumPricingType.WMS_Costing
+            End Select
+            Return enumPricingType.TMS_Pricing
         End Function
 
     End Class
