@@ -6,7 +6,9 @@ dotnet build Pricing.sln -nologo -v q -clp:ErrorsOnly || exit 1
 packages=$(dotnet nuget locals global-packages -l | sed 's/^global-packages: //')
 runner="$packages/xunit.runner.console/2.9.3/tools/net48/xunit.console.exe"
 results=$(mktemp)
-MONO_IOMAP=all xvfb-run -a mono "$runner" tests/bin/Debug/net48/Tests.dll -noshadow -xml "$results"
+tests="tests/bin/Debug/net48/Tests.dll"
+[ -n "$BUILD_SLOT" ] && tests="/tmp/build.$BUILD_SLOT/Tests/bin/Debug/net48/Tests.dll"
+MONO_IOMAP=all xvfb-run -a mono "$runner" "$tests" -noshadow -xml "$results"
 python3 - "$results" <<'PY'
 import sys, xml.etree.ElementTree as ET
 try:
