@@ -34,6 +34,14 @@ INSERT INTO Param (Param, Code, Description, NumField1) VALUES ('CONSIGN_FIN_STA
 INSERT INTO Param (Param, Code, Description, NumField1) VALUES ('CONSIGN_FIN_STATUS', 'INVOICED', 'Invoiced', 2)
 INSERT INTO Param (Param, Code, Description, NumField1) VALUES ('CONSIGN_FIN_STATUS', 'PAID', 'Paid', 3)
 INSERT INTO Param (Param, Code, Description, NumField1) VALUES ('CONSIGN_FIN_STATUS', 'CREDIT', 'Credit', 4)
+-- Stock order financial statuses (3 to 7 are never repriced)
+INSERT INTO Param (Param, Code, Description, NumField1) VALUES ('STOCK_ORDER_FIN_STATUS', 'ENTERED', 'Entered', 1)
+INSERT INTO Param (Param, Code, Description, NumField1) VALUES ('STOCK_ORDER_FIN_STATUS', 'PRICED', 'Priced', 2)
+INSERT INTO Param (Param, Code, Description, NumField1) VALUES ('STOCK_ORDER_FIN_STATUS', 'INVOICED', 'Invoiced', 3)
+INSERT INTO Param (Param, Code, Description, NumField1) VALUES ('STOCK_ORDER_FIN_STATUS', 'PART_PAID', 'Part paid', 4)
+INSERT INTO Param (Param, Code, Description, NumField1) VALUES ('STOCK_ORDER_FIN_STATUS', 'PAID', 'Paid', 5)
+INSERT INTO Param (Param, Code, Description, NumField1) VALUES ('STOCK_ORDER_FIN_STATUS', 'CREDITED', 'Credited', 6)
+INSERT INTO Param (Param, Code, Description, NumField1) VALUES ('STOCK_ORDER_FIN_STATUS', 'CLOSED', 'Closed', 7)
 INSERT INTO Param (Param, Code, Description, NumField1) VALUES ('COST_DISPLAY_METHOD', 'STANDARD', 'Standard cost', 1)
 INSERT INTO Param (Param, Code, Description, NumField1) VALUES ('COST_DISPLAY_METHOD', 'LASTPURCHASECOST', 'Last purchase cost', 2)
 INSERT INTO Param (Param, Code, Description, NumField1) VALUES ('UNIT_OF_MEASURE', 'EA', 'Each', 1)
@@ -216,6 +224,8 @@ INSERT INTO Param (Param, Code, Description, NumField1) VALUES ('PRICING_TABLE_T
 INSERT INTO Param (Param, Code, Description, NumField1) VALUES ('PRICING_TABLE_TYPE_ENUM', 'OVERSIZE_DIMENSION', 'Oversize Dimension', 50)
 INSERT INTO Param (Param, Code, Description, NumField1) VALUES ('PRICING_TABLE_TYPE_ENUM', 'SALES_GROUP', 'Sales Group', 51)
 INSERT INTO Param (Param, Code, Description, NumField1) VALUES ('PRICING_TABLE_TYPE_ENUM', 'MICRO_LAB_TEST', 'Micro Lab Test', 52)
+-- TextField5 = the kind's caption in pricing grids (its column names are made from it: an inventory product's code is Product_Code)
+UPDATE Param SET TextField5 = CASE WHEN Code = 'INVENTORY_PRODUCT' THEN 'Product' ELSE Description END WHERE Param = 'PRICING_TABLE_TYPE_ENUM'
 
 -- Pricing code families (NumField1 = enumPricingType; a pricing code's TextField3 holds the number)
 INSERT INTO Param (Param, Code, Description, NumField1) VALUES ('PRICINGCODE_TYPE', 'TMS_PRICING', 'TMS Pricing', 1)
@@ -372,6 +382,16 @@ INSERT INTO Param (Param, Code, Description, TextField3, FlagField1, NumField1, 
 INSERT INTO Param (Param, Code, Description, TextField3, FlagField1, NumField1, NumField2, NumField10) VALUES ('PRICING_CODE', 'ONF_GENERAL', 'Onforwarding costing', '2', 1, (SELECT ID FROM Param WHERE Param = 'PRICING_TABLE' AND Code = 'TRANSPORT_CONTRACTOR'), (SELECT ID FROM Param WHERE Param = 'PRICING_TABLE' AND Code = 'RECEIVER_AREA'), (SELECT ID FROM Param WHERE Param = 'INTERNAL_PRICING_CODE' AND Code = 'TRANSPORT_COSTING_ONFORWARDING_GENERAL'))
 INSERT INTO Param (Param, Code, Description, TextField3, FlagField1, NumField1, NumField2, NumField10) VALUES ('PRICING_CODE', 'ONF_BASIC', 'Onforwarding basic cost', '2', 0, (SELECT ID FROM Param WHERE Param = 'PRICING_TABLE' AND Code = 'TRANSPORT_CONTRACTOR'), (SELECT ID FROM Param WHERE Param = 'PRICING_TABLE' AND Code = 'RECEIVER_AREA'), (SELECT ID FROM Param WHERE Param = 'INTERNAL_PRICING_CODE' AND Code = 'TRANSPORT_COSTING_ONFORWARDING_BASIC'))
 
+-- Transport charge codes that the customer consignment engines look up by code (slot 1 customer, 2 charge zone / area, 3 pricing item)
+INSERT INTO Param (Param, Code, Description, TextField3, FlagField1, NumField1, NumField2) VALUES ('PRICING_CODE', 'FR', 'Line haul charge', '1', 1, (SELECT ID FROM Param WHERE Param = 'PRICING_TABLE' AND Code = 'CUSTOMER'), (SELECT ID FROM Param WHERE Param = 'PRICING_TABLE' AND Code = 'CHARGE_ZONE'))
+INSERT INTO Param (Param, Code, Description, TextField3, FlagField1, NumField1, NumField2) VALUES ('PRICING_CODE', 'CUBIC', 'Cubic conversion', '1', 0, (SELECT ID FROM Param WHERE Param = 'PRICING_TABLE' AND Code = 'CUSTOMER'), (SELECT ID FROM Param WHERE Param = 'PRICING_TABLE' AND Code = 'CHARGE_ZONE'))
+INSERT INTO Param (Param, Code, Description, TextField3, FlagField1, NumField1, NumField2) VALUES ('PRICING_CODE', 'OCUB', 'Onforwarding cubic conversion', '1', 0, (SELECT ID FROM Param WHERE Param = 'PRICING_TABLE' AND Code = 'CUSTOMER'), (SELECT ID FROM Param WHERE Param = 'PRICING_TABLE' AND Code = 'RECEIVER_AREA'))
+INSERT INTO Param (Param, Code, Description, TextField3, FlagField1, NumField1, NumField2) VALUES ('PRICING_CODE', 'MIN', 'Minimum invoice value', '1', 0, (SELECT ID FROM Param WHERE Param = 'PRICING_TABLE' AND Code = 'CUSTOMER'), (SELECT ID FROM Param WHERE Param = 'PRICING_TABLE' AND Code = 'CHARGE_ZONE'))
+INSERT INTO Param (Param, Code, Description, TextField3, FlagField1, NumField1, NumField2, NumField3) VALUES ('PRICING_CODE', 'FRAA', 'Freight area to area direct', '1', 1, (SELECT ID FROM Param WHERE Param = 'PRICING_TABLE' AND Code = 'CUSTOMER'), (SELECT ID FROM Param WHERE Param = 'PRICING_TABLE' AND Code = 'SENDER_AREA'), (SELECT ID FROM Param WHERE Param = 'PRICING_TABLE' AND Code = 'RECEIVER_AREA'))
+
+-- The pricing code of each family that the engines look up by family (PRICINGCODE_TYPE NumField2)
+UPDATE Param SET NumField2 = (SELECT ID FROM Param WHERE Param = 'PRICING_CODE' AND Code = 'CUST_PRICE') WHERE Param = 'PRICINGCODE_TYPE' AND NumField1 = 5
+
 -- Maximum quantity types (NumField1 = enumMaximumValueType, TextField1 = symbol shown)
 INSERT INTO Param (Param, Code, Description, NumField1, TextField1) VALUES ('PRICING_MAX_VALUE_TYPE', 'INFINITE', 'Infinite', 0, '')
 INSERT INTO Param (Param, Code, Description, NumField1, TextField1) VALUES ('PRICING_MAX_VALUE_TYPE', 'LIMITED', 'Limited', 1, '<=')
@@ -388,3 +408,25 @@ INSERT INTO Param (Param, Code, Description, NumField1, TextField4) VALUES ('GEN
 INSERT INTO Param (Param, Code, Description, NumField1, TextField4) VALUES ('GENERIC_PRICING_PRINT', 'PRN_PAGE_HEADER', 'Page header', 22, '<PAGE_HEADER HEIGHT="22"><LABEL X="0" Y="0" WIDTH="190" HEIGHT="8" FONT-SIZE="12" FONT-BOLD="TRUE">%COMPANY_INFORMATION%</LABEL><LABEL X="0" Y="8" WIDTH="110" HEIGHT="6">%COMPANY_ABN%</LABEL><LABEL X="110" Y="8" WIDTH="80" HEIGHT="6" ALIGN="RIGHT">%CorrectAt%</LABEL><LINE X1="0" Y1="18" X2="190" Y2="18"/></PAGE_HEADER>')
 INSERT INTO Param (Param, Code, Description, NumField1, TextField4) VALUES ('GENERIC_PRICING_PRINT', 'PRN_MAIN_CRITERIA_INFO', 'Main criteria', 14, '<MAIN_CRITERIA HEIGHT="14"><LABEL X="0" Y="0" WIDTH="45" HEIGHT="6" FONT-BOLD="TRUE">%MainCriteriaCodeLabel%</LABEL><LABEL X="45" Y="0" WIDTH="145" HEIGHT="6">%MainCriteriaCode%</LABEL><LABEL X="0" Y="6" WIDTH="45" HEIGHT="6" FONT-BOLD="TRUE">%MainCriteriaDescLabel%</LABEL><LABEL X="45" Y="6" WIDTH="145" HEIGHT="6">%MainCriteriaDesc%</LABEL></MAIN_CRITERIA>')
 INSERT INTO Param (Param, Code, Description, NumField1, TextField4) VALUES ('GENERIC_PRICING_PRINT', 'PRN_PAGE_FOOTER', 'Page footer', 8, '<PAGE_FOOTER HEIGHT="8"><LINE X1="0" Y1="0" X2="190" Y2="0"/><LABEL X="0" Y="1" WIDTH="190" HEIGHT="6" ALIGN="RIGHT">Page %CurPage% of %NumPages%</LABEL></PAGE_FOOTER>')
+
+-- Pricing method priority: the order in which inventory pricing tries its rules (EnumID = EnumPricingMethodPriority;
+-- a negative Priority leaves the rule out). Group percentage discount ranks above the rules whose price it discounts.
+INSERT INTO PricingMethodPriority (Code, Description, Priority, Active, EnumID) VALUES ('SPECIAL_PRICE', 'Special price', 1, 1, 3)
+INSERT INTO PricingMethodPriority (Code, Description, Priority, Active, EnumID) VALUES ('CUSTOMER_PRICE', 'Customer price', 2, 1, 2)
+INSERT INTO PricingMethodPriority (Code, Description, Priority, Active, EnumID) VALUES ('CUST_PRODUCT_PRICING_VOLUME', 'Customer product pricing volume', 3, 1, 6)
+INSERT INTO PricingMethodPriority (Code, Description, Priority, Active, EnumID) VALUES ('CUST_PRODUCT_PRICING_AREA_VOLUME', 'Customer product pricing area volume', 4, 1, 11)
+INSERT INTO PricingMethodPriority (Code, Description, Priority, Active, EnumID) VALUES ('CUST_DISCOUNT_VOLUME', 'Customer discount volume', 5, 1, 5)
+INSERT INTO PricingMethodPriority (Code, Description, Priority, Active, EnumID) VALUES ('CUST_DISCOUNT_AREA_VOLUME', 'Customer discount area volume', 6, 1, 10)
+INSERT INTO PricingMethodPriority (Code, Description, Priority, Active, EnumID) VALUES ('PRICING_GROUP_PRICE_VOLUME', 'Pricing group price volume', 7, 1, 8)
+INSERT INTO PricingMethodPriority (Code, Description, Priority, Active, EnumID) VALUES ('PRICING_GROUP_PRICE_AREA_VOLUME', 'Pricing group price area volume', 8, 1, 13)
+INSERT INTO PricingMethodPriority (Code, Description, Priority, Active, EnumID) VALUES ('PRICING_GROUP_DISCOUNT_VOLUME', 'Pricing group discount volume', 9, 1, 7)
+INSERT INTO PricingMethodPriority (Code, Description, Priority, Active, EnumID) VALUES ('PRICING_GROUP_DISCOUNT_AREA_VOLUME', 'Pricing group discount area volume', 10, 1, 12)
+INSERT INTO PricingMethodPriority (Code, Description, Priority, Active, EnumID) VALUES ('GROUP_SPECIAL_PRICE', 'Group special price', 11, 1, 14)
+INSERT INTO PricingMethodPriority (Code, Description, Priority, Active, EnumID) VALUES ('GROUP_PERCENTAGE_DISCOUNT', 'Group percentage discount', 12, 1, 15)
+INSERT INTO PricingMethodPriority (Code, Description, Priority, Active, EnumID) VALUES ('VOLUME_PRICE', 'Volume price', 13, 1, 4)
+INSERT INTO PricingMethodPriority (Code, Description, Priority, Active, EnumID) VALUES ('COST_PLUS_PRICE_VOLUME', 'Cost plus price volume', 14, 1, 9)
+INSERT INTO PricingMethodPriority (Code, Description, Priority, Active, EnumID) VALUES ('PRODUCT_PRICE_LEVEL', 'Product price level', 15, 1, 1)
+INSERT INTO PricingMethodPriority (Code, Description, Priority, Active, EnumID) VALUES ('PROMOTION_PRICE', 'Promotion price', 16, 1, 16)
+INSERT INTO PricingMethodPriority (Code, Description, Priority, Active, EnumID) VALUES ('SALES_ORDER_LINE_PRICE', 'Sales order line price', 17, 1, 17)
+INSERT INTO PricingMethodPriority (Code, Description, Priority, Active, EnumID) VALUES ('LIST_PRICE', 'List price', 18, 1, 0)
+INSERT INTO PricingMethodPriority (Code, Description, Priority, Active, EnumID) VALUES ('MANUAL_DISCOUNT', 'Manual discount', -1, 1, 18)

@@ -23,7 +23,6 @@ Namespace Pricing
             _typConnection = DBStructure.clsCommonFunctions.InitialiseConnectionVar(chlHandler, chlHandler.DatabaseObject, chlHandler.MultiLingualObject, prmParameters)
 
             Text = "Pricing"
-            IsMdiContainer = True
             Size = New Size(1024, 720)
             WindowState = FormWindowState.Maximized
             Dim mnsMain As New MenuStrip
@@ -49,14 +48,11 @@ Namespace Pricing
 
         ''' <summary>
         ''' A new form for the menu key, or Nothing for a key that opens no screen of this module.
-        ''' With bShow the form opens inside the main window at once.
+        ''' With bShow the form opens at once.
         ''' </summary>
         Public Function GetMenuForm(ByVal sMenuKey As String, ByVal bShow As Boolean) As Form Implements CentralHandlerLibrary.IApplicationObject.GetMenuForm
             Dim frmScreen As Form = CreateForm(sMenuKey)
-            If frmScreen IsNot Nothing Then
-                frmScreen.MdiParent = Me
-                If bShow Then frmScreen.Show()
-            End If
+            If frmScreen IsNot Nothing AndAlso bShow Then frmScreen.Show()
             Return frmScreen
         End Function
 

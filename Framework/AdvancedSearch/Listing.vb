@@ -187,6 +187,11 @@ Namespace AdvancedSearch
             FilterRows()
         End Sub
 
+        ''' <summary>Down from the search text goes into the rows.</summary>
+        Private Sub txtSearch_KeyDown(ByVal sender As Object, ByVal e As KeyEventArgs) Handles txtSearch.KeyDown
+            If e.KeyCode = Keys.Down AndAlso dgListing.Rows_Count > 0 Then dgListing.Focus() : e.Handled = True
+        End Sub
+
         Private Sub btnAdvSearch_Click(ByVal sender As Object, ByVal e As EventArgs) Handles btnAdvSearch.Click
             Dim colFocused As DevExpress.XtraGrid.Columns.GridColumn = dgListing.View.FocusedColumn
             Dim sText As String = txtSearch.Text.Trim()

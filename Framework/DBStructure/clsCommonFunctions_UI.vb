@@ -212,16 +212,19 @@ Namespace DBStructure
                 Dim sUpdated As String = DescribeChange("Last updated", lUpdatedByID, dteUpdated, bDateOnly, typConnection)
                 Dim sTip As String = If(bHideCreated, sUpdated, DescribeChange("Created", lCreatedByID, dteCreated, bDateOnly, typConnection) & vbNewLine & sUpdated)
                 lblLabel.Text = sUpdated
+                ' A record not saved yet (no dates) shows no label.
+                lblLabel.Visible = dteCreated.Year > 1900 OrElse dteUpdated.Year > 1900
                 If ttpToolTip IsNot Nothing Then ttpToolTip.SetToolTip(lblLabel, sTip)
             Catch ex As Exception
                 typConnection.chlHandler.Err_Handler(Reflection.MethodBase.GetCurrentMethod.Name, ex)
             End Try
         End Sub
 
-        ''' <summary>Shows who created a record that was never changed, and when.</summary>
+        ''' <summary>Shows who created a record that was never changed, and when (no label for a record not saved yet).</summary>
         Public Shared Sub ShowLastUpdatedMessage(ByVal ttpToolTip As ToolTip, ByVal lCreatedByID As Long, ByVal dteCreated As Date, ByVal lblLabel As Control, ByVal bDateOnly As Boolean, ByVal typConnection As clsConnectionVars)
             Try
                 lblLabel.Text = DescribeChange("Created", lCreatedByID, dteCreated, bDateOnly, typConnection)
+                lblLabel.Visible = dteCreated.Year > 1900
                 If ttpToolTip IsNot Nothing Then ttpToolTip.SetToolTip(lblLabel, lblLabel.Text)
             Catch ex As Exception
                 typConnection.chlHandler.Err_Handler(Reflection.MethodBase.GetCurrentMethod.Name, ex)

@@ -62,6 +62,11 @@ Namespace ICSGrid
         End Sub
     End Class
 
+    ''' <summary>The module's earlier grid (a plain data grid, before XtraDBGrid), still named by an old print interface.</summary>
+    Public Class StdGrid
+        Inherits DataGrid
+    End Class
+
     ''' <summary>A text column that selects the whole row (no cell cursor).</summary>
     Public Class DataGridSelectFullRow
         Inherits DataGridTextBoxColumn

@@ -280,9 +280,12 @@ Namespace ICSGrid
                 Dim dvRows As DataView = DataRows
                 If dvRows Is Nothing Then Exit Sub
                 For Each dcData As DataColumn In dvRows.Table.Columns
-                    ' Key columns (ID, ...ID) are carried in the rows but not shown.
-                    Dim bKey As Boolean = dcData.ColumnName.EndsWith("ID", StringComparison.OrdinalIgnoreCase)
-                    Dim colGrid As New GridColumn With {.FieldName = dcData.ColumnName, .Caption = dcData.ColumnName}
+                    ' Key columns (ID, ...ID) and the look-up's NumericValue are carried in the rows but not shown.
+                    Dim bKey As Boolean = dcData.ColumnName.EndsWith("ID", StringComparison.OrdinalIgnoreCase) OrElse
+                                          String.Equals(dcData.ColumnName, "NumericValue", StringComparison.OrdinalIgnoreCase)
+                    ' As the suite does, "EffectiveDate" is captioned "Effective Date".
+                    Dim colGrid As New GridColumn With {.FieldName = dcData.ColumnName,
+                                                        .Caption = System.Text.RegularExpressions.Regex.Replace(dcData.ColumnName, "(?<=[a-z])(?=[A-Z])", " ")}
                     View.Columns.Add(colGrid)
                     colGrid.Visible = Not bKey
                 Next

@@ -237,7 +237,6 @@ Namespace DevExpress.XtraEditors.Repository
         Inherits RepositoryItemButtonEdit
 
         Private _dteMaxValue As Date = Date.MinValue
-        Private _dteMinValue As Date = Date.MinValue
 
         Public ReadOnly Property CalendarTimeProperties As New RepositoryItemTimeEdit
 
@@ -248,17 +247,6 @@ Namespace DevExpress.XtraEditors.Repository
             End Get
             Set(value As Date)
                 _dteMaxValue = value
-                OnPropertiesChanged()
-            End Set
-        End Property
-
-        ''' <summary>Earliest date the editor takes; Date.MinValue means no limit.</summary>
-        Public Property MinValue As Date
-            Get
-                Return _dteMinValue
-            End Get
-            Set(value As Date)
-                _dteMinValue = value
                 OnPropertiesChanged()
             End Set
         End Property
@@ -356,13 +344,6 @@ Namespace DevExpress.XtraEditors.Repository
 
     Partial Public Class RepositoryItemComboBox
         Inherits RepositoryItemButtonEdit
-
-        ''' <summary>The owner combo's item list.</summary>
-        Public ReadOnly Property Items As ComboBox.ObjectCollection
-            Get
-                Return DirectCast(OwnerEdit, ComboBox).Items
-            End Get
-        End Property
     End Class
 
     Partial Public Class RepositoryItemPictureEdit

@@ -370,15 +370,6 @@ Namespace DevExpress.XtraEditors
             End Set
         End Property
 
-        Public Shadows Property MinDate As Date
-            Get
-                Return MyBase.MinDate
-            End Get
-            Set(value As Date)
-                MyBase.MinDate = If(value < DateTimePicker.MinimumDateTime, DateTimePicker.MinimumDateTime, value)
-            End Set
-        End Property
-
         Public Shadows Property Format As DateTimePickerFormat
             Get
                 Return _eFormat
@@ -396,6 +387,20 @@ Namespace DevExpress.XtraEditors
             Set(value As String)
                 _sCustomFormat = value
                 If Not _bEmpty Then MyBase.CustomFormat = value
+            End Set
+        End Property
+
+        ''' <summary>The date as shown; "" when empty (setting "" empties the editor).</summary>
+        Public Overrides Property Text As String
+            Get
+                Return If(_bEmpty, "", MyBase.Text)
+            End Get
+            Set(value As String)
+                If String.IsNullOrWhiteSpace(value) Then
+                    EditValue = Nothing
+                Else
+                    MyBase.Text = value
+                End If
             End Set
         End Property
 
@@ -427,14 +432,13 @@ Namespace DevExpress.XtraEditors
             MyBase.OnValueChanged(e)
         End Sub
 
-        ''' <summary>Puts the Properties in force: mask as display format, value range, read-only.</summary>
+        ''' <summary>Puts the Properties in force: mask as display format, latest date, read-only.</summary>
         Friend Sub ApplyProperties(riProperties As RepositoryItemDateEdit)
             If riProperties.Mask.EditMask <> "" Then
                 CustomFormat = riProperties.Mask.EditMask
                 Format = DateTimePickerFormat.Custom
             End If
             If riProperties.MaxValue <> Date.MinValue Then MaxDate = riProperties.MaxValue
-            If riProperties.MinValue <> Date.MinValue Then MinDate = riProperties.MinValue
             If riProperties.ReadOnly <> _bReadOnlyApplied Then
                 _bReadOnlyApplied = riProperties.ReadOnly
                 MyBase.Enabled = Not riProperties.ReadOnly
@@ -610,7 +614,6 @@ Namespace DevExpress.XtraEditors
 
         Private ReadOnly _apAppearance As New AppearanceObject
         Private ReadOnly _typIconOptions As New FormIconOptions
-        Private ReadOnly _lafLookAndFeel As New LookAndFeel.UserLookAndFeel
 
         Public Sub New()
             _typIconOptions._frmOwner = Me
@@ -626,12 +629,6 @@ Namespace DevExpress.XtraEditors
         Public ReadOnly Property IconOptions As FormIconOptions
             Get
                 Return _typIconOptions
-            End Get
-        End Property
-
-        Public ReadOnly Property LookAndFeel As LookAndFeel.UserLookAndFeel
-            Get
-                Return _lafLookAndFeel
             End Get
         End Property
     End Class

@@ -354,9 +354,36 @@ Namespace DevExpress.XtraGrid
         ''' <summary>The cell and value last posted in the current edit: one edit raises one CellValueChanged.</summary>
         Private _oLastPosted As Tuple(Of Integer, Integer, Object)
 
+        ''' <summary>The row put into edit for the open cell editor (ended when the editor closes).</summary>
+        Private _drvEditing As DataRowView
+
+        ''' <summary>
+        ''' The edited row is held in edit while its cell editor is open, so a sorted list does not move it
+        ''' under the editor before the value is posted (some toolkits' grids then write it to other rows).
+        ''' </summary>
         Protected Overrides Sub OnCellBeginEdit(e As DataGridViewCellCancelEventArgs)
             _oLastPosted = Nothing
             MyBase.OnCellBeginEdit(e)
+            If e.Cancel OrElse e.RowIndex < 0 Then Exit Sub
+            Dim drvRow As DataRowView = TryCast(Rows(e.RowIndex).DataBoundItem, DataRowView)
+            If drvRow IsNot Nothing AndAlso Not drvRow.IsEdit AndAlso Not drvRow.IsNew Then
+                drvRow.BeginEdit()
+                _drvEditing = drvRow
+            End If
+        End Sub
+
+        Protected Overrides Sub OnCellEndEdit(e As DataGridViewCellEventArgs)
+            MyBase.OnCellEndEdit(e)
+            Dim drvRow As DataRowView = _drvEditing
+            _drvEditing = Nothing
+            If drvRow Is Nothing OrElse Not drvRow.IsEdit Then Exit Sub
+            Try
+                drvRow.EndEdit()
+            Catch ex As Exception
+                ' A value the table refuses (constraint) is taken back and the row is marked.
+                drvRow.CancelEdit()
+                If e.RowIndex >= 0 AndAlso e.RowIndex < Rows.Count Then Rows(e.RowIndex).ErrorText = ex.Message
+            End Try
         End Sub
 
         Protected Overrides Sub OnCellValueChanged(e As DataGridViewCellEventArgs)

@@ -478,7 +478,7 @@ Namespace DevExpress.XtraGrid.Views.Base
 
         ''' <summary>Posts the editor's value to the row and closes the editor.</summary>
         Public Sub CloseEditor()
-            If _iPosting = 0 AndAlso Grid IsNot Nothing AndAlso Grid.IsCurrentCellInEditMode Then
+            If Grid IsNot Nothing AndAlso Grid.IsCurrentCellInEditMode Then
                 Grid.EndEdit()
                 RepairGridRows()
             End If
