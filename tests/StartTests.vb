@@ -1,6 +1,7 @@
 Imports Xunit
 
 ''' <summary>The program's start, as Sub Main runs it.</summary>
+<Collection("Program")>
 Public Class StartTests
 
     <Fact>

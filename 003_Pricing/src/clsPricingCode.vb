@@ -111,7 +111,7 @@ Public Class clsPricingCode
         Dim lReturn As Long = 0
         Try
             Dim lPricingCodeTypeParamID As Long = DBStructure.clsParamVar.GetID(typConnection, "INTERNAL_PRICING_CODE", CInt(eInternalPricingCode), ManageParameters.ReturnTypes.NumField1)
-            lReturn = DBStructure.clsParamVar.GetID(typConnection, "PRICING_CODE", CInt(lPricingCodeTypeParamID), ManageParameters.ReturnTypes.NumField1)
+            lReturn = DBStructure.clsParamVar.GetID(typConnection, "PRICING_CODE", CInt(lPricingCodeTypeParamID), ManageParameters.ReturnTypes.NumField10)
         Catch AnyExc As Exception
             'Handle Exception
             typConnection.chlHandler.Err_Handler(System.Reflection.MethodBase.GetCurrentMethod().Name.ToString, AnyExc, Microsoft.VisualBasic.MsgBoxStyle.Critical)
@@ -247,7 +247,7 @@ Public Class clsPricingCode
         Try
             If lPricingCodeID < 1 Then Return eReturn
             ' 1. Define the PricingCodeTypeParamID
-            Dim lPricingCodeTypeParamID As Long = Val(DBStructure.clsParamVar.GetValue(typConnection, "PRICING_CODE", CType(6, ManageParameters.ReturnTypes), lPricingCodeID, ManageParameters.ReturnTypes.NumField1))
+            Dim lPricingCodeTypeParamID As Long = Val(DBStructure.clsParamVar.GetValue(typConnection, "PRICING_CODE", CType(6, ManageParameters.ReturnTypes), lPricingCodeID, ManageParameters.ReturnTypes.NumField10))
             ' 2. Get the Internal Code from PricingCodeTypeParamID
             eReturn = Val(DBStructure.clsParamVar.GetValue(typConnection, "INTERNAL_PRICING_CODE", CType(6, ManageParameters.ReturnTypes), lPricingCodeTypeParamID, ManageParameters.ReturnTypes.NumField1))
         Catch AnyExc As Exception

@@ -84,7 +84,7 @@ Partial Public Class clsTransportPricing_GeneralFreight
                         Dim ind As Integer = typConsignmentLines.IndexOf(conLine)
                         ' A line is left to other pricing when any commodity detail entry has
                         ' ChargeableCommodityID equal to this line's index.
-                        Dim lst = typLineChargeDetail._CommodityDetail.AsEnumerable.Where(Function(x As KeyValuePair(Of Integer, cls_ConsignmentLineCommodityChargeDetail)) x.Value.ChargeableCommodityID = ind).ToList
+                        Dim lst = typLineChargeDetail._CommodityDetail.AsEnumerable.Where(Function(x As KeyValuePair(Of Integer, cls_ConsignmentLineCommodityChargeDetail)) x.Key = ind AndAlso (x.Value.ChargeableCommodityID > 0 OrElse x.Value.ChargedAsPallet)).ToList
                         If lst.Count = 0 Then
                             Dim charge As cls_ConsignmentLineCommodityChargeDetail = typLineChargeDetail._CommodityDetail(ind)
                             charge.CubicConversionUnit = GetCubicConversionUnit(typConsignment, ind, typMainPricingCode)
@@ -191,7 +191,7 @@ Partial Public Class clsTransportPricing_GeneralFreight
                         dtVolumeTotal += conLine.Metrics.Cubic
                         _bAnyWeightBasedItems = True
                         'Only price a line if it has no chargeable commodity assigned to it.
-                        Dim lst = typLineChargeDetail._CommodityDetail.AsEnumerable.Where(Function(x As KeyValuePair(Of Integer, cls_ConsignmentLineCommodityChargeDetail)) x.Value.ChargeableCommodityID = intLine).ToList
+                        Dim lst = typLineChargeDetail._CommodityDetail.AsEnumerable.Where(Function(x As KeyValuePair(Of Integer, cls_ConsignmentLineCommodityChargeDetail)) x.Key = intLine AndAlso (x.Value.ChargeableCommodityID > 0 OrElse x.Value.ChargedAsPallet)).ToList
                         If lst.Count = 0 Then
                             typMainPricingCode.AssignValuesToPricingCode(typConsignment, intLine)
                         End If
@@ -242,7 +242,7 @@ Partial Public Class clsTransportPricing_GeneralFreight
                         dtVolumeTotal += conLine.Metrics.Cubic
                         _bAnyWeightBasedItems = True
                         'Only price a line if it has no chargeable commodity assigned to it.
-                        Dim lst = typLineChargeDetail._CommodityDetail.AsEnumerable.Where(Function(x As KeyValuePair(Of Integer, cls_ConsignmentLineCommodityChargeDetail)) x.Value.ChargeableCommodityID = intLine).ToList
+                        Dim lst = typLineChargeDetail._CommodityDetail.AsEnumerable.Where(Function(x As KeyValuePair(Of Integer, cls_ConsignmentLineCommodityChargeDetail)) x.Key = intLine AndAlso (x.Value.ChargeableCommodityID > 0 OrElse x.Value.ChargedAsPallet)).ToList
                         If lst.Count = 0 Then
                             typMainPricingCode.AssignValuesToPricingCode(typConsignment, intLine)
                         End If
@@ -253,7 +253,7 @@ Partial Public Class clsTransportPricing_GeneralFreight
 
                         'Only price a line if it has no chargeable commodity assigned to it.
                         Dim ind As Integer = typConsignmentLines.IndexOf(conLine)
-                        Dim lst = typLineChargeDetail._CommodityDetail.AsEnumerable.Where(Function(x As KeyValuePair(Of Integer, cls_ConsignmentLineCommodityChargeDetail)) x.Value.ChargeableCommodityID = ind).ToList
+                        Dim lst = typLineChargeDetail._CommodityDetail.AsEnumerable.Where(Function(x As KeyValuePair(Of Integer, cls_ConsignmentLineCommodityChargeDetail)) x.Key = ind AndAlso (x.Value.ChargeableCommodityID > 0 OrElse x.Value.ChargedAsPallet)).ToList
                         If lst.Count = 0 Then
                             Dim charge As cls_ConsignmentLineCommodityChargeDetail = typLineChargeDetail._CommodityDetail.Item(ind)
                             charge.CubicConversionUnit = GetCubicConversionUnit(typConsignment, ind, typMainPricingCode)
@@ -373,7 +373,7 @@ Partial Public Class clsTransportPricing_GeneralFreight
                                 Dim decCalcWeight As Decimal
                                 Dim decCalcCubic As Decimal
                                 Dim intConvUnit As Decimal
-                                Dim lst = typLineChargeDetail._CommodityDetail.AsEnumerable.Where(Function(x As KeyValuePair(Of Integer, cls_ConsignmentLineCommodityChargeDetail)) x.Value.ChargeableCommodityID = intLine).ToList
+                                Dim lst = typLineChargeDetail._CommodityDetail.AsEnumerable.Where(Function(x As KeyValuePair(Of Integer, cls_ConsignmentLineCommodityChargeDetail)) x.Key = intLine AndAlso (x.Value.ChargeableCommodityID > 0 OrElse x.Value.ChargedAsPallet)).ToList
                                 If lst.Count = 0 Then
                                     Dim typLineCharge As cls_ConsignmentLineCommodityChargeDetail = typLineChargeDetail._CommodityDetail(intLine)
 

@@ -52,7 +52,13 @@ Namespace Pricing
         ''' </summary>
         Public Function GetMenuForm(ByVal sMenuKey As String, ByVal bShow As Boolean) As Form Implements CentralHandlerLibrary.IApplicationObject.GetMenuForm
             Dim frmScreen As Form = CreateForm(sMenuKey)
-            If frmScreen IsNot Nothing AndAlso bShow Then frmScreen.Show()
+            If frmScreen IsNot Nothing Then
+                ' A screen opens at the top left of the working area, no larger than it, so its buttons stay in reach.
+                Dim recArea As Rectangle = Screen.FromControl(Me).WorkingArea
+                frmScreen.StartPosition = FormStartPosition.Manual
+                frmScreen.Bounds = New Rectangle(recArea.Location, New Size(Math.Min(frmScreen.Width, recArea.Width), Math.Min(frmScreen.Height, recArea.Height)))
+                If bShow Then frmScreen.Show()
+            End If
             Return frmScreen
         End Function
 
@@ -86,7 +92,7 @@ Namespace Pricing
                     Return New frmRounding(_typConnection)
                 Case "mnuproductpricelevels"
                     If sKey.EndsWith("_listbox") Then Return New frmProductPriceLevelsListing(_typConnection) With {.Mode = ICS_Enums.enumFormOpeningMode.Listing}
-                    Return New frmProductPriceLevels(_typConnection) With {.Mode = eMode}
+                    Return New frmProductPriceLevels(_typConnection) With {.Mode = eMode, .ProductID = 0}
                 Case "mnuproductgrouppricelevels"
                     Return New frmProductGroupPriceLevels(_typConnection)
                 Case "mnuproductcost"

@@ -139,7 +139,7 @@ Public Class Consignment
         End Try
     End Function
 
-    Public Function Calculate(ByRef typConsignment As cls_TMS_Consignment) As Boolean
+    Public Overrides Function Calculate(ByRef typConsignment As cls_TMS_Consignment) As Boolean
         Calculate = False
         Try
             Dim typCalc As New cls_CalculationVariables

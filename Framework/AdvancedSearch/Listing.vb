@@ -187,9 +187,10 @@ Namespace AdvancedSearch
             FilterRows()
         End Sub
 
-        ''' <summary>Down from the search text goes into the rows.</summary>
+        ''' <summary>Down from the search text goes into the rows; Enter takes the focused row.</summary>
         Private Sub txtSearch_KeyDown(ByVal sender As Object, ByVal e As KeyEventArgs) Handles txtSearch.KeyDown
             If e.KeyCode = Keys.Down AndAlso dgListing.Rows_Count > 0 Then dgListing.Focus() : e.Handled = True
+            If e.KeyCode = Keys.Enter Then SelectRow() : e.Handled = True
         End Sub
 
         Private Sub btnAdvSearch_Click(ByVal sender As Object, ByVal e As EventArgs) Handles btnAdvSearch.Click

@@ -144,16 +144,16 @@ Namespace DBStructure
 
     ''' <summary>Kinds of promotion (Param PROMOTION_TYPE, NumField1).</summary>
     Public Enum PromotionTypes
-        Discount = 1
-        SupplyFree = 2
+        SupplyFree = 1
+        Discount = 2
         SupplyAlt = 3
     End Enum
 
-    ''' <summary>Outcome of a check that may find nothing.</summary>
+    ''' <summary>Outcome of a check query, compared with DatasetIsEmpty's result (TrueFalseErrorType).</summary>
     Public Enum TriStateResponses
         Success = 1
         Empty = 0
-        [Error] = -1
+        [Error] = 2
     End Enum
 
     ''' <summary>The job a manifest line does (TMS_ManifestLine.ManifestType).</summary>

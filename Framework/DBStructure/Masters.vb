@@ -104,10 +104,10 @@ Namespace DBStructure
             MyBase.New("Product", "ID", "Code", "LongDescription", "Active", "PrincipalID")
         End Sub
 
-        ''' <summary>The product with this ID (only an active one when bActiveOnly); an empty one (ID 0) when there is none.</summary>
+        ''' <summary>The product with this ID (only an active one when bActiveOnly); an empty one (ID 0) when there is none (no product asked for is no error).</summary>
         Public Shared Function GetProduct(ByVal typConnection As clsConnectionVars, ByVal lProductID As Long, Optional ByVal bActiveOnly As Boolean = False, Optional ByVal bShowError As Boolean = False) As cls_Product
             Try
-                Return Load(Of cls_Product)("SELECT * FROM Product WHERE ID = " & lProductID & If(bActiveOnly, " AND Active = 1", ""), typConnection, "GetProduct", bShowError)
+                Return Load(Of cls_Product)("SELECT * FROM Product WHERE ID = " & lProductID & If(bActiveOnly, " AND Active = 1", ""), typConnection, "GetProduct", bShowError AndAlso lProductID <> 0)
             Catch ex As Exception
                 typConnection.chlHandler.Err_Handler(Reflection.MethodBase.GetCurrentMethod.Name, ex)
             End Try

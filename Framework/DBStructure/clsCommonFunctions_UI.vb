@@ -53,7 +53,7 @@ Namespace DBStructure
             End Try
         End Sub
 
-        ''' <summary>Every editor, look-up box, check box and grid on a form (buttons, labels and containers keep their state).</summary>
+        ''' <summary>Every editor, look-up box, check box and grid on a form, and its Save/Add/Update/Delete buttons (other buttons, labels and containers keep their state).</summary>
         Public Shared Sub ChangeReadonlyForm(ByVal frmForm As Control, ByVal bReadOnly As Boolean, ByVal typConnection As clsConnectionVars)
             For Each ctlChild As Control In frmForm.Controls
                 If ctlChild.GetType.GetProperty("MainView") IsNot Nothing Then
@@ -65,6 +65,8 @@ Namespace DBStructure
                 ElseIf ctlChild.GetType.GetProperty("Properties") IsNot Nothing Then
                     SetEditorReadOnly(ctlChild, bReadOnly)
                 ElseIf TypeOf ctlChild Is CheckBox OrElse TypeOf ctlChild Is RadioButton Then
+                    ctlChild.Enabled = Not bReadOnly
+                ElseIf TypeOf ctlChild Is ButtonBase AndAlso {"btnSave", "btnAdd", "btnUpdate", "btnDelete"}.Contains(ctlChild.Name) Then
                     ctlChild.Enabled = Not bReadOnly
                 ElseIf Not (TypeOf ctlChild Is ButtonBase OrElse TypeOf ctlChild Is Label) Then
                     ChangeReadonlyForm(ctlChild, bReadOnly, typConnection)
@@ -147,13 +149,15 @@ Namespace DBStructure
 
 #Region "Validation and focus"
         ''' <summary>
-        ''' Checks a look-up box before a save: cAVT_ID needs a record; cAVT_AnyNonZero lets it be empty
+        ''' Checks a look-up box before a save: cAVT_ID needs a record (a box that takes a new code as typed: text); cAVT_AnyNonZero lets it be empty
         ''' but text in it must be a record. A failure is told to the user (unless bSilent) and focused.
         ''' </summary>
         Public Shared Function ValidateAdvText(ByVal txtBox As Object, ByVal sLabel As String, ByVal eValidation As ICS_Enums.eValAdvText, ByVal typConnection As clsConnectionVars, Optional ByVal bSilent As Boolean = False) As Boolean
             Dim bValid As Boolean
             If eValidation = ICS_Enums.eValAdvText.cAVT_ID Then
-                bValid = Val(txtBox.ID) > 0
+                ' A box that takes its text as typed (a new code) holds a value once it has text.
+                Dim txtAdvanced As ICS_DX_Controls.ICS_DX_Textbox_Advanced = TryCast(txtBox, ICS_DX_Controls.ICS_DX_Textbox_Advanced)
+                bValid = Val(txtBox.ID) > 0 OrElse (txtAdvanced IsNot Nothing AndAlso txtAdvanced.AlwaysExactMatch AndAlso txtAdvanced.Text.Trim <> "")
             Else
                 bValid = CStr(txtBox.Text).Trim = "" OrElse Val(txtBox.ID) > 0
             End If

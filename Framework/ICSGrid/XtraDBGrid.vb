@@ -13,11 +13,12 @@ Namespace ICSGrid
 
         Public Event ProcessGridKey(ByVal sender As Object, ByVal e As KeyEventArgs)
 
-        Private _sGridName As String = ""
         Private _dbcDatabase As DBConnector.iDatabaseInterface
         Private _chlHandler As CentralHandlerLibrary.Handler
         Private _bReadOnly As Boolean
         Private _bSelectFullRow As Boolean
+        Private _bAllowSorting As Boolean = True
+        Private _gdvDefault As XtraDBGridView
         Private _clrHeaderFore As Color = Color.Empty
         Private ReadOnly _dicSQLVariables As New Dictionary(Of String, String)(StringComparer.OrdinalIgnoreCase)
         ''' <summary>Values put in place of tokens of the grid's SQL as bound parameters (e.g. %SearchField1%).</summary>
@@ -34,7 +35,7 @@ Namespace ICSGrid
         ''' <summary>Parameter name whose rows the grid lists when it has no SQL of its own.</summary>
         Public Property ParamName As String = ""
         Public Property QueryObject As iQueryGeneration
-        ''' <summary>Object the screen uses to work out calculated cells; kept for it.</summary>
+        ''' <summary>The object that works out the grid's calculated cells, for the screen that sets one.</summary>
         Public Property FieldCalculationObject As Object
         ''' <summary>Seconds the last load from the database took.</summary>
         Public Property GetDataTime As Decimal
@@ -59,8 +60,28 @@ Namespace ICSGrid
 
         Public Sub New()
             TableStyles = New GridTableStyleCollection(Me)
-            MainView = New XtraDBGridView With {.GridControl = Me}
+            _gdvDefault = New XtraDBGridView With {.GridControl = Me}
         End Sub
+
+        ''' <summary>The grid's view; a view set here (by the designer) takes the grid's settings made before it.</summary>
+        Public Shadows Property MainView As DevExpress.XtraGrid.Views.Base.BaseView
+            Get
+                Return MyBase.MainView
+            End Get
+            Set(ByVal vwMain As DevExpress.XtraGrid.Views.Base.BaseView)
+                MyBase.MainView = vwMain
+                If _gdvDefault IsNot Nothing AndAlso vwMain IsNot _gdvDefault Then
+                    ViewCollection.Remove(_gdvDefault)
+                    _gdvDefault = Nothing
+                End If
+                If TypeOf vwMain Is GridView Then
+                    [ReadOnly] = _bReadOnly
+                    If _bSelectFullRow Then SelectFullRow = True
+                    AllowSorting = _bAllowSorting
+                    HeaderForeColor = _clrHeaderFore
+                End If
+            End Set
+        End Property
 
 #Region " View and data "
         ''' <summary>The grid's view (the designer sets an XtraDBGridView as MainView).</summary>
@@ -108,9 +129,10 @@ Namespace ICSGrid
 
         Public Property AllowSorting As Boolean
             Get
-                Return View.OptionsCustomization.AllowSort
+                Return _bAllowSorting
             End Get
             Set(ByVal bAllow As Boolean)
+                _bAllowSorting = bAllow
                 View.OptionsCustomization.AllowSort = bAllow
             End Set
         End Property
@@ -267,7 +289,7 @@ Namespace ICSGrid
                 View.Columns.Add(colGrid)
                 colGrid.Visible = cstStyle.Width > 0
             Next
-            View.OptionsCustomization.AllowSort = tsStyle.AllowSorting
+            AllowSorting = tsStyle.AllowSorting
             If TypeOf tsStyle.GridColumnStyles.Cast(Of Object).FirstOrDefault() Is DataGridSelectFullRow OrElse
                TypeOf tsStyle.GridColumnStyles.Cast(Of Object).FirstOrDefault() Is DataGridNoActiveCellColumn_SelectRow Then SelectFullRow = True
         End Sub
@@ -340,7 +362,6 @@ Namespace ICSGrid
         ''' (unless SQL_Statement is set) and, with AutoFillGridColumnInfo, the columns.
         ''' </summary>
         Public Sub InitialiseGrid(ByVal sGridName As String, ByVal dbcDatabase As DBConnector.iDatabaseInterface, ByVal chlHandler As CentralHandlerLibrary.Handler)
-            _sGridName = sGridName
             _dbcDatabase = dbcDatabase
             _chlHandler = chlHandler
             Dim dtDefinition As DataTable = Nothing

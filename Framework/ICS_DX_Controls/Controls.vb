@@ -99,6 +99,11 @@ Namespace ICS_DX_Controls
         Public Property Required As Boolean
         Public Property DisableMoveToNextField As Boolean
 
+        ''' <summary>Enter belongs to the box (not to the form's default button).</summary>
+        Protected Overrides Function IsInputKey(ByVal keyData As Keys) As Boolean
+            Return keyData = Keys.Enter OrElse MyBase.IsInputKey(keyData)
+        End Function
+
         Protected Overrides Sub OnKeyDown(ByVal e As KeyEventArgs)
             MyBase.OnKeyDown(e)
             If e.KeyCode = Keys.Enter AndAlso Not e.Handled Then

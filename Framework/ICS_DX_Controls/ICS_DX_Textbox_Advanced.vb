@@ -81,8 +81,13 @@ Namespace ICS_DX_Controls
                 Return _eMode
             End Get
             Set(ByVal eMode As DisplayMode)
+                ' NoUpdate locks the box; leaving NoUpdate unlocks it again.
+                If eMode = DisplayMode.NoUpdate Then
+                    [ReadOnly] = True
+                ElseIf _eMode = DisplayMode.NoUpdate Then
+                    [ReadOnly] = False
+                End If
                 _eMode = eMode
-                If eMode = DisplayMode.NoUpdate Then [ReadOnly] = True
                 ShowRecord()
             End Set
         End Property
@@ -232,7 +237,8 @@ Namespace ICS_DX_Controls
                     If FindRecord(lID, sCode, sDescription, eSearchField.Code) Then SetRecord(lID, sCode, sDescription) : Exit Sub
                     lID = 0 : sCode = sText : sDescription = sText
                     If FindRecord(lID, sCode, sDescription, eSearchField.Description) Then SetRecord(lID, sCode, sDescription) : Exit Sub
-                    If AlwaysExactMatch Then SetRecord(0, "", "") : Exit Sub
+                    ' Without a person to pick from the listing (SuppressMessages) it is no match either.
+                    If AlwaysExactMatch OrElse (CentralHandler IsNot Nothing AndAlso CentralHandler.SuppressMessages) Then SetRecord(0, "", "") : Exit Sub
                 End If
                 Browse(If(bBrowse AndAlso IsExactMatch(), "", sText))
             Finally
@@ -240,9 +246,9 @@ Namespace ICS_DX_Controls
             End Try
         End Sub
 
-        ''' <summary>Opens the listing of MenuName (or of the Param rows) as a dialog and takes the picked record.</summary>
+        ''' <summary>Opens the listing of MenuName (or of the Param rows) as a dialog and takes the picked record (not in runs without a person).</summary>
         Private Sub Browse(ByVal sSearchText As String)
-            If CentralHandler Is Nothing Then Exit Sub
+            If CentralHandler Is Nothing OrElse CentralHandler.SuppressMessages Then Exit Sub
             Dim lstListing As AdvancedSearch.Listing = Nothing
             If MenuName <> "" AndAlso CentralHandler.ApplicationObject IsNot Nothing Then
                 lstListing = TryCast(CentralHandler.ApplicationObject.GetMenuForm(MenuName, False), AdvancedSearch.Listing)

@@ -17,6 +17,7 @@ Namespace Print_Preview
     ''' &lt;LINE X1 Y1 X2 Y2/&gt; and &lt;IMAGE X Y WIDTH HEIGHT IMAGE/&gt; (IMAGE: key of the image list) are placed
     ''' relative to the block. A report (&lt;REPORT&gt;&lt;HEADER&gt; &lt;BODY&gt; &lt;FOOTER&gt;) is laid out into such
     ''' pages from its data: the body once per row, &lt;DATA FIELD=".." FORMAT=".."&gt; showing the row's value.
+    ''' The page size is A4 (portrait, or landscape with bLandscape).
     ''' </summary>
     Public Class PrintPreview
         Private ReadOnly _bLandscape As Boolean
@@ -29,14 +30,33 @@ Namespace Print_Preview
         End Sub
 
 #Region " Entry points "
-        ''' <summary>Shows the pages in a preview window (from which they can be printed).</summary>
+        ''' <summary>Shows the pages in a preview window, from which they can be printed or saved as PDF.</summary>
         Public Sub PrintPreview(ByVal sPages As String(), ByVal oOwner As Object, ByVal hshImages As Hashtable, ByVal oOptions As Object)
             _sPages = sPages
             _hshImages = If(hshImages, New Hashtable)
-            Using pdDocument As PrintDocument = NewDocument()
-                Using dlgPreview As New PrintPreviewDialog With {.Document = pdDocument, .Width = 900, .Height = 700}
-                    dlgPreview.ShowDialog(TryCast(oOwner, IWin32Window))
-                End Using
+            Dim rcScreen As Rectangle = Screen.PrimaryScreen.WorkingArea
+            Using frmPreview As New Form With {.Text = "Print Preview", .StartPosition = FormStartPosition.CenterScreen, .ShowInTaskbar = False,
+                                               .Size = New Size(Math.Min(If(_bLandscape, 1180, 880), rcScreen.Width), Math.Min(900, rcScreen.Height))}
+                Dim pnlPages As New FlowLayoutPanel With {.Dock = DockStyle.Fill, .AutoScroll = True, .BackColor = Color.Gray,
+                                                          .FlowDirection = FlowDirection.TopDown, .WrapContents = False}
+                For iPage As Integer = 0 To sPages.Length - 1
+                    pnlPages.Controls.Add(New PictureBox With {.Image = RenderPage(iPage, 96), .SizeMode = PictureBoxSizeMode.AutoSize, .Margin = New Padding(20, 10, 20, 10)})
+                Next
+                Dim tsTools As New ToolStrip With {.GripStyle = ToolStripGripStyle.Hidden}
+                tsTools.Items.Add("Print", Nothing, Sub() PrintPages(frmPreview))
+                tsTools.Items.Add("Save as PDF", Nothing, Sub()
+                                                               Using dlgSave As New SaveFileDialog With {.Filter = "PDF file (*.pdf)|*.pdf", .FileName = "Report.pdf"}
+                                                                   If dlgSave.ShowDialog(frmPreview) = DialogResult.OK Then PrintToPDF(dlgSave.FileName, _sPages, oOwner, _hshImages, oOptions)
+                                                               End Using
+                                                           End Sub)
+                tsTools.Items.Add("Close", Nothing, Sub() frmPreview.Close())
+                tsTools.Items.Add(New ToolStripLabel(sPages.Length & " page(s)") With {.Alignment = ToolStripItemAlignment.Right})
+                frmPreview.Controls.Add(pnlPages)
+                frmPreview.Controls.Add(tsTools)
+                frmPreview.ShowDialog(TryCast(oOwner, IWin32Window))
+                For Each picPage As PictureBox In pnlPages.Controls
+                    picPage.Image.Dispose()
+                Next
             End Using
         End Sub
 
@@ -49,59 +69,78 @@ Namespace Print_Preview
         Public Sub PrintToPDF(ByVal sFileName As String, ByVal sPages As String(), ByVal oOwner As Object, ByVal hshImages As Hashtable, ByVal oOptions As Object)
             _sPages = sPages
             _hshImages = If(hshImages, New Hashtable)
-            Dim szPage As SizeF = If(_bLandscape, New SizeF(297, 210), New SizeF(210, 297))
             Const dDpi As Double = 150
             Dim lstJpegs As New List(Of Byte())
             For iPage As Integer = 0 To sPages.Length - 1
-                Using bmpPage As New Bitmap(CInt(szPage.Width / 25.4 * dDpi), CInt(szPage.Height / 25.4 * dDpi))
-                    bmpPage.SetResolution(CSng(dDpi), CSng(dDpi))
-                    Using grPage As Graphics = Graphics.FromImage(bmpPage)
-                        grPage.Clear(Color.White)
-                        grPage.PageUnit = GraphicsUnit.Millimeter
-                        DrawPage(grPage, sPages(iPage))
-                    End Using
+                Using bmpPage As Bitmap = RenderPage(iPage, dDpi)
                     Using msJpeg As New IO.MemoryStream
                         bmpPage.Save(msJpeg, Imaging.ImageFormat.Jpeg)
                         lstJpegs.Add(msJpeg.ToArray())
                     End Using
                 End Using
             Next
-            WritePdf(sFileName, lstJpegs, szPage, dDpi)
+            WritePdf(sFileName, lstJpegs, PageSizeMm(), dDpi)
         End Sub
 #End Region
 
 #Region " Printing "
-        Private Function NewDocument() As PrintDocument
-            Dim pdDocument As New PrintDocument
-            pdDocument.DefaultPageSettings.Landscape = _bLandscape
-            AddHandler pdDocument.BeginPrint, Sub() _iPage = 0
-            AddHandler pdDocument.PrintPage, AddressOf OnPrintPage
-            Return pdDocument
+        Private Function PageSizeMm() As SizeF
+            Return If(_bLandscape, New SizeF(297, 210), New SizeF(210, 297))
         End Function
+
+        ''' <summary>Page iPage drawn on a white A4 bitmap at dDpi.</summary>
+        Private Function RenderPage(ByVal iPage As Integer, ByVal dDpi As Double) As Bitmap
+            Dim szPage As SizeF = PageSizeMm()
+            Dim bmpPage As New Bitmap(CInt(szPage.Width / 25.4 * dDpi), CInt(szPage.Height / 25.4 * dDpi))
+            bmpPage.SetResolution(CSng(dDpi), CSng(dDpi))
+            Using grPage As Graphics = Graphics.FromImage(bmpPage)
+                grPage.Clear(Color.White)
+                grPage.PageUnit = GraphicsUnit.Pixel
+                DrawPage(grPage, _sPages(iPage), CSng(dDpi / 25.4))
+            End Using
+            Return bmpPage
+        End Function
+
+        ''' <summary>Sends the pages to a printer the user picks.</summary>
+        Private Sub PrintPages(ByVal frmOwner As Form)
+            Using pdDocument As New PrintDocument
+                pdDocument.DefaultPageSettings.Landscape = _bLandscape
+                AddHandler pdDocument.BeginPrint, Sub() _iPage = 0
+                AddHandler pdDocument.PrintPage, AddressOf OnPrintPage
+                Try
+                    Using dlgPrint As New PrintDialog With {.Document = pdDocument, .UseEXDialog = True}
+                        If dlgPrint.ShowDialog(frmOwner) = DialogResult.OK Then pdDocument.Print()
+                    End Using
+                Catch ex As Exception
+                    ' No printer installed, or the printer failed.
+                    MessageBox.Show(frmOwner, ex.Message, "Print", MessageBoxButtons.OK, MessageBoxIcon.Exclamation)
+                End Try
+            End Using
+        End Sub
 
         Private Sub OnPrintPage(ByVal sender As Object, ByVal e As PrintPageEventArgs)
             If _iPage < _sPages.Length Then
-                e.Graphics.PageUnit = GraphicsUnit.Millimeter
-                ' The printer's own hard margin is already applied to the graphics origin.
-                e.Graphics.TranslateTransform(-e.PageSettings.HardMarginX * 0.254F, -e.PageSettings.HardMarginY * 0.254F)
-                DrawPage(e.Graphics, _sPages(_iPage))
+                ' Units of 1/100 inch; the printer's own hard margin is already applied to the graphics origin.
+                e.Graphics.PageUnit = GraphicsUnit.Display
+                e.Graphics.TranslateTransform(-e.PageSettings.HardMarginX, -e.PageSettings.HardMarginY)
+                DrawPage(e.Graphics, _sPages(_iPage), 100 / 25.4F)
             End If
             _iPage += 1
             e.HasMorePages = _iPage < _sPages.Length
         End Sub
 
-        ''' <summary>Draws one page of markup; blocks are stacked from the top margin.</summary>
-        Private Sub DrawPage(ByVal grPage As Graphics, ByVal sPage As String)
+        ''' <summary>Draws one page of markup (sngScale: drawing units per mm); blocks are stacked from the top margin.</summary>
+        Private Sub DrawPage(ByVal grPage As Graphics, ByVal sPage As String, ByVal sngScale As Single)
             Dim xdPage As New XmlDocument
             xdPage.LoadXml("<PAGE>" & sPage & "</PAGE>")
             Dim sngTop As Single = PrintingMargin.Top
             For Each xnBlock As XmlNode In xdPage.DocumentElement.ChildNodes
                 If Not TypeOf xnBlock Is XmlElement Then Continue For
                 If IsItem(xnBlock.Name) Then
-                    DrawItem(grPage, CType(xnBlock, XmlElement), PrintingMargin.Left, sngTop)
+                    DrawItem(grPage, CType(xnBlock, XmlElement), PrintingMargin.Left, sngTop, sngScale)
                 Else
                     For Each xnItem As XmlNode In xnBlock.ChildNodes
-                        If TypeOf xnItem Is XmlElement Then DrawItem(grPage, CType(xnItem, XmlElement), PrintingMargin.Left, sngTop)
+                        If TypeOf xnItem Is XmlElement Then DrawItem(grPage, CType(xnItem, XmlElement), PrintingMargin.Left, sngTop, sngScale)
                     Next
                     sngTop += Number(xnBlock, "HEIGHT")
                 End If
@@ -112,16 +151,20 @@ Namespace Print_Preview
             Return sName = "LABEL" OrElse sName = "LINE" OrElse sName = "IMAGE" OrElse sName = "DATA"
         End Function
 
-        Private Sub DrawItem(ByVal grPage As Graphics, ByVal xeItem As XmlElement, ByVal sngLeft As Single, ByVal sngTop As Single)
+        Private Sub DrawItem(ByVal grPage As Graphics, ByVal xeItem As XmlElement, ByVal sngLeft As Single, ByVal sngTop As Single, ByVal sngScale As Single)
+            ' Positions are mm from the page's corner, drawn in the page's units.
+            Dim fnX As Func(Of String, Single) = Function(sName) (sngLeft + Number(xeItem, sName)) * sngScale
+            Dim fnY As Func(Of String, Single) = Function(sName) (sngTop + Number(xeItem, sName)) * sngScale
+            Dim rcItem As New RectangleF(fnX("X"), fnY("Y"), Number(xeItem, "WIDTH") * sngScale, Number(xeItem, "HEIGHT") * sngScale)
             Select Case xeItem.Name
                 Case "LINE"
-                    Using penLine As New Pen(ItemColor(xeItem), 0.2F)
-                        grPage.DrawLine(penLine, sngLeft + Number(xeItem, "X1"), sngTop + Number(xeItem, "Y1"), sngLeft + Number(xeItem, "X2"), sngTop + Number(xeItem, "Y2"))
+                    Using penLine As New Pen(ItemColor(xeItem), 0.2F * sngScale)
+                        grPage.DrawLine(penLine, fnX("X1"), fnY("Y1"), fnX("X2"), fnY("Y2"))
                     End Using
                 Case "IMAGE"
                     Dim sImage As String = Attribute(xeItem, "IMAGE")
                     Dim imgItem As Image = TryCast(_hshImages(If(sImage = "", Attribute(xeItem, "NAME"), sImage)), Image)
-                    If imgItem IsNot Nothing Then grPage.DrawImage(imgItem, sngLeft + Number(xeItem, "X"), sngTop + Number(xeItem, "Y"), Number(xeItem, "WIDTH"), Number(xeItem, "HEIGHT"))
+                    If imgItem IsNot Nothing Then grPage.DrawImage(imgItem, rcItem)
                 Case "LABEL", "DATA"
                     Dim eStyle As FontStyle = If(Flag(xeItem, "FONT-BOLD"), FontStyle.Bold, FontStyle.Regular) Or If(Flag(xeItem, "FONT-ITALIC"), FontStyle.Italic, FontStyle.Regular) Or
                                               If(Flag(xeItem, "FONT-UNDERLINE"), FontStyle.Underline, FontStyle.Regular)
@@ -135,8 +178,7 @@ Namespace Print_Preview
                                 Case "RIGHT" : sfAlign.Alignment = StringAlignment.Far
                                 Case Else : sfAlign.Alignment = StringAlignment.Near
                             End Select
-                            grPage.DrawString(xeItem.InnerText, fntItem, brItem,
-                                              New RectangleF(sngLeft + Number(xeItem, "X"), sngTop + Number(xeItem, "Y"), Number(xeItem, "WIDTH"), Number(xeItem, "HEIGHT")), sfAlign)
+                            grPage.DrawString(xeItem.InnerText, fntItem, brItem, rcItem, sfAlign)
                         End Using
                     End Using
             End Select

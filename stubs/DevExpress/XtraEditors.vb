@@ -428,7 +428,18 @@ Namespace DevExpress.XtraEditors
         End Sub
 
         Protected Overrides Sub OnValueChanged(e As EventArgs)
-            If Not _bSetting Then SetEmpty(False)
+            If Not _bSetting Then
+                SetEmpty(False)
+                ' A date the user picks or types is entered (Checked), as in a ticked date box.
+                If Not Checked Then
+                    _bSetting = True
+                    Try
+                        Checked = True
+                    Finally
+                        _bSetting = False
+                    End Try
+                End If
+            End If
             MyBase.OnValueChanged(e)
         End Sub
 

@@ -386,6 +386,13 @@ Namespace DevExpress.XtraGrid
             End Try
         End Sub
 
+        ''' <summary>Leaving the grid posts the focused row's edit to the data (as leaving the row does).</summary>
+        Protected Overrides Sub OnLeave(e As EventArgs)
+            MyBase.OnLeave(e)
+            If IsCurrentCellInEditMode Then EndEdit()
+            If DataSource IsNot Nothing AndAlso BindingContext IsNot Nothing Then BindingContext(DataSource, DataMember).EndCurrentEdit()
+        End Sub
+
         Protected Overrides Sub OnCellValueChanged(e As DataGridViewCellEventArgs)
             MyBase.OnCellValueChanged(e)
             If e.RowIndex < 0 OrElse e.ColumnIndex < 0 Then Exit Sub

@@ -765,8 +765,10 @@ Namespace DevExpress.XtraGrid.Views.Base
                 .StandardTab = Not _typOptionsNavigation.UseTabKey
                 .Invalidate()
             End With
+            ' Options leave the column order as it is (re-ordering rebuilds the grid's columns, which drops its
+            ' rows when this runs while the grid binds a new data source, e.g. from a CurrentCellChanged handler).
             For Each colColumn As GridColumn In _colColumns
-                If colColumn._dgcColumn IsNot Nothing Then colColumn.OnChanged(False)
+                If colColumn._dgcColumn IsNot Nothing Then colColumn.ApplyToGridColumn(colColumn._dgcColumn)
             Next
         End Sub
 

@@ -273,7 +273,7 @@ Namespace DevExpress.XtraGrid.Columns
             Return _dgcColumn
         End Function
 
-        Private Sub ApplyToGridColumn(dgcColumn As DataGridViewColumn)
+        Friend Sub ApplyToGridColumn(dgcColumn As DataGridViewColumn)
             dgcColumn.HeaderText = _sCaption
             dgcColumn.Visible = Visible
             Dim riEdit As RepositoryItem = _riColumnEdit

@@ -346,7 +346,7 @@ Namespace SqlServer
                 Return "DELETE FROM " & Render(dsp.Target) & If(dsp.WhereClause IsNot Nothing, " " & Render(dsp.WhereClause), "")
             End If
             ' DELETE alias FROM ... JOIN ...: the rows of the target that the join finds.
-            Dim sRef = Render(dsp.Target)
+            Dim sRef = TargetRef(dsp.FromClause, Render(dsp.Target))
             Return "DELETE FROM " & FindTable(dsp.FromClause, sRef) & " WHERE rowid IN (SELECT " & sRef & ".rowid " & Render(dsp.FromClause) &
                 If(dsp.WhereClause IsNot Nothing, " " & Render(dsp.WhereClause), "") & ")"
         End Function
@@ -363,9 +363,19 @@ Namespace SqlServer
                 Return "UPDATE " & Render(usp.Target) & " SET " & String.Join(", ", lstSet) & If(usp.WhereClause IsNot Nothing, " " & Render(usp.WhereClause), "")
             End If
             ' UPDATE x SET ... FROM <joins with x>: the target is joined to the FROM's own copy of it by rowid.
-            Dim sRef = Render(usp.Target)
+            Dim sRef = TargetRef(usp.FromClause, Render(usp.Target))
             Return "UPDATE " & FindTable(usp.FromClause, sRef) & " AS __upd SET " & String.Join(", ", lstSet) & " " & Render(usp.FromClause) &
                 " WHERE __upd.ID = " & sRef & ".ID" & If(usp.WhereClause IsNot Nothing, " AND (" & Render(usp.WhereClause.SearchCondition) & ")", "")
+        End Function
+
+        ' The target of UPDATE/DELETE ... FROM as the FROM names it: a target named by its table stands for that
+        ' table's aliased instance in the FROM (UPDATE T SET ... FROM T AS A ...).
+        Private Function TargetRef(ByVal frc As FromClause, ByVal sRef As String) As String
+            Dim sWanted = sRef.Trim("["c, "]"c)
+            Dim lstTables = AllTables(frc)
+            If lstTables.Any(Function(ntr) String.Equals(If(ntr.Alias IsNot Nothing, ntr.Alias.Value, ntr.SchemaObject.BaseIdentifier.Value), sWanted, StringComparison.OrdinalIgnoreCase)) Then Return sRef
+            Dim ntrAliased = lstTables.FirstOrDefault(Function(ntr) ntr.Alias IsNot Nothing AndAlso String.Equals(ntr.SchemaObject.BaseIdentifier.Value, sWanted, StringComparison.OrdinalIgnoreCase))
+            Return If(ntrAliased Is Nothing, sRef, "[" & ntrAliased.Alias.Value & "]")
         End Function
 
         ' The table that a name (alias or table) in a FROM clause stands for.

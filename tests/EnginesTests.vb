@@ -1,0 +1,512 @@
+Imports Xunit
+Imports DBStructure
+
+' The engines keep shared caches (pricing preferences, pricing code IDs, the default connection): tests run one at a time.
+<Assembly: CollectionBehavior(DisableTestParallelization:=True)>
+
+''' <summary>
+''' A caller's session on a new database file made from the Database folder: the handler (messages
+''' suppressed, errors kept), the connector, the parameters and the connection, plus plain SQL for
+''' the business rows a test needs (customers, products, rates through the pricing tables).
+''' </summary>
+Public Class EngineDb
+    Public ReadOnly chlHandler As CentralHandlerLibrary.Handler
+    Public ReadOnly dbcConnector As DBConnector.clsDBConnector
+    Public ReadOnly typConnection As clsConnectionVars
+
+    Public Sub New()
+        Dim sFolder = IO.Path.Combine(IO.Path.GetTempPath(), "engines_" & Guid.NewGuid.ToString("N"))
+        IO.Directory.CreateDirectory(sFolder)
+        dbcConnector = New DBConnector.clsDBConnector("SqlServer", "Data Source=" & IO.Path.Combine(sFolder, "pricing.db"))
+        If Not dbcConnector.RunScriptFolder(IO.Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "Database")) Then Throw dbcConnector.GetErrorException
+        chlHandler = New CentralHandlerLibrary.Handler With {.UserID = "1", .UserName = "admin", .SuppressMessages = True, .DatabaseObject = dbcConnector}
+        Dim prmParameters As New ManageParameters.clsManageParameters With {.CentralHandler = chlHandler}
+        typConnection = clsCommonFunctions.InitialiseConnectionVar(chlHandler, dbcConnector, chlHandler.MultiLingualObject, prmParameters)
+    End Sub
+
+    ''' <summary>Runs one statement; for an INSERT returns the new row's ID.</summary>
+    Public Function Exec(ByVal sSQL As String) As Long
+        Assert.True(dbcConnector.ExecSQL(sSQL), sSQL)
+        If Not sSQL.StartsWith("INSERT INTO ") Then Return 0
+        Return CLng(dbcConnector.GetDataTable("SELECT MAX(ID) FROM " & sSQL.Split(" "c)(2)).Rows(0)(0))
+    End Function
+
+    Public Function ParamID(ByVal sParam As String, ByVal sCode As String) As Long
+        Return CLng(dbcConnector.GetDataTable("SELECT ID FROM Param WHERE Param = '" & sParam & "' AND Code = '" & sCode & "'").Rows(0)(0))
+    End Function
+
+    Public Function Customer() As Long
+        Return Exec("INSERT INTO Debtor (DebtorNo, DebtorName) VALUES ('C1', 'Customer one')")
+    End Function
+
+    Public Function Product(ByVal sCode As String) As Long
+        Return Exec("INSERT INTO Product (Code, LongDescription) VALUES ('" & sCode & "', 'Product " & sCode & "')")
+    End Function
+
+    ''' <summary>
+    ''' A rate of pricing code sCode for the table IDs of slots 1.. from dteEffective: the effective
+    ''' date's fixed and minimum values, and quantity breaks {from, to, fixed, per unit}.
+    ''' </summary>
+    Public Sub AddRate(ByVal sCode As String, ByVal lTableIDs() As Long, ByVal dteEffective As Date, ByVal decFixed As Decimal, ByVal decMinimum As Decimal, ByVal ParamArray decBreaks()() As Decimal)
+        ' Each slot also keeps the pricing table of the code's slot (NumField1..9, 11..13), as the rate screen saves it.
+        Dim lCodeID = ParamID("PRICING_CODE", sCode)
+        Dim sColumns = "", sValues = ""
+        For iSlot = 0 To lTableIDs.Length - 1
+            sColumns &= ", PricingTableID_" & (iSlot + 1) & ", PricingTableTypeID_" & (iSlot + 1)
+            sValues &= ", " & lTableIDs(iSlot) & ", (SELECT ISNULL(NumField" & If(iSlot < 9, iSlot + 1, iSlot + 2) & ", 0) FROM Param WHERE ID = " & lCodeID & ")"
+        Next
+        Dim lHeaderID = Exec("INSERT INTO PricingHeader (PricingCodeID, LastUpdated" & sColumns & ") VALUES (" & lCodeID & ", GETDATE()" & sValues & ")")
+        Dim lEffectiveID = Exec("INSERT INTO PricingEffectiveDate (PricingHeaderID, EffectiveDate, EndDate, ReviewDate, FixedValue, MinimumValue, Active, CreatedByID, DateCreated, UpdatedByID, DateUpdated) VALUES (" &
+                                lHeaderID & ", '" & dteEffective.ToString("yyyy-MM-dd") & "', '2099-12-31', '2099-12-31', " & decFixed & ", " & decMinimum & ", 1, 1, GETDATE(), 1, GETDATE())")
+        For Each decBreak In decBreaks
+            Exec("INSERT INTO PricingQuantityBreak (PricingEffectiveDateID, QtyFrom, QtyTo, FixedValue, ValuePerUnit) VALUES (" & lEffectiveID & ", " & decBreak(0) & ", " & decBreak(1) & ", " & decBreak(2) & ", " & decBreak(3) & ")")
+        Next
+    End Sub
+
+    ''' <summary>A consignment of the customer on 1 June 2025 with one line (items, kg, m3), loaded as a caller loads it.</summary>
+    Public Function Consignment(ByVal lCustomerID As Long, ByVal lChargeZoneID As Long, ByVal decWeight As Decimal, ByVal decCubic As Decimal, Optional ByVal lSenderAreaID As Long = 0, Optional ByVal lReceiverAreaID As Long = 0, Optional ByVal lFinancialStatusID As Long = 0) As cls_TMS_Consignment
+        Dim lID = Exec("INSERT INTO TMS_Consignment (Consignment_Number, Consignment_Date, PickupDate, DebtorID, ChargeZoneID, SenderAreaID, ReceiverAreaID, FinancialStatusID) VALUES ('CN1', '2025-06-01', '2025-06-01', " &
+                       lCustomerID & ", " & lChargeZoneID & ", " & lSenderAreaID & ", " & lReceiverAreaID & ", " & lFinancialStatusID & ")")
+        Exec("INSERT INTO TMS_ConsignmentLine (ConsignmentID, LineNumber, Items, Weight, Cubic) VALUES (" & lID & ", 1, 2, " & decWeight & ", " & decCubic & ")")
+        Dim typConsignment = clsConsignment.GetConsignment(lID, typConnection, False)
+        typConsignment.ConsignmentLines = clsConsignmentLine.GetConsignmentLines(lID, typConnection, clsConsignmentLine.EnumConsignmentLineTable.TMS_ConsignmentLine, False)
+        Return typConsignment
+    End Function
+
+    ''' <summary>A customer variant picked as the ERP picks it: its assembly loaded from the program folder, the class created by name.</summary>
+    Public Function LoadVariant(ByVal sAssembly As String, ByVal sClass As String, ByVal oArgument As Object) As Object
+        Dim asmVariant = Reflection.Assembly.LoadFrom(IO.Path.Combine(AppDomain.CurrentDomain.BaseDirectory, sAssembly & ".dll"))
+        Return asmVariant.CreateInstance(sClass, False, Reflection.BindingFlags.Default, Nothing, New Object() {oArgument}, Nothing, Nothing)
+    End Function
+
+    Public Sub AssertNoErrors()
+        Assert.Empty(chlHandler.ErrorLog)
+    End Sub
+End Class
+
+''' <summary>The pricing engines and customer variants, called as other modules of the ERP call them.</summary>
+Public Class EnginesTests
+
+    <Fact>
+    Public Sub ConsignmentIsPricedByItsWeightBreakAndTaxed()
+        Dim db As New EngineDb
+        Dim lCustomerID = db.Customer()
+        Dim lZoneID = db.Exec("INSERT INTO ChargeZone (Code, Description) VALUES ('Z1', 'Zone one')")
+        db.AddRate("GF", {lCustomerID, lZoneID}, #1/1/2024#, 0D, 0D, {0D, 500D, 0D, 0.5D}, {500D, 999999D, 0D, 0.4D})
+        Dim engPricing As New Pricing.Consignment(db.chlHandler)
+
+        Dim typLight = db.Consignment(lCustomerID, lZoneID, 100D, 0D)
+        Assert.True(engPricing.Calculate(typLight))
+        Assert.Equal(50D, typLight.SubTotal)
+        Assert.Equal(5D, typLight.Tax)
+        Assert.Equal(55D, typLight.Total)
+        Assert.Equal(DBConnector.YesNoType.Yes, typLight.PricedOK)
+
+        Dim typHeavy = db.Consignment(lCustomerID, lZoneID, 600D, 0D)
+        Assert.True(engPricing.Calculate(typHeavy))
+        Assert.Equal(240D, typHeavy.SubTotal)
+
+        ' An invoiced consignment is left as it is.
+        Dim typInvoiced = db.Consignment(lCustomerID, lZoneID, 100D, 0D, lFinancialStatusID:=db.ParamID("CONSIGN_FIN_STATUS", "INVOICED"))
+        Assert.True(engPricing.Calculate(typInvoiced))
+        Assert.Equal(0D, typInvoiced.SubTotal)
+        Assert.True(engPricing.CalculateID(typLight.ID))
+        db.AssertNoErrors()
+    End Sub
+
+    <Fact>
+    Public Sub CubicIsConvertedToWeightByTheCustomersRate()
+        Dim db As New EngineDb
+        Dim lCustomerID = db.Customer()
+        Dim lZoneID = db.Exec("INSERT INTO ChargeZone (Code, Description) VALUES ('Z1', 'Zone one')")
+        db.AddRate("CUBIC", {lCustomerID, lZoneID}, #1/1/2024#, 250D, 0D)
+        Dim engPricing As New Pricing.Consignment(db.chlHandler)
+        Assert.Equal(500D, engPricing.GetCubicConversion(lCustomerID, #6/1/2025#, 2, lZoneID, False))
+        Assert.Equal(0D, engPricing.GetCubicConversion(lCustomerID, #6/1/2025#, 0, lZoneID, False))
+        db.AssertNoErrors()
+    End Sub
+
+    <Fact>
+    Public Sub CustomerOrderLinesArePricedWithTheLineMinimum()
+        Dim db As New EngineDb
+        Dim lCustomerID = db.Customer()
+        Dim lWarehouseID = db.Exec("INSERT INTO WMS_Warehouse (Code, Description) VALUES ('W1', 'Warehouse one')")
+        db.AddRate("SR", {lCustomerID, lWarehouseID}, #1/1/2024#, 1.5D, 5D)
+        Dim typOrder As New cls_CustomerOrder With {.OrderDate = #6/1/2025#, .CustomerID = lCustomerID, .WarehouseID = lWarehouseID}
+        typOrder.CustomerOrderLines.Add(New cls_CustomerOrderLine With {.ProductID = 1, .QtyOrdered = 10})
+        typOrder.CustomerOrderLines.Add(New cls_CustomerOrderLine With {.ProductID = 2, .QtyOrdered = 2})
+
+        Assert.True(New Pricing.CustomerOrder(db.typConnection).Calculate(typOrder))
+        Assert.Equal(15D, typOrder.CustomerOrderLines(0).LineTotal)
+        Assert.Equal(5D, typOrder.CustomerOrderLines(1).LineTotal)
+        Assert.Equal(20D, typOrder.SubTotal)
+        Assert.Equal(2D, typOrder.Tax)
+        Assert.Equal(22D, typOrder.TotalAmount)
+        db.AssertNoErrors()
+    End Sub
+
+    <Fact>
+    Public Sub StockOrderIsPricedAtTheWarehouseRate()
+        Dim db As New EngineDb
+        Dim lCustomerID = db.Customer()
+        Dim lWarehouseID = db.Exec("INSERT INTO WMS_Warehouse (Code, Description) VALUES ('W1', 'Warehouse one')")
+        Dim lPrincipalID = db.Exec("INSERT INTO WMS_Principal (CustomerID) VALUES (" & lCustomerID & ")")
+        db.AddRate("SR", {lCustomerID, lWarehouseID}, #1/1/2024#, 2D, 0D)
+        Dim typOrder As New cls_StockOrder With {.OrderDate = #6/1/2025#, .PrincipalID = lPrincipalID, ._DebtorID = lCustomerID, .WarehouseID = lWarehouseID,
+            .FinancialStatusID = db.ParamID("STOCK_ORDER_FIN_STATUS", "ENTERED")}
+        typOrder.StockOrderLines = {New cls_StockOrderLine With {.ProductID = 1, .QtyOrdered = 7}}
+
+        Assert.True(New Pricing.StockOrder(db.typConnection).Calculate(typOrder))
+        Assert.Equal(14D, typOrder.StockOrderLines(0).LineTotal)
+        Assert.Equal(14D, typOrder.SubTotal)
+        Assert.Equal(15.4D, typOrder.TotalAmount)
+        db.AssertNoErrors()
+    End Sub
+
+    <Fact>
+    Public Sub WarehouseServiceChargeAppliesTheMinimum()
+        Dim db As New EngineDb
+        Dim lCustomerID = db.Customer()
+        Dim lWarehouseID = db.Exec("INSERT INTO WMS_Warehouse (Code, Description) VALUES ('W1', 'Warehouse one')")
+        Dim lServiceID = db.Exec("INSERT INTO Param (Param, Code, Description) VALUES ('SERVICE_CODE', 'PICK', 'Picking')")
+        db.AddRate("SR", {lCustomerID, lWarehouseID}, #1/1/2024#, 0.8D, 10D)
+        Dim engPricing As New Pricing.WMS_ServiceRate_Pricing(db.typConnection)
+        Dim fnCharge = Function(decQty As Decimal) engPricing.Calculate(New Pricing.WMS_PricingDetail With {.CustomerID = lCustomerID, .WarehouseID = lWarehouseID, .ServiceCodeID = lServiceID, .PricingDate = #6/1/2025#, .Qty = decQty})
+
+        Dim typTwenty = fnCharge(20D)
+        Assert.Equal(0.8D, typTwenty.UnitRate)
+        Assert.Equal(16D, typTwenty.TotalAmount)
+        ' 5 x 0.80 = 4.00 is below the minimum of 10.00.
+        Assert.Equal(10D, fnCharge(5D).TotalAmount)
+        db.AssertNoErrors()
+    End Sub
+
+    <Fact>
+    Public Sub InventoryPriceTakesTheQuantityBreakAndTheRuleOfHighestPriority()
+        Dim db As New EngineDb
+        Dim lCustomerID = db.Customer()
+        Dim lProductID = db.Product("P1")
+        Dim lSpecialID = db.Product("P2")
+        Dim lUOMID = db.ParamID("UNIT_OF_MEASURE", "EA")
+        db.AddRate("CUST_PRICE", {lCustomerID, lProductID, lUOMID}, #1/1/2024#, 0D, 0D, {0D, 10D, 12D, 0D}, {10D, 999999D, 10D, 0D})
+        db.AddRate("CUST_PRICE", {lCustomerID, lSpecialID, lUOMID}, #1/1/2024#, 0D, 0D, {0D, 999999D, 20D, 0D})
+        db.Exec("INSERT INTO SpecialPrice (ProductID, UOMID, CustomerID, Price, StartDate, EndDate, Active) VALUES (" & lSpecialID & ", " & lUOMID & ", " & lCustomerID & ", 17.5, '2025-01-01', '2025-12-31', 1)")
+        Dim engPricing As New Pricing.Inventory_Pricing(db.typConnection)
+        Dim fnPrice = Function(lID As Long, decQty As Decimal) engPricing.GetPrice(New Pricing.IMS_PricingDetail With {.CustomerID = lCustomerID, .ProductID = lID, .UnitOfMeasureID = lUOMID, .PricingDate = #6/1/2025#, .Qty = decQty})
+
+        Dim typSmall = fnPrice(lProductID, 3D)
+        Assert.True(typSmall.UnitPriceFound)
+        Assert.Equal(12D, typSmall.UnitPrice)
+        Assert.Equal(36D, typSmall.TotalAmount)
+        Assert.Equal(10D, fnPrice(lProductID, 12D).UnitPrice)
+        ' The special price ranks above the customer's contract price.
+        Assert.Equal(17.5D, fnPrice(lSpecialID, 2D).UnitPrice)
+        db.AssertNoErrors()
+    End Sub
+
+    <Fact>
+    Public Sub PromotionDiscountBecomesADiscountLineWhileItRuns()
+        Dim db As New EngineDb
+        Dim lCustomerID = db.Customer()
+        Dim lProductID = db.Product("P1")
+        Dim lDiscountProductID = db.Product("PROMO")
+        Dim lUOMID = db.ParamID("UNIT_OF_MEASURE", "EA")
+        Dim lPromotionID = db.Exec("INSERT INTO PromotionPrice (Code, Description, EffectiveDate, EndDate, EnteredDate, LastUpdated, EnteredByID, LastUpdatedByID, Active, PromotionTypeID, PriceType, IsPercentageDiscount, Discount, Qty, CustomerID, ProductID, UOMID) VALUES ('TEN', 'Ten percent off', '2025-01-01', '2025-12-31', '2025-01-01', '2025-01-01', 1, 1, 1, " &
+                                   db.ParamID("PROMOTION_TYPE", "DISCOUNT") & ", 2, 1, 10, 1, " & lCustomerID & ", " & lProductID & ", " & lUOMID & ")")
+        Dim fnOrder = Function(dteDate As Date)
+                          Dim typOrder As New Pricing.cls_GetPromoPriceHeader With {.PriceDate = dteDate, .OrderDate = dteDate, .CustomerID = lCustomerID, .PromoProductID = lDiscountProductID}
+                          typOrder.Lines.Add(New Pricing.cls_GetPromoPriceLine With {.ID = 1, .ProductID = lProductID, .ParamUOMID = lUOMID, .Qty = 5, .UnitPrice = 20, .ListPrice = 20})
+                          Return Pricing.clsGetPromoPrice.CalcPromoPrice(typOrder, db.chlHandler, db.typConnection.prmParameters)
+                      End Function
+
+        ' 10% of 5 x 20.00 comes back as one discount line of -10.00.
+        Dim typJune = fnOrder(#6/1/2025#)
+        Assert.True(typJune.PricedOK)
+        Dim typLine = Assert.Single(typJune.NewLines)
+        Assert.Equal(lDiscountProductID, typLine.ProductID)
+        Assert.Equal(-10D, CDec(typLine.UnitPrice))
+        Assert.Equal(lPromotionID, typLine.PromotionPriceID)
+        Assert.Empty(fnOrder(#1/15/2026#).NewLines)
+        db.AssertNoErrors()
+    End Sub
+
+    <Fact>
+    Public Sub ProductPriceLevelGivesTheCustomersLevelAndTheListPriceInEffect()
+        Dim db As New EngineDb
+        Dim lProductID = db.Product("P1")
+        Dim lUOMID = db.ParamID("UNIT_OF_MEASURE", "EA")
+        Dim lListID = db.Exec("INSERT INTO PriceLevel (Code, Description, DiscountLevel) VALUES ('LIST', 'List price', 0)")
+        Dim lTradeID = db.Exec("INSERT INTO PriceLevel (Code, Description, DiscountLevel) VALUES ('TRADE', 'Trade price', 1)")
+        Dim lCodeID = db.Exec("INSERT INTO Param (Param, Code, Description, NumField1) VALUES ('DEBTOR_PRICING_CODE', 'TRADE', 'Trade customers', " & lTradeID & ")")
+        Dim lCustomerID = db.Exec("INSERT INTO Debtor (DebtorNo, DebtorName, PricingCodeID) VALUES ('C1', 'Customer one', " & lCodeID & ")")
+        For Each oRow In {({lListID, "2024-01-01", 50}), ({lTradeID, "2024-01-01", 40}), ({lListID, "2025-07-01", 60})}
+            db.Exec("INSERT INTO ProductPriceLevel (ProductID, UOMID, EffectiveDate, PriceLevelID, Price) VALUES (" & lProductID & ", " & lUOMID & ", '" & oRow(1) & "', " & oRow(0) & ", " & oRow(2) & ")")
+        Next
+        Dim engPricing As New Pricing.ProductPricing(db.typConnection)
+
+        Dim typJune = engPricing.GetPrice(New Pricing.ProductPriceDetail With {.CustomerID = lCustomerID, .ProductID = lProductID, .UOMID = lUOMID, .PricingDate = #6/1/2025#, .Qty = 1})
+        Assert.True(typJune.PriceFound)
+        Assert.Equal(40D, typJune.UnitPrice)
+        Assert.Equal(50D, typJune.ListPrice)
+        Assert.Equal(60D, engPricing.GetListPrice(New Pricing.ProductPriceDetail With {.ProductID = lProductID, .UOMID = lUOMID, .PricingDate = #8/1/2025#, .Qty = 1}).UnitPrice)
+        db.AssertNoErrors()
+    End Sub
+
+    <Fact>
+    Public Sub ProductCostsAreTheOnesInEffectOnTheDate()
+        Dim db As New EngineDb
+        Dim lProductID = db.Product("P1")
+        For Each oRow In {({"2024-01-01", 8}), ({"2025-03-01", 9}), ({"2025-09-01", 11})}
+            db.Exec("INSERT INTO ProductCost (ProductID, EffectiveDate, CostPrice, LabourCost, UserID, LastUpdated) VALUES (" & lProductID & ", '" & oRow(0) & "', " & oRow(1) & ", 3, 1, '2024-01-01')")
+        Next
+        Dim typCost = Pricing.clsProductCost.GetProductCost(#6/1/2025#, lProductID, db.chlHandler, db.typConnection.prmParameters)
+        Assert.Equal(9D, CDec(typCost.CostPrice))
+        Assert.Equal(#3/1/2025#, typCost.EffectiveDate)
+
+        ' The customer's own cost, by the same rule.
+        Dim lCustomerID = db.Customer()
+        For Each oRow In {({"2025-01-01", 7.25}), ({"2025-08-01", 7.75})}
+            db.Exec("INSERT INTO CustomerProductCost (CustomerID, ProductID, EffectiveDate, CostPrice, UserID, LastUpdated) VALUES (" & lCustomerID & ", " & lProductID & ", '" & oRow(0) & "', " & oRow(1) & ", 1, '2025-01-01')")
+        Next
+        Assert.Equal(7.25D, CDec(Pricing.clsCustomerProductCost.GetCustomerProductCost(#6/1/2025#, lCustomerID, lProductID, db.typConnection).CostPrice))
+
+        ' A sundry product's cost is split from its sale price by the percentages of its SUNDRY_PRODUCT_COSTING row.
+        db.Exec("INSERT INTO Param (Param, Code, Description, NumField1, NumField2, NumField3, NumField4, NumField5, NumField6) VALUES ('SUNDRY_PRODUCT_COSTING', 'P1', 'Sundry P1', " & lProductID & ", 40, 10, 50, 0, 0)")
+        Dim typSundry = Pricing.clsProductCost.GetSundryProductCost(200D, lProductID, db.typConnection)
+        Assert.Equal(80D, CDec(typSundry.LabourCost))
+        Assert.Equal(100D, CDec(typSundry.MaterialCost))
+        Assert.Equal(200D, CDec(typSundry.CostPrice))
+        db.AssertNoErrors()
+    End Sub
+
+    ''' <summary>A consignment of 100 kg / 0.2 m3 from SYD to MEL in zone Z1, with line-haul, area-to-area and cubic rates.</summary>
+    Private Function TransportRates(ByVal db As EngineDb, ByRef lCustomerID As Long, ByRef lZoneID As Long, ByRef lFromID As Long, ByRef lToID As Long) As Boolean
+        lCustomerID = db.Customer()
+        lZoneID = db.Exec("INSERT INTO ChargeZone (Code, Description) VALUES ('Z1', 'Zone one')")
+        lFromID = db.Exec("INSERT INTO PickupDeliveryArea (Code, Description) VALUES ('SYD', 'Sydney')")
+        lToID = db.Exec("INSERT INTO PickupDeliveryArea (Code, Description) VALUES ('MEL', 'Melbourne')")
+        db.AddRate("FR", {lCustomerID, lZoneID, db.ParamID("PRICING_ITEM", "KGS")}, #1/1/2024#, 0D, 30D, {0D, 500D, 5D, 0.4D}, {500D, 999999D, 0D, 0.3D})
+        db.AddRate("FRAA", {lCustomerID, lFromID, lToID}, #1/1/2024#, 0D, 30D, {0D, 999999D, 7D, 0.6D})
+        db.AddRate("CUBIC", {lCustomerID, lZoneID}, #1/1/2024#, 250D, 0D)
+        Return True
+    End Function
+
+    <Theory>
+    <InlineData("ZalteLor", "ZalteLor.Consignment")>
+    <InlineData("RETAILPricing", "RETAIL_Pricing.Consignment")>
+    Public Sub AreaToAreaVariantPricesTheConsignmentWhenLoadedByName(ByVal sAssembly As String, ByVal sClass As String)
+        Dim db As New EngineDb
+        Dim lCustomerID, lZoneID, lFromID, lToID As Long
+        TransportRates(db, lCustomerID, lZoneID, lFromID, lToID)
+        Dim engPricing As Pricing.Consignment = db.LoadVariant(sAssembly, sClass, db.chlHandler)
+        Assert.Equal(sClass, engPricing.GetType.FullName)
+
+        ' 100 kg x 0.60 + 7.00 from the area-to-area rate; the cubic weight 0.2 x 250 = 50 kg is less.
+        Dim typConsignment = db.Consignment(lCustomerID, lZoneID, 100D, 0.2D, lFromID, lToID)
+        Assert.True(CType(engPricing, Pricing.IConsignmentPricingInterface).Calculate(typConsignment))
+        Assert.Equal(67D, typConsignment.SubTotal)
+        Assert.Equal(6.7D, typConsignment.Tax)
+        Assert.Equal(73.7D, typConsignment.Total)
+        Assert.Equal(50.0, typConsignment.CubicWeight)
+        db.AssertNoErrors()
+    End Sub
+
+    <Fact>
+    Public Sub LineHaulVariantChargesTheGreaterOfDeadAndCubicWeight()
+        Dim db As New EngineDb
+        Dim lCustomerID, lZoneID, lFromID, lToID As Long
+        TransportRates(db, lCustomerID, lZoneID, lFromID, lToID)
+        Dim engPricing As Pricing.Consignment = db.LoadVariant("DalneLix", "DalneLix.Consignment", db.chlHandler)
+
+        ' Dead weight: 100 kg in the 0-500 break, 5.00 + 100 x 0.40.
+        Dim typDead = db.Consignment(lCustomerID, lZoneID, 100D, 0.2D)
+        Assert.True(engPricing.Calculate(typDead))
+        Assert.Equal(45D, typDead.SubTotal)
+        Assert.Equal(49.5D, typDead.Total)
+        ' Cubic weight: 0.6 m3 x 250 = 150 kg is charged, 5.00 + 150 x 0.40.
+        Dim typCubic = db.Consignment(lCustomerID, lZoneID, 100D, 0.6D)
+        Assert.True(engPricing.Calculate(typCubic))
+        Assert.Equal(65D, typCubic.SubTotal)
+        Assert.Equal(150.0, typCubic.ChargeWeight)
+        db.AssertNoErrors()
+    End Sub
+
+    <Fact>
+    Public Sub RetailInventoryVariantTakesTheCatalogueVolumePriceWhenItIsLower()
+        Dim db As New EngineDb
+        Dim lCustomerID = db.Customer()
+        Dim lProductID = db.Product("P1")
+        Dim lUOMID = db.ParamID("UNIT_OF_MEASURE", "EA")
+        db.AddRate("CPV", {lCustomerID, lProductID, lUOMID}, #1/1/2024#, 0D, 0D, {0D, 999999D, 0D, 10D})
+        db.AddRate("CPPV", {0, lProductID, lUOMID}, #1/1/2024#, 0D, 0D, {0D, 10D, 0D, 11D}, {10D, 999999D, 0D, 9.5D})
+        Dim engPricing As Pricing.Inventory_Pricing = db.LoadVariant("RETAILPricing", "RETAIL_Pricing.Inventory_Pricing", db.typConnection)
+        Dim fnPrice = Function(decQty As Decimal) engPricing.GetPrice(New Pricing.IMS_PricingDetail With {.CustomerID = lCustomerID, .ProductID = lProductID, .UnitOfMeasureID = lUOMID, .PricingDate = #6/1/2025#, .Qty = decQty})
+
+        ' 5 at the customer's 10.00 (50) beats the catalogue's 11.00 (55); 12 at the catalogue's 9.50 (114) beats 120.
+        Dim typFive = fnPrice(5D)
+        Assert.Equal(10D, typFive.UnitPrice)
+        Assert.Equal(50D, typFive.TotalAmount)
+        Dim typTwelve = fnPrice(12D)
+        Assert.Equal(9.5D, typTwelve.UnitPrice)
+        Assert.Equal(114D, typTwelve.TotalAmount)
+        db.AssertNoErrors()
+    End Sub
+
+    <Fact>
+    Public Sub SubcontractorCostIsTheItemRateRaisedToTheContractorMinimum()
+        Dim db As New EngineDb
+        Dim lCustomerID = db.Customer()
+        Dim lCreditorID = db.Exec("INSERT INTO Creditor (Code, Name) VALUES ('T1', 'Trucks')")
+        Dim lSubcontractorID = db.Exec("INSERT INTO TMS_Subcontractor (CreditorID, CostCalculationMethodPID) VALUES (" & lCreditorID & ", " & db.ParamID("SUBCON_COST_CALC_METHOD", "PROPORTION") & ")")
+        db.AddRate("CON_COST", {lSubcontractorID}, #1/1/2024#, 0D, 0D, {0D, 999999D, 4D, 0.25D})
+        db.AddRate("CON_MINIMUM", {lSubcontractorID}, #1/1/2024#, 10D, 0D)
+        Dim fnCost = Function(iItems As Integer)
+                         Dim lID = db.Exec("INSERT INTO TMS_Consignment (Consignment_Number, Consignment_Date, DateEntered, DeliveryDate, DebtorID, SubcontractorID) VALUES ('CN" & iItems & "', '2025-06-01', '2025-06-01', '2025-06-02', " & lCustomerID & ", " & lSubcontractorID & ")")
+                         db.Exec("INSERT INTO TMS_ConsignmentLine (ConsignmentID, LineNumber, Items, Weight) VALUES (" & lID & ", 1, " & iItems & ", 100)")
+                         Dim clsCosting As New Pricing.clsTransportMainCosting(db.typConnection) With {.Consignment = clsConsignment.GetConsignment(lID, db.typConnection, False)}
+                         clsCosting.Consignment.ConsignmentLines = clsConsignmentLine.GetConsignmentLines(lID, db.typConnection, clsConsignmentLine.EnumConsignmentLineTable.TMS_ConsignmentLine, False)
+                         Assert.True(clsCosting.Calculate())
+                         Assert.Equal(clsCosting.CarrierCost, CDec(db.dbcConnector.GetDataTable("SELECT SubContractorCost FROM TMS_ConsignmentCost WHERE ConsignmentID = " & lID).Rows(0)(0)))
+                         Return clsCosting.CarrierCost
+                     End Function
+
+        ' 4.00 + 40 items x 0.25 = 14.00; 4.00 + 2 x 0.25 = 4.50 is raised to the minimum of 10.00.
+        Assert.Equal(14D, fnCost(40))
+        Assert.Equal(10D, fnCost(2))
+        db.AssertNoErrors()
+    End Sub
+
+    <Fact>
+    Public Sub ManifestPickupDeliveryCostUsesTheGreaterOfWeightAndLoadingMetresAndTheMinimum()
+        Dim db As New EngineDb
+        Dim lRouteID = db.Exec("INSERT INTO RouteHeader (Code, Description) VALUES ('R1', 'Route one')")
+        db.AddRate("PUD_COST", {0, lRouteID}, #1/1/2024#, 0D, 50D, {0D, 999999D, 0D, 0.1D})
+        Dim fnCost = Function(decWeight As Decimal, decCubic As Decimal)
+                         Dim typManifest As New cls_TMS_Manifest With {.ID = 1, .DateEntered = #6/1/2025#, .RouteCodeID = lRouteID, ._TotalWeight = decWeight, ._TotalCubic = decCubic}
+                         Assert.True(New Pricing.Transport_Costing(db.typConnection).GetCost(typManifest))
+                         Return Assert.Single(typManifest.ManifestExtraCosts)
+                     End Function
+
+        ' 800 kg against 0.5 m3 x 1000 = 500: 800 x 0.10 = 80.00.
+        Dim typHeavy = fnCost(800D, 0.5D)
+        Assert.Equal(800D, CDec(typHeavy.Quantity))
+        Assert.Equal(80D, CDec(typHeavy.Total))
+        ' 0.2 m3 gives 200 against 100 kg: 200 x 0.10 = 20.00, raised to the minimum of 50.00.
+        Dim typLight = fnCost(100D, 0.2D)
+        Assert.Equal(200D, CDec(typLight.Quantity))
+        Assert.Equal(50D, CDec(typLight.Total))
+        db.AssertNoErrors()
+    End Sub
+
+    <Fact>
+    Public Sub CustomerPriceListIsLaidOutAndPreviewed()
+        Dim db As New EngineDb
+        Dim lProductID = db.Product("P1")
+        Dim lTradeID = db.Exec("INSERT INTO PriceLevel (Code, Description, DiscountLevel, UserID, LastUpdated) VALUES ('TRADE', 'Trade price', 1, 1, '2024-01-01')")
+        Dim lCodeID = db.Exec("INSERT INTO Param (Param, Code, Description, NumField1) VALUES ('DEBTOR_PRICING_CODE', 'TRADE', 'Trade customers', " & lTradeID & ")")
+        Dim lCustomerID = db.Exec("INSERT INTO Debtor (DebtorNo, DebtorName, PricingCodeID) VALUES ('C1', 'Customer one', " & lCodeID & ")")
+        db.Exec("INSERT INTO ProductPriceLevel (ProductID, UOMID, EffectiveDate, PriceLevelID, Price) VALUES (" & lProductID & ", " & db.ParamID("UNIT_OF_MEASURE", "EA") & ", '2024-01-01', " & lTradeID & ", 40)")
+        Using frmMainWindow As New Pricing.frmMain(db.chlHandler, New CommonLibrary.CommonFunctions, db.typConnection.prmParameters)
+            db.chlHandler.ApplicationObject = frmMainWindow
+            ' The preview is modal: it is read and closed from inside its own message loop.
+            Dim sPages As String = ""
+            Using tmrClose As New Timer With {.Interval = 100}
+                AddHandler tmrClose.Tick, Sub()
+                                              Dim frmPreview = Application.OpenForms.Cast(Of Form).FirstOrDefault(Function(f) f.Text = "Print Preview")
+                                              If frmPreview Is Nothing Then Exit Sub
+                                              tmrClose.Stop()
+                                              Dim tsTools = frmPreview.Controls.OfType(Of ToolStrip).First
+                                              sPages = tsTools.Items(tsTools.Items.Count - 1).Text
+                                              frmPreview.Close()
+                                          End Sub
+                tmrClose.Start()
+                Assert.True(New Pricing.CustomerPricingPrinting(db.typConnection).PrintPriceList(lCustomerID, #6/1/2025#, #6/1/2025#, #6/30/2025#, True, True, True, 0))
+            End Using
+            Assert.Equal("1 page(s)", sPages)
+        End Using
+        db.AssertNoErrors()
+    End Sub
+
+    <Fact>
+    Public Sub SalesOrderLinesGetTheDeliveryAndRebateCostsOfTheConfiguredCodes()
+        Dim db As New EngineDb
+        Dim lCustomerID = db.Customer()
+        Dim lProductID = db.Product("P1")
+        Dim lOtherID = db.Product("P2")
+        ' The user names the costing codes in the COSTING preferences.
+        For Each sKind In {"DELIVERY", "REBATE"}
+            Dim lCodeID = db.ParamID("PRICING_CODE", "SO_" & sKind & "_COST")
+            db.Exec("UPDATE ClientPreferences SET DefaultID = " & lCodeID & ", Value = '" & lCodeID & "' WHERE PrefGroup = 'COSTING' AND PrefKey = 'SALES_ORDER_LINE_" & sKind & "_COST'")
+        Next
+        db.AddRate("SO_DELIVERY_COST", {lCustomerID, lProductID}, #1/1/2024#, 1.25D, 0D)
+        db.AddRate("SO_REBATE_COST", {lCustomerID, lProductID}, #1/1/2024#, 0.5D, 0D)
+        Dim typOrder As New cls_SalesOrder With {.CustomerID = lCustomerID, .OrderDate = #6/1/2025#, .DeliveryDate = #6/2/2025#}
+        typOrder.SalesOrderLines = New List(Of cls_SalesOrderLine) From {New cls_SalesOrderLine With {.ProductID = lProductID, .Qty = 3}, New cls_SalesOrderLine With {.ProductID = lOtherID, .Qty = 3}}
+
+        New Pricing.Inventory_Costing(db.typConnection).ApplyLineCosts(db.typConnection, typOrder)
+        Assert.Equal(1.25D, typOrder.SalesOrderLines(0).DeliveryUnitCost)
+        Assert.Equal(0.5D, typOrder.SalesOrderLines(0).RebateUnitCost)
+        Assert.Equal(0D, typOrder.SalesOrderLines(1).DeliveryUnitCost)
+        db.AssertNoErrors()
+    End Sub
+
+    <Fact>
+    Public Sub MicroLabTestCostFallsBackToTheLabsRateForAnyProduct()
+        Dim db As New EngineDb
+        Dim lLabID = db.Exec("INSERT INTO Creditor (Code, Name) VALUES ('L1', 'Lab one')")
+        Dim lProductID = db.Product("P1")
+        Dim lOtherID = db.Product("P2")
+        Const lTestID As Long = 7
+        db.AddRate("LAB_COST", {lLabID, lProductID, lTestID}, #1/1/2024#, 25D, 0D)
+        db.AddRate("LAB_COST", {lLabID, 0, lTestID}, #1/1/2024#, 30D, 0D)
+        Dim engPricing As New Pricing.MicroLabTestPricing(db.typConnection)
+
+        Dim typOwn = engPricing.GetPrice(lLabID, lProductID, lTestID, #6/1/2025#)
+        Assert.True(typOwn.TestCostFound)
+        Assert.Equal(25D, typOwn.TestCost)
+        Assert.Equal(30D, engPricing.GetPrice(lLabID, lOtherID, lTestID, #6/1/2025#).TestCost)
+        Assert.False(engPricing.GetPrice(lLabID, lProductID, lTestID + 1, #6/1/2025#).TestCostFound)
+        db.AssertNoErrors()
+    End Sub
+
+    <Fact>
+    Public Sub RoundingMovesTheLastDigitsToTheNearestValueInTheirDirection()
+        Dim db As New EngineDb
+        ' ROUND_DIGITS is 2: the last two digits of the amount are looked up.
+        For Each oRow In {({43, "UP", 45}), ({47, "DOWN", 45}), ({48, "UP", 50})}
+            db.Exec("INSERT INTO Rounding (Digit, DirectionID, NearestValue) VALUES (" & oRow(0) & ", " & db.ParamID("ROUNDING_DIRECTION", oRow(1)) & ", " & oRow(2) & ")")
+        Next
+        Dim clsRound As New Pricing.clsRounding(db.typConnection)
+        Assert.Equal(12.45D, clsRound.Rounding(12.43D))
+        Assert.Equal(12.45D, clsRound.Rounding(12.47D))
+        Assert.Equal(12.5D, clsRound.Rounding(12.48D))
+        Assert.Equal(12.41D, clsRound.Rounding(12.41D))
+        db.AssertNoErrors()
+    End Sub
+
+    <Fact>
+    Public Sub CustomerPricingIsCopiedToAnotherCustomerAndDeleted()
+        Dim db As New EngineDb
+        Dim lFromID = db.Customer()
+        Dim lToID = db.Exec("INSERT INTO Debtor (DebtorNo, DebtorName) VALUES ('C2', 'Customer two')")
+        Dim lProductID = db.Product("P1")
+        Dim lUOMID = db.ParamID("UNIT_OF_MEASURE", "EA")
+        Dim lCodeID = db.ParamID("PRICING_CODE", "CUST_PRICE")
+        db.AddRate("CUST_PRICE", {lFromID, lProductID, lUOMID}, #1/1/2024#, 0D, 0D, {0D, 10D, 12D, 0D}, {10D, 999999D, 10D, 0D})
+        Dim clsCopy As New Pricing.clsCopyCustomerPricing(db.typConnection)
+
+        Assert.True(clsCopy.CopyPricingToCustomer(lCodeID, lFromID, lToID, #1/1/2024#, True, #7/1/2025#, Nothing, Nothing, "Copied", True))
+        Dim dtbCopy = db.dbcConnector.GetDataTable("SELECT PED.EffectiveDate, PED.Notes, (SELECT COUNT(*) FROM PricingQuantityBreak Q WHERE Q.PricingEffectiveDateID = PED.ID) AS Breaks FROM PricingHeader PH INNER JOIN PricingEffectiveDate PED ON PED.PricingHeaderID = PH.ID WHERE PH.PricingTableID_1 = " & lToID)
+        Assert.Equal(1, dtbCopy.Rows.Count)
+        Assert.Equal(#7/1/2025#, CDate(dtbCopy.Rows(0)("EffectiveDate")))
+        Assert.Equal(2, CInt(dtbCopy.Rows(0)("Breaks")))
+        Dim engPricing As New Pricing.Inventory_Pricing(db.typConnection)
+        Assert.Equal(10D, engPricing.GetPrice(New Pricing.IMS_PricingDetail With {.CustomerID = lToID, .ProductID = lProductID, .UnitOfMeasureID = lUOMID, .PricingDate = #8/1/2025#, .Qty = 12}).UnitPrice)
+
+        Assert.True(clsCopy.DeletePricingForCustomer(lToID, lCodeID))
+        Assert.Equal(0, CInt(db.dbcConnector.GetDataTable("SELECT COUNT(*) FROM PricingHeader WHERE PricingTableID_1 = " & lToID).Rows(0)(0)))
+        Assert.Equal(1, CInt(db.dbcConnector.GetDataTable("SELECT COUNT(*) FROM PricingHeader WHERE PricingTableID_1 = " & lFromID).Rows(0)(0)))
+        db.AssertNoErrors()
+    End Sub
+
+End Class
