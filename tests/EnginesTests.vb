@@ -205,7 +205,7 @@ Public Class EnginesTests
     End Sub
 
     <Fact>
-    Public Sub PromotionDiscountBecomesADiscountLineWhileItRuns()
+    Public Sub PurchasePromotionDiscountBecomesADiscountLineWhileItRuns()
         Dim db As New EngineDb
         Dim lCustomerID = db.Customer()
         Dim lProductID = db.Product("P1")
@@ -219,7 +219,7 @@ Public Class EnginesTests
                           Return Pricing.clsGetPromoPrice.CalcPromoPrice(typOrder, db.chlHandler, db.typConnection.prmParameters)
                       End Function
 
-        ' 10% of 5 x 20.00 comes back as one discount line of -10.00.
+        ' A purchase order's promotion (PriceType 2): 10% of 5 x 20.00 comes back as one discount line of -10.00.
         Dim typJune = fnOrder(#6/1/2025#)
         Assert.True(typJune.PricedOK)
         Dim typLine = Assert.Single(typJune.NewLines)
@@ -227,6 +227,36 @@ Public Class EnginesTests
         Assert.Equal(-10D, CDec(typLine.UnitPrice))
         Assert.Equal(lPromotionID, typLine.PromotionPriceID)
         Assert.Empty(fnOrder(#1/15/2026#).NewLines)
+        db.AssertNoErrors()
+    End Sub
+
+    <Fact>
+    Public Sub BestSalesOrderPriceTakesThePromotionOnlyWhenItIsCheaper()
+        Dim db As New EngineDb
+        Dim lCustomerID = db.Customer()
+        Dim lProductID = db.Product("P1")
+        Dim lDiscountProductID = db.Product("PROMO")
+        Dim lUOMID = db.ParamID("UNIT_OF_MEASURE", "EA")
+        Dim lListID = db.Exec("INSERT INTO PriceLevel (Code, Description, DiscountLevel, UserID, LastUpdated) VALUES ('LIST', 'List price', 0, 1, '2024-01-01')")
+        db.Exec("INSERT INTO ProductPriceLevel (ProductID, UOMID, EffectiveDate, PriceLevelID, Price) VALUES (" & lProductID & ", " & lUOMID & ", '2024-01-01', " & lListID & ", 25)")
+        db.AddRate("CUST_PRICE", {lCustomerID, lProductID, lUOMID}, #1/1/2024#, 0D, 0D, {0D, 999999D, 20D, 0D})
+        db.Exec("INSERT INTO PromotionPrice (Code, Description, EffectiveDate, EndDate, EnteredDate, LastUpdated, EnteredByID, LastUpdatedByID, Active, PromotionTypeID, PriceType, IsPercentageDiscount, Discount, Qty, CustomerID, ProductID, UOMID) VALUES ('THIRTY', 'Thirty percent off', '2025-01-01', '2025-12-31', '2025-01-01', '2025-01-01', 1, 1, 1, " &
+                db.ParamID("PROMOTION_TYPE", "DISCOUNT") & ", 1, 1, 30, 1, " & lCustomerID & ", " & lProductID & ", " & lUOMID & ")")
+        Dim engPricing As New Pricing.Inventory_Pricing(db.typConnection)
+        Dim fnBest = Function(bUsePromotions As Boolean)
+                         Dim typOrder As New Pricing.cls_GetPromoPriceHeader With {.PriceDate = #6/1/2025#, .OrderDate = #6/1/2025#, .CustomerID = lCustomerID, .PromoProductID = lDiscountProductID, .IsSalesOrder = True}
+                         typOrder.Lines.Add(New Pricing.cls_GetPromoPriceLine With {.ID = 1, .ProductID = lProductID, .ParamUOMID = lUOMID, .Qty = 5})
+                         Return engPricing.GetBestSalesOrderPricing(typOrder, bUsePromotions)
+                     End Function
+
+        ' Without promotions the contract price 20.00 beats the list price 25.00.
+        Dim typRegular = fnBest(False)
+        Assert.Empty(typRegular.NewLines)
+        Assert.Equal(20D, Assert.Single(typRegular.OtherPricingResults).UnitPrice)
+        ' 5 x 25.00 less 30% (87.50) beats 5 x 20.00: the line goes at list price with a discount line of -37.50.
+        Dim typPromotion = fnBest(True)
+        Assert.Equal(-37.5D, CDec(Assert.Single(typPromotion.NewLines).UnitPrice))
+        Assert.Equal(25D, Assert.Single(typPromotion.OtherPricingResults).UnitPrice)
         db.AssertNoErrors()
     End Sub
 
@@ -443,7 +473,7 @@ Public Class EnginesTests
         Dim typOrder As New cls_SalesOrder With {.CustomerID = lCustomerID, .OrderDate = #6/1/2025#, .DeliveryDate = #6/2/2025#}
         typOrder.SalesOrderLines = New List(Of cls_SalesOrderLine) From {New cls_SalesOrderLine With {.ProductID = lProductID, .Qty = 3}, New cls_SalesOrderLine With {.ProductID = lOtherID, .Qty = 3}}
 
-        New Pricing.Inventory_Costing(db.typConnection).ApplyLineCosts(db.typConnection, typOrder)
+        Call New Pricing.Inventory_Costing(db.typConnection).ApplyLineCosts(db.typConnection, typOrder)
         Assert.Equal(1.25D, typOrder.SalesOrderLines(0).DeliveryUnitCost)
         Assert.Equal(0.5D, typOrder.SalesOrderLines(0).RebateUnitCost)
         Assert.Equal(0D, typOrder.SalesOrderLines(1).DeliveryUnitCost)

@@ -227,7 +227,11 @@ Namespace Print_Preview
             Dim sbPage As New System.Text.StringBuilder
             Dim sngUsed As Single = 0
             Dim fnNewPage As Action = Sub()
-                                          If xnFooter IsNot Nothing Then sbPage.Append(xnFooter.OuterXml)
+                                          ' The footer stands at the foot of the page, below an empty block.
+                                          If xnFooter IsNot Nothing Then
+                                              sbPage.Append(String.Format(Globalization.CultureInfo.InvariantCulture, "<SPACE HEIGHT=""{0:0.##}""/>", Math.Max(sngPage - sngUsed - sngFooter, 0)))
+                                              sbPage.Append(xnFooter.OuterXml)
+                                          End If
                                           lstPages.Add(sbPage.ToString())
                                           sbPage.Clear()
                                           sngUsed = 0
