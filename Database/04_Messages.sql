@@ -30,7 +30,7 @@ INSERT INTO MLMessage (MessageKey, LanguageID, MessageText) VALUES ('frmBulkPric
 INSERT INTO MLMessage (MessageKey, LanguageID, MessageText) VALUES ('frmBulkPricing_7', 1, 'Do you want to deactivate the %1 selected prices?')
 INSERT INTO MLMessage (MessageKey, LanguageID, MessageText) VALUES ('frmConsignment_46', 1, 'No rate was found for commodity %1.')
 INSERT INTO MLMessage (MessageKey, LanguageID, MessageText) VALUES ('frmConsignment_55', 1, 'No rate was found for commodity %1.')
-INSERT INTO MLMessage (MessageKey, LanguageID, MessageText) VALUES ('frmCustomerProductCost_1', 1, 'Do you want to delete the selected customer product costs?')
+INSERT INTO MLMessage (MessageKey, LanguageID, MessageText) VALUES ('frmCustomerProductCost_1', 1, 'Do you want to copy the product costs into the customer costs? Values already entered will be replaced.')
 INSERT INTO MLMessage (MessageKey, LanguageID, MessageText) VALUES ('frmCustomerProductCost_2', 1, 'The changes have not been saved. Do you want to continue and lose them?')
 INSERT INTO MLMessage (MessageKey, LanguageID, MessageText) VALUES ('frmCustomerProductCost_3', 1, 'The changes have not been saved. Do you want to continue and lose them?')
 INSERT INTO MLMessage (MessageKey, LanguageID, MessageText) VALUES ('frmCustomerProductCost_4', 1, 'The changes have not been saved. Do you want to close and lose them?')

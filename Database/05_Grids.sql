@@ -62,3 +62,8 @@ INSERT INTO GridDefinitionColumn (GridName, FieldName, HeaderText, ColWidth, Pos
 INSERT INTO GridDefinitionColumn (GridName, FieldName, HeaderText, ColWidth, Position, Alignment, FieldType, ReadOnlyFlag) VALUES ('grdPromoPrice_DiscountProducts', 'ProductStyleCode', 'Style', 80, 5, 0, 0, 0)
 INSERT INTO GridDefinitionColumn (GridName, FieldName, HeaderText, ColWidth, Position, Alignment, FieldType, ReadOnlyFlag) VALUES ('grdPromoPrice_DiscountProducts', 'ProductStyleDesc', 'Style Description', 120, 6, 0, 0, 1)
 INSERT INTO GridDefinitionColumn (GridName, FieldName, HeaderText, ColWidth, Position, Alignment, FieldType, ReadOnlyFlag) VALUES ('grdPromoPrice_DiscountProducts', 'UOMCode', 'UOM', 60, 7, 0, 0, 0)
+INSERT INTO GridDefinitionColumn (GridName, FieldName, HeaderText, ColWidth, Position, Alignment, FieldType, ReadOnlyFlag) VALUES ('grdProductPriceLevelSelection', 'Selected', 'Select', 45, 1, 0, 0, 0)
+INSERT INTO GridDefinitionColumn (GridName, FieldName, HeaderText, ColWidth, Position, Alignment, FieldType, ReadOnlyFlag) VALUES ('grdProductPriceLevelSelection', 'Code', 'Level', 70, 2, 0, 0, 1)
+INSERT INTO GridDefinitionColumn (GridName, FieldName, HeaderText, ColWidth, Position, Alignment, FieldType, ReadOnlyFlag) VALUES ('grdProductPriceLevelSelection', 'Description', 'Description', 110, 3, 0, 0, 1)
+INSERT INTO GridDefinitionColumn (GridName, FieldName, HeaderText, ColWidth, Position, Alignment, FieldType, ReadOnlyFlag) VALUES ('grdProductPriceLevelSelection', 'DefaultDiscount', 'Default Discount %', 70, 4, 1, 1, 0)
+INSERT INTO GridDefinitionColumn (GridName, FieldName, HeaderText, ColWidth, Position, Alignment, FieldType, ReadOnlyFlag) VALUES ('grdProductPriceLevelSelection', 'MarkUpPercent', 'Mark-up %', 70, 5, 1, 1, 0)

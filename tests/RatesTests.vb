@@ -223,6 +223,12 @@ Public Class RatesTests
             Assert.Empty(s.Rows("SELECT ID FROM PricingQuantityBreak WHERE PricingEffectiveDateID = 2"))
             Assert.Equal(1, s.Rows("SELECT ID FROM PricingHeader").Count)
             Assert.Equal(1, grdDates.Rows_Count)
+            ' An inactive rate is listed only with Active Only cleared.
+            s.Exec("UPDATE PricingEffectiveDate SET Active = 0")
+            RatesSession.Ctl(frmListing, "chkActiveOnly").Checked = False
+            Assert.Equal(1, RatesSession.Ctl(frmListing, "grdTables").Rows_Count)
+            RatesSession.Ctl(frmListing, "chkActiveOnly").Checked = True
+            Assert.Equal(0, RatesSession.Ctl(frmListing, "grdTables").Rows_Count)
             Assert.Empty(s.chlHandler.ErrorLog)
         End Using
     End Sub
@@ -247,6 +253,8 @@ Public Class RatesTests
             Assert.Equal(#1/1/2027#, RatesSession.Ctl(frmRate, "dtpEffectiveDate").Value)
             Assert.Equal("40", RatesSession.Ctl(frmRate, "txtMinimumValue").Text)
             Assert.True(RatesSession.Ctl(frmRate, "btnSave").Visible)
+            RatesSession.Ctl(frmRate, "btnClear").PerformClick()
+            Assert.Equal({"", "False"}, {RatesSession.Ctl(frmRate, "txtPricingCode").Text, RatesSession.Ctl(frmRate, "dtpEffectiveDate").Checked.ToString})
             Assert.Empty(s.chlHandler.ErrorLog)
         End Using
     End Sub

@@ -2,42 +2,43 @@
 Namespace Pricing
 ''' <summary>
 ''' Kind of criteria table a pricing code line uses. The value is the NumField1 of the
-''' PRICING_TABLE_TYPE_ENUM parameter row (PRICING_TABLE rows point at it); None (0) is no table.
+''' PRICING_TABLE_TYPE_ENUM parameter row (PRICING_TABLE rows point at it); None (0) is no table. The numbers the
+''' code compares as literals are kept: frmPricing.8 (1, 18, 19, 39, 42), DynamicSupplierSalesPrice (2, 21, 31, 32, 49).
 ''' </summary>
 Public Enum enumPricingTableType
     None = 0
     Debtor = 1
-    CustomerGroup = 2
-    Principal = 3
-    Product = 4
+    Creditor = 2
+    CustomerGroup = 3
+    Principal = 4
     InventoryProduct = 5
-    ProductGroup = 6
-    PricingGroup = 7
-    ProductType = 8
-    ProductStyle = 9
-    UnitOfMeasure = 10
-    PackageType = 11
-    Incoterms = 12
-    ChargeZone = 13
-    FromZone = 14
-    ToZone = 15
-    DeliveryZone = 16
-    SenderArea = 17
+    PricingGroup = 6
+    ProductType = 7
+    PackageType = 8
+    Incoterms = 9
+    ChargeZone = 10
+    FromZone = 11
+    ToZone = 12
+    DeliveryZone = 13
+    SenderArea = 14
+    ReceiverArea = 15
+    FromDepot = 16
+    ToDepot = 17
     SubContractorZone = 18
     TransportContractor = 19
-    ReceiverArea = 20
-    FromDepot = 21
-    ToDepot = 22
-    ReciprocalPricing = 23
-    Sender = 24
-    Receiver = 25
-    ChargeType = 26
-    ChargeItem = 27
-    ExtraCharge = 28
-    CalculationMethod = 29
-    FlatOrCumulative = 30
-    ValueAddingType = 31
-    FuelPriceRange = 32
+    ReciprocalPricing = 20
+    ProductGroup = 21
+    Sender = 22
+    Receiver = 23
+    ChargeType = 24
+    ChargeItem = 25
+    ExtraCharge = 26
+    CalculationMethod = 27
+    FlatOrCumulative = 28
+    ValueAddingType = 29
+    FuelPriceRange = 30
+    Product = 31
+    UnitOfMeasure = 32
     ServiceCode = 33
     Warehouse = 34
     BinClass = 35
@@ -52,9 +53,9 @@ Public Enum enumPricingTableType
     TransportMode = 44
     SubcontractorChargeAccount = 45
     Carrier = 46
-    Creditor = 47
-    RouteCode = 48
-    DeliveryCondition = 49
+    RouteCode = 47
+    DeliveryCondition = 48
+    ProductStyle = 49
     OversizeDimension = 50
     SalesGroup = 51
     MicroLabTest = 52

@@ -196,7 +196,7 @@ Public Class clsCustomerProductCost
                 'No need to update [EffectiveDate] because it has been joined on the where clause.
                 strUpdateSQL &= "  [CostPrice] = " & .CostPrice
                 strUpdateSQL &= ", [LastUpdated] = getdate() "
-                strUpdateSQL &= ", [UserID] = " & .UserID
+                strUpdateSQL &= ", [UserID] = " & typConnection.chlHandler.UserID
                 strUpdateSQL &= ", [LabourCost] = " & .LabourCost
                 strUpdateSQL &= ", [OverheadCost] = " & .OverheadCost
                 strUpdateSQL &= ", [MaterialCost] = " & .MaterialCost

@@ -216,13 +216,13 @@ Public Class clsRounding
                 'There are no rounding records in the database.  Therefore create the default records with a count of 10.
                 For inc = 0 To 9
                     GetRoundingDataView.AddNew()
-                    GetRoundingDataView(inc)("Digit") = inc
+                    GetRoundingDataView.Item(inc)("Digit") = inc
                     ' ID 0 marks these placeholder rows as new, so SaveRounding inserts them
                     ' rather than updating them.
-                    GetRoundingDataView(inc)("ID") = 0
-                    GetRoundingDataView(inc)("DirectionCode") = ""
-                    GetRoundingDataView(inc)("DirectionID") = 0
-                    GetRoundingDataView(inc)("NearestValue") = 0
+                    GetRoundingDataView.Item(inc)("ID") = 0
+                    GetRoundingDataView.Item(inc)("DirectionCode") = ""
+                    GetRoundingDataView.Item(inc)("DirectionID") = 0
+                    GetRoundingDataView.Item(inc)("NearestValue") = 0
                 Next
             End If
         Catch ex As Exception

@@ -74,20 +74,24 @@ Namespace Pricing
             If sKey.EndsWith("_view") Then eMode = ICS_Enums.enumFormOpeningMode.View
             Dim sScreen As String = If(sKey.Contains("_"), sKey.Substring(0, sKey.LastIndexOf("_")), sKey)
 
+            If RatePricingTypes.ContainsKey(sScreen) Then
+                If sKey.EndsWith("_listing") Then Return New frmPricing_Listing(_typConnection) With {.PricingType = RatePricingTypes(sScreen)}
+                ' The type is set before the mode; callers that open a rate to edit set the mode themselves.
+                Dim frmRate As New frmPricing(Handler, _cmlFunction, _prmParameters) With {.PricingType = RatePricingTypes(sScreen)}
+                If eMode = ICS_Enums.enumFormOpeningMode.Entry Then frmRate.Mode = eMode
+                Return frmRate
+            End If
+
             Select Case sScreen
-                Case "mnupricing", "mnucosting", "mnuwmspricing", "mnuwmscosting"
-                    Dim ePricingType As enumPricingType = GetPricingType(sScreen)
-                    If sKey.EndsWith("_listing") Then
-                        Return New frmPricing_Listing(_typConnection) With {.PricingType = ePricingType}
-                    End If
-                    ' The type is set before the mode; callers that open a rate to edit set the mode themselves.
-                    Dim frmRate As New frmPricing(Handler, _cmlFunction, _prmParameters) With {.PricingType = ePricingType}
-                    If eMode = ICS_Enums.enumFormOpeningMode.Entry Then frmRate.Mode = eMode
-                    Return frmRate
                 Case "mnupricelevel"
-                    Return New frmPriceLevel(_typConnection)
+                    Dim frmLevels As New frmPriceLevel(_typConnection)
+                    frmLevels.Initialise()
+                    Return frmLevels
                 Case "mnupricingmethodpriority"
-                    Return New frmPricingMethodPriority(_typConnection) With {.Mode = ICS_Enums.enumFormOpeningMode.Edit}
+                    ' The priorities are changeable in Security mode; the mode is set before Initialise.
+                    Dim frmPriority As New frmPricingMethodPriority(_typConnection) With {.Mode = ICS_Enums.enumFormOpeningMode.Security}
+                    frmPriority.Initialise()
+                    Return frmPriority
                 Case "mnurounding"
                     Return New frmRounding(_typConnection)
                 Case "mnuproductpricelevels"
@@ -113,14 +117,13 @@ Namespace Pricing
             Return Nothing
         End Function
 
-        Private Shared Function GetPricingType(ByVal sScreen As String) As enumPricingType
-            Select Case sScreen
-                Case "mnucosting" : Return enumPricingType.TMS_Costing
-                Case "mnuwmspricing" : Return enumPricingType.WMS_Pricing
-                Case "mnuwmscosting" : Return enumPricingType.WMS_Costing
-            End Select
-            Return enumPricingType.TMS_Pricing
-        End Function
+        '''<summary>The pricing type of each rate screen's menu key.</summary>
+        Private Shared ReadOnly RatePricingTypes As New Dictionary(Of String, enumPricingType) From {
+            {"mnupricing", enumPricingType.TMS_Pricing}, {"mnucosting", enumPricingType.TMS_Costing},
+            {"mnuwmspricing", enumPricingType.WMS_Pricing}, {"mnuwmscosting", enumPricingType.WMS_Costing},
+            {"mnuimscustomerpricing", enumPricingType.IMS_Customer_Pricing}, {"mnuimsvolumepricing", enumPricingType.IMS_Volume_Pricing},
+            {"mnuimscostpluspricing", enumPricingType.IMS_CostPlus_Pricing}, {"mnusupplierproductpricing", enumPricingType.SupplierProductPricing},
+            {"mnumicrolabtestpricing", enumPricingType.MicroLabTestPricing}}
 
     End Class
 End Namespace

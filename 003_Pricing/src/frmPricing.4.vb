@@ -129,7 +129,7 @@ Partial Public Class frmPricing
 
                 ' AndAlso skips the parameter lookup when supplier claims are off. A non-numeric
                 ' parameter makes CDbl throw, which lands in the Catch.
-                If (_typDefaultValueVar.GetValue_DefaultValue("USE_SUPPLIER_CLAIMS") = clsYesNoVar.Yes(_typConnection)) AndAlso txtPricingCode.ID = CDbl(clsParamVar.GetValue(_typConnection, "PRICING_CODE", ReturnTypes.ID, "GRP_SPEC_PRC", ReturnTypes.Code, False, False)) Then
+                If (_typDefaultValueVar.GetValue_DefaultValue("USE_SUPPLIER_CLAIMS") = clsYesNoVar.Yes(_typConnection)) AndAlso txtPricingCode.ID = CDbl(clsParamVar.GetValue(_typConnection, "PRICING_CODE", ReturnTypes.Code, "GRP_SPEC_PRC", ReturnTypes.ID, False, False)) Then
                     SetSupplierClaimVisibility(True, ctlLastLabel, ctlLastTextbox)
                 End If
 

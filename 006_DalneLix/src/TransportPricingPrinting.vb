@@ -65,7 +65,7 @@ Public Class TransportPricingPrinting
                             ' every lookup uses upper-case literals. When a code repeats, the last
                             ' row's text is kept. A missing code reads back as Nothing, which the
                             ' term-line loops rely on.
-                            GetPrintAndSQLFormat(tbl.Rows(iCount).Item("CODE").ToString.ToUpper) = tbl.Rows(iCount).Item("TextField4").ToString
+                            GetPrintAndSQLFormat.Item(tbl.Rows(iCount).Item("CODE").ToString.ToUpper) = tbl.Rows(iCount).Item("TextField4").ToString
                         Next
                         tbl = Nothing
                 End Select

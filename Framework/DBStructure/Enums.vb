@@ -38,11 +38,12 @@ Namespace DBStructure
         AddFlatRate = 2
     End Enum
 
-    ''' <summary>The PricingEffectiveDate / PricingQuantityBreak column that a bulk price update changes.</summary>
+    ''' <summary>The PricingEffectiveDate / PricingQuantityBreak columns that a bulk price update changes (combined, read by HasFlag).</summary>
+    <Flags>
     Public Enum enumPricingUpdateTargets
         FixedValue = 1
         MinimumValue = 2
-        ValuePerUnit = 3
+        ValuePerUnit = 4
     End Enum
 
     ''' <summary>Whether a bulk price change is a percentage or an amount.</summary>
@@ -173,9 +174,9 @@ Namespace DBStructure
         Cancelled = 1
     End Enum
 
-    ''' <summary>Kind of a service code (Param SERVICE_CODE_TYPE, NumField1).</summary>
+    ''' <summary>Kind of a service code (Param SERVICE_CODE_TYPE, NumField1): line haul is a transport service (enumWMS_ServicePricingType.Transport_Services).</summary>
     Public Enum eServiceCodeType
-        Linehaul = 1
+        Linehaul = 2
     End Enum
 
     ''' <summary>The document a product cost change is carried into.</summary>

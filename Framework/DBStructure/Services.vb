@@ -221,11 +221,11 @@ Namespace DBStructure
     ''' <summary>Kinds of pricing table fields (the PRICING_TABLE_TYPE_ENUM values of those tables).</summary>
     Public Class clsPricingCodeInfo
         Public Enum enumFieldType
-            Product = 5
-            ProductUOMQty = 10
-            TotalCubicRange = 30
-            TotalItemRange = 31
-            SubContrZone = 44
+            Product = 31
+            ProductUOMQty = 32
+            TotalCubicRange = 39
+            TotalItemRange = 42
+            SubContrZone = 18
         End Enum
     End Class
 

@@ -324,7 +324,9 @@ Namespace ICSGrid
                 If gciInfo.Format <> "" Then
                     colGrid.DisplayFormat.FormatType = If(gciInfo.FieldType = FieldTypeEnum.Date, DevExpress.Utils.FormatType.DateTime,
                                                           If(gciInfo.FieldType = FieldTypeEnum.Number, DevExpress.Utils.FormatType.Numeric, DevExpress.Utils.FormatType.Custom))
-                    colGrid.DisplayFormat.FormatString = gciInfo.Format
+                    ' The format is a named display format of the user's language (Date_Short ...) or a format string.
+                    Dim sFormat As String = If(_chlHandler Is Nothing, "", _chlHandler.Language.Formats(gciInfo.Format))
+                    colGrid.DisplayFormat.FormatString = If(sFormat <> "", sFormat, gciInfo.Format)
                 End If
                 View.Columns.Add(colGrid)
                 colGrid.Visible = gciInfo.Visible AndAlso gciInfo.ColWidth > 0

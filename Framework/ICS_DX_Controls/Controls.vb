@@ -5,7 +5,7 @@ Namespace ICS_DX_Controls
         Code = 0
         ''' <summary>Shows the record's description; typing looks up by code, then by description.</summary>
         Text = 1
-        ''' <summary>Holds a number (NumericValue); no look-up.</summary>
+        ''' <summary>Shows and looks up the record's code like Code; the code's number is also in NumericValue.</summary>
         Numeric = 2
         ''' <summary>Shows the record's code and cannot be changed.</summary>
         NoUpdate = 3

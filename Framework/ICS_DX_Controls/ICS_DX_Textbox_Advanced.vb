@@ -39,7 +39,7 @@ Namespace ICS_DX_Controls
         Public Property NumericValue As Double
         ''' <summary>Typed text is not looked up when the box is left.</summary>
         Public Property SuppressLookup As Boolean
-        ''' <summary>Text that matches no record exactly is cleared instead of opening the listing.</summary>
+        ''' <summary>Text that matches no record is kept as typed (a new code) instead of opening the listing.</summary>
         Public Property AlwaysExactMatch As Boolean
         ''' <summary>Enter in an empty box clears it instead of opening the listing.</summary>
         Public Property DoNotBrowseEmpty As Boolean
@@ -105,7 +105,6 @@ Namespace ICS_DX_Controls
 
         ''' <summary>Shows the record in the box (code or description by Mode) and its description as a tooltip.</summary>
         Private Sub ShowRecord()
-            If _eMode = DisplayMode.Numeric Then Exit Sub
             _bShowingRecord = True
             Text = If(_eMode = DisplayMode.Text, _sDescription, _sCode)
             _bShowingRecord = False
@@ -122,9 +121,8 @@ Namespace ICS_DX_Controls
 
         Protected Overrides Sub OnTextChanged(ByVal e As EventArgs)
             MyBase.OnTextChanged(e)
-            If _eMode = DisplayMode.Numeric Then
-                NumericValue = Val(Text)
-            ElseIf Not _bShowingRecord AndAlso Text = "" AndAlso _lID <> 0 Then
+            If _eMode = DisplayMode.Numeric Then NumericValue = Val(Text)
+            If Not _bShowingRecord AndAlso Text = "" AndAlso _lID <> 0 Then
                 ' Clearing the text (by the user or by code) clears the record.
                 SetRecord(0, "", "")
             End If
@@ -224,7 +222,7 @@ Namespace ICS_DX_Controls
         ''' no record exactly, the listing opens to pick one.
         ''' </summary>
         Public Sub LookupCode(ByVal bBrowse As Boolean)
-            If _bLookingUp OrElse [ReadOnly] OrElse Not Enabled OrElse _eMode = DisplayMode.Numeric OrElse _eMode = DisplayMode.NoUpdate Then Exit Sub
+            If _bLookingUp OrElse [ReadOnly] OrElse Not Enabled OrElse _eMode = DisplayMode.NoUpdate Then Exit Sub
             _bLookingUp = True
             Try
                 Dim sText As String = Text.Trim()
@@ -238,7 +236,9 @@ Namespace ICS_DX_Controls
                     lID = 0 : sCode = sText : sDescription = sText
                     If FindRecord(lID, sCode, sDescription, eSearchField.Description) Then SetRecord(lID, sCode, sDescription) : Exit Sub
                     ' Without a person to pick from the listing (SuppressMessages) it is no match either.
-                    If AlwaysExactMatch OrElse (CentralHandler IsNot Nothing AndAlso CentralHandler.SuppressMessages) Then SetRecord(0, "", "") : Exit Sub
+                    ' AlwaysExactMatch takes the typed text as it is (a new code), with no record and no listing.
+                    If AlwaysExactMatch Then SetRecord(0, sText, "") : Exit Sub
+                    If CentralHandler IsNot Nothing AndAlso CentralHandler.SuppressMessages Then SetRecord(0, "", "") : Exit Sub
                 End If
                 Browse(If(bBrowse AndAlso IsExactMatch(), "", sText))
             Finally

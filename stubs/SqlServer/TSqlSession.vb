@@ -171,7 +171,15 @@ Namespace SqlServer
                     tscScope.Cursors.Remove(CType(tss, DeallocateCursorStatement).Cursor.Name.Value.ToString)
                 Case TypeOf tss Is CreateTableStatement
                     Dim cts = CType(tss, CreateTableStatement)
-                    NonQuery("CREATE TABLE [" & cts.SchemaObjectName.BaseIdentifier.Value & "] (" & ColumnsSql(cts.Definition, tscScope) & ")", Nothing)
+                    Dim sTable = cts.SchemaObjectName.BaseIdentifier.Value
+                    NonQuery("CREATE TABLE [" & sTable & "] (" & ColumnsSql(cts.Definition, tscScope) & ")", Nothing)
+                    ' A date given as text ('2024-01-01') is kept as the date it means, in full, so that it compares as a date.
+                    For Each sColumn In cts.Definition.ColumnDefinitions.Where(Function(c) {"DATETIME", "DATE", "SMALLDATETIME", "DATETIME2"}.Contains(TSqlRenderer.TypeName(c.DataType))).Select(Function(c) c.ColumnIdentifier.Value)
+                        For Each sEvent In {"INSERT", "UPDATE"}
+                            NonQuery("CREATE TRIGGER [__" & sTable & "_" & sColumn & "_" & sEvent & "] AFTER " & sEvent & " ON [" & sTable & "] WHEN length(NEW.[" & sColumn & "]) = 10 BEGIN UPDATE [" &
+                                     sTable & "] SET [" & sColumn & "] = NEW.[" & sColumn & "] || ' 00:00:00' WHERE rowid = NEW.rowid; END", Nothing)
+                        Next
+                    Next
                 Case TypeOf tss Is CreateIndexStatement
                     Dim cis = CType(tss, CreateIndexStatement)
                     NonQuery("CREATE " & If(cis.Unique, "UNIQUE ", "") & "INDEX [" & cis.Name.Value & "] ON [" & cis.OnName.BaseIdentifier.Value & "] (" &
