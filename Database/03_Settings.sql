@@ -469,7 +469,7 @@ INSERT INTO Param (Param, Code, Description) VALUES ('PRICE_CALC_TYPE', '$', 'Am
 INSERT INTO Param (Param, Code, Description) VALUES ('PRICE_CALC_TYPE', '%', 'Percentage')
 
 -- Pricing method priority: the order in which inventory pricing tries its rules (EnumID = EnumPricingMethodPriority;
--- a negative Priority leaves the rule out). Group percentage discount ranks above the rules whose price it discounts.
+-- manual discount (18) is no rule of this list: the engine adds it per line). Group percentage discount ranks above the rules whose price it discounts.
 INSERT INTO PricingMethodPriority (Code, Description, Priority, Active, EnumID) VALUES ('SPECIAL_PRICE', 'Special price', 1, 1, 3)
 INSERT INTO PricingMethodPriority (Code, Description, Priority, Active, EnumID) VALUES ('CUSTOMER_PRICE', 'Customer price', 2, 1, 2)
 INSERT INTO PricingMethodPriority (Code, Description, Priority, Active, EnumID) VALUES ('CUST_PRODUCT_PRICING_VOLUME', 'Customer product pricing volume', 3, 1, 6)
@@ -488,4 +488,3 @@ INSERT INTO PricingMethodPriority (Code, Description, Priority, Active, EnumID) 
 INSERT INTO PricingMethodPriority (Code, Description, Priority, Active, EnumID) VALUES ('PROMOTION_PRICE', 'Promotion price', 16, 1, 16)
 INSERT INTO PricingMethodPriority (Code, Description, Priority, Active, EnumID) VALUES ('SALES_ORDER_LINE_PRICE', 'Sales order line price', 17, 1, 17)
 INSERT INTO PricingMethodPriority (Code, Description, Priority, Active, EnumID) VALUES ('LIST_PRICE', 'List price', 18, 1, 0)
-INSERT INTO PricingMethodPriority (Code, Description, Priority, Active, EnumID) VALUES ('MANUAL_DISCOUNT', 'Manual discount', -1, 1, 18)

@@ -502,8 +502,8 @@ Public Class EnginesTests
     <Fact>
     Public Sub RoundingMovesTheLastDigitsToTheNearestValueInTheirDirection()
         Dim db As New EngineDb
-        ' ROUND_DIGITS is 2: the last two digits of the amount are looked up.
-        For Each oRow In {({43, "UP", 45}), ({47, "DOWN", 45}), ({48, "UP", 50})}
+        ' ROUND_DIGITS is 1: the last digit of the amount is looked up (one rule per digit, as frmRounding keeps them).
+        For Each oRow In {({3, "UP", 5}), ({7, "DOWN", 5}), ({8, "UP", 0})}
             db.Exec("INSERT INTO Rounding (Digit, DirectionID, NearestValue) VALUES (" & oRow(0) & ", " & db.ParamID("ROUNDING_DIRECTION", oRow(1)) & ", " & oRow(2) & ")")
         Next
         Dim clsRound As New Pricing.clsRounding(db.typConnection)
