@@ -18,7 +18,7 @@ Public Class ScreensTests
         fiConfigSystem.SetValue(Nothing, oAppConfig)
     End Sub
 
-    ''' <summary>Two products of group GRP1 in EA (sales unit) and KG, a second customer and three price levels.</summary>
+    ''' <summary>Two products of group GRP1 in EA (sales unit) and KG, a second customer and price levels LIST and TRADE (10 % default discount).</summary>
     Private Shared Function NewSession() As RatesSession
         Dim s As New RatesSession
         s.Exec("INSERT INTO Param (Param, Code, Description) VALUES ('PRODUCT_GROUP', 'GRP1', 'Group one')")

@@ -294,6 +294,16 @@ Namespace ICSGrid
                TypeOf tsStyle.GridColumnStyles.Cast(Of Object).FirstOrDefault() Is DataGridNoActiveCellColumn_SelectRow Then SelectFullRow = True
         End Sub
 
+        Private _sAppliedLayout As String
+
+        ''' <summary>The data's columns, the table style's and GridColumnInfo's, as one text.</summary>
+        Private Function ColumnLayout(ByVal dtData As DataTable) As String
+            Dim tsStyle As DataGridTableStyle = CurrentTableStyle()
+            Return String.Join(",", dtData.Columns.Cast(Of DataColumn).Select(Function(dc) dc.ColumnName)) & "|" &
+                If(tsStyle Is Nothing, "", String.Join(",", tsStyle.GridColumnStyles.Cast(Of DataGridColumnStyle).Select(Function(cs) cs.MappingName & ":" & cs.Width))) & "|" &
+                If(GridColumnInfo Is Nothing, "", String.Join(",", GridColumnInfo.Select(Function(gci) gci.DBFieldName & ":" & gci.HeaderText & ":" & gci.ColWidth & ":" & gci.Visible & ":" & gci.Position)))
+        End Function
+
         ''' <summary>Builds the view's columns from GridColumnInfo (by Position), or from the data.</summary>
         Private Sub ApplyColumnInfo()
             If GridColumnInfo Is Nothing OrElse GridColumnInfo.Length = 0 Then
@@ -448,7 +458,12 @@ Namespace ICSGrid
                 Exit Sub
             End If
             DataSource = dsData.Tables(0).DefaultView
-            ApplyColumnInfo()
+            ' The columns are built again only when their layout changed, so a column a screen hid stays hidden.
+            Dim sLayout As String = ColumnLayout(dsData.Tables(0))
+            If sLayout <> _sAppliedLayout OrElse View.Columns.Count = 0 Then
+                ApplyColumnInfo()
+                _sAppliedLayout = sLayout
+            End If
             Dim gdvView As XtraDBGridView = TryCast(MainView, XtraDBGridView)
             If gdvView IsNot Nothing Then gdvView.GridInit?.Invoke(gdvView)
 
