@@ -8,7 +8,7 @@ runner="$packages/xunit.runner.console/2.9.3/tools/net48/xunit.console.exe"
 results=$(mktemp)
 tests="tests/bin/Debug/net48/Tests.dll"
 [ -n "$BUILD_SLOT" ] && tests="/tmp/build.$BUILD_SLOT/Tests/bin/Debug/net48/Tests.dll"
-MONO_IOMAP=all xvfb-run -a mono "$runner" "$tests" -noshadow -xml "$results"
+MONO_IOMAP=all timeout 1200 xvfb-run -a mono "$runner" "$tests" -noshadow -xml "$results"
 python3 - "$results" <<'PY'
 import sys, xml.etree.ElementTree as ET
 try:

@@ -500,6 +500,26 @@ Public Class EnginesTests
     End Sub
 
     <Fact>
+    Public Sub SupplierCostIsTheProductsRateElseTheProductGroupsRate()
+        Dim db As New EngineDb
+        Dim lSupplierID = db.Exec("INSERT INTO Creditor (Code, Name) VALUES ('S1', 'Supplier one')")
+        Dim lProductID = db.Product("P1")
+        Dim lOtherID = db.Product("P2")
+        Dim lGroupID = db.Exec("INSERT INTO Param (Param, Code, Description) VALUES ('PRODUCT_GROUP', 'G1', 'Group one')")
+        Dim lEachID = db.ParamID("UNIT_OF_MEASURE", "EA")
+        db.AddRate("SPP", {lSupplierID, lProductID, lEachID}, #1/1/2024#, 0D, 0D, {0D, 999999D, 0D, 2.5D})
+        db.AddRate("SPGP", {lSupplierID, lGroupID, lEachID}, #1/1/2024#, 0D, 0D, {0D, 999999D, 0D, 3D})
+        Dim engPricing As New Pricing.SupplierProductPricing(db.typConnection)
+
+        Dim typOwn = engPricing.GetPrice(New Pricing.cls_PurchasePriceSearch(lSupplierID, lProductID, lGroupID, lEachID, 4D, #6/1/2025#))
+        Assert.True(typOwn.UnitCostFound)
+        Assert.Equal(2.5D, typOwn.UnitCost)
+        Assert.Equal(10D, typOwn.TotalCost)
+        Assert.Equal(3D, engPricing.GetPrice(New Pricing.cls_PurchasePriceSearch(lSupplierID, lOtherID, lGroupID, lEachID, 2D, #6/1/2025#)).UnitCost)
+        db.AssertNoErrors()
+    End Sub
+
+    <Fact>
     Public Sub RoundingMovesTheLastDigitsToTheNearestValueInTheirDirection()
         Dim db As New EngineDb
         ' ROUND_DIGITS is 1: the last digit of the amount is looked up (one rule per digit, as frmRounding keeps them).
