@@ -8,7 +8,14 @@ runner="$packages/xunit.runner.console/2.9.3/tools/net48/xunit.console.exe"
 results=$(mktemp)
 tests="tests/bin/Debug/net48/Tests.dll"
 [ -n "$BUILD_SLOT" ] && tests="/tmp/build.$BUILD_SLOT/Tests/bin/Debug/net48/Tests.dll"
-MONO_IOMAP=all timeout 1200 xvfb-run -a mono "$runner" "$tests" -noshadow -xml "$results"
+# Mono itself now and then aborts (heap corruption in native code) or hangs in its crash reporter; such a
+# run leaves no results, and the tests are run once more.
+for attempt in 1 2; do
+    rm -f "$results"
+    MONO_IOMAP=all timeout 600 xvfb-run -a mono "$runner" "$tests" -noshadow -xml "$results"
+    grep -q "<assembly " "$results" 2>/dev/null && break
+    echo "The test runner ended without results (attempt $attempt)."
+done
 python3 - "$results" <<'PY'
 import sys, xml.etree.ElementTree as ET
 try:
