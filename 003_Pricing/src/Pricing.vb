@@ -117,6 +117,8 @@ Public Class cls_ConsignmentLineCommodityChargeDetail
     Public ChargedAsPallet As Boolean = False
     Public CubicConversionUnit As Decimal
     Public ChargedWeight As Decimal
+    ' The index of the line that is charged through this detail's chargeable commodity; -1 for none.
+    Public _ChargeableLineIndex As Integer = -1
 
     ''' <summary>
     ''' MemberwiseClone makes a shallow copy. Every field here is a value type or an immutable

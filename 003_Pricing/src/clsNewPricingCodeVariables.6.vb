@@ -449,7 +449,7 @@ Partial Public Class clsNewPricingCodeVariables
 
         Catch ex As Exception
             _typConnection.chlHandler.Err_Handler(System.Reflection.MethodBase.GetCurrentMethod.Name, ex, MsgBoxStyle.Critical)
-            ' Skip tells the caller that the search itself failed, not that no rate exists.
+            ' Error tells the caller that the search itself failed, not that no rate exists.
             SearchPricingValues = TrueFalseErrorType.Error
         End Try
 

@@ -106,7 +106,9 @@ Public Class clsTransportMainPricing
                         typConsignment.TotalItems = dItems
 
                         Select Case _eMasterPricingInUse
-                            Case enumInternalPricingCode.Transport_Main_GeneralFreight, enumInternalPricingCode.Transport_Main_Pricing_Flexible
+                            Case enumInternalPricingCode.Transport_Main_GeneralFreight, enumInternalPricingCode.Transport_Main_Pricing_Flexible,
+                                 enumInternalPricingCode.Transport_Main_Pricing_HighestPricing, enumInternalPricingCode.Transport_Main_Pricing_Zone,
+                                 enumInternalPricingCode.Transport_Main_Pricing_Distance
                                 typPricing = New clsTransportPricing_GeneralFreight(_lMainPricingCodeID, _typConnection)
                             Case enumInternalPricingCode.Transport_Main_Pricing_ValueAddedCost
                                 typPricing = New clsTransportPricing_ValueAddedCost(_lMainPricingCodeID, _typConnection)

@@ -145,6 +145,7 @@ Partial Public Class clsTransportPricing_GeneralFreight
                                         _typCalc.TotalCubic_Commodity += .Metrics.Cubic
 
                                         'Add the commodity transport to the order. This transport gets replaced when an rowIndex > 0 is met
+                                        typCommodityDetail._ChargeableLineIndex = iLineCount
                                         typLineChargeDetail._CommodityDetail(iLineCount) = typCommodityDetail
                                         ' Total weight takes the greater of cubic weight and dead
                                         ' weight. A conversion unit of 250 with 0.5 cubic gives

@@ -82,8 +82,8 @@ Partial Public Class clsTransportPricing_GeneralFreight
 
                         'Only price a line if it has no chargeable commodity assigned to it.
                         Dim ind As Integer = typConsignmentLines.IndexOf(conLine)
-                        ' A line is left to other pricing when any commodity detail entry has
-                        ' ChargeableCommodityID equal to this line's index.
+                        ' A line is left to other pricing when its own commodity detail has a
+                        ' chargeable commodity or is charged as a pallet.
                         Dim lst = typLineChargeDetail._CommodityDetail.AsEnumerable.Where(Function(x As KeyValuePair(Of Integer, cls_ConsignmentLineCommodityChargeDetail)) x.Key = ind AndAlso (x.Value.ChargeableCommodityID > 0 OrElse x.Value.ChargedAsPallet)).ToList
                         If lst.Count = 0 Then
                             Dim charge As cls_ConsignmentLineCommodityChargeDetail = typLineChargeDetail._CommodityDetail(ind)
@@ -142,8 +142,8 @@ Partial Public Class clsTransportPricing_GeneralFreight
                         End If
                     Next
                 ' Unlike the ByConsignmentWeight branch, every line here adds to the totals and to
-                ' CubicWeight. That includes lines whose index is a ChargeableCommodityID target;
-                ' for those only AssignValuesToPricingCode is skipped. bExecuted is not set in
+                ' CubicWeight. That includes lines with a chargeable commodity or charged as a
+                ' pallet; for those only AssignValuesToPricingCode is skipped. bExecuted is not set in
                 ' this branch or the next.
                 Case enumConOverallPricingMethod.ByConsignmentWeightThenLine 'We now know the overall total weight, but need to keep track of the weight for each line also for the final calculation
                     'For each weight break find pricing and price steps

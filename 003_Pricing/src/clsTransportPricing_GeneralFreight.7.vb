@@ -34,10 +34,11 @@ Partial Public Class clsTransportPricing_GeneralFreight
                 ' IndexOf returns the first match, so a line object listed twice is checked
                 ' against its first index each time.
                 Dim iIndex = lstConLines.IndexOf(typLine)
-                ' A line counts as priced when any commodity detail points at its index. Only the
-                ' remaining lines are marked as failed.
+                ' A line charged through its chargeable commodity (a commodity detail's
+                ' _ChargeableLineIndex is its index) was not priced by weight, so it is passed over.
+                ' Only the remaining lines are marked as failed.
                 If (From X In typLineChargeDetail._CommodityDetail
-                    Where X.Key = iIndex).ToList.Count > 0 Then
+                    Where X.Value._ChargeableLineIndex = iIndex).ToList.Count > 0 Then
                     Continue For
                 End If
                 If sFailureMessage = "" Then

@@ -603,6 +603,9 @@ Public Enum enumInternalPricingCode
     Transport_Main_Pricing_Flexible = 101
     Transport_Main_Pricing_FuelDelivery = 102
     Transport_Main_Pricing_ValueAddedCost = 103
+    Transport_Main_Pricing_HighestPricing = 104
+    Transport_Main_Pricing_Zone = 105
+    Transport_Main_Pricing_Distance = 106
 
     Transport_Con_ConsignmentBasic = 1000
     Transport_Con_CubicMetreConversion

@@ -31,7 +31,7 @@ Partial Public Class frmPromotionPrice
             Dim strReturnCode As String = ""
 
             If _eMode = enumFormOpeningMode.Edit Then
-                ' Any result other than cErrET_False, whether the record is locked elsewhere or
+                ' Any result other than False, whether the record is locked elsewhere or
                 ' the check errors, stops the load. The lock held on the record already shown is
                 ' then kept and the form is left unchanged.
                 If clsRecordLock.CheckLock(_lLockTypeID, lPromotionPriceID, False, _typConnection, strReturnCode, "", 0) <> TrueFalseErrorType.False Then
@@ -338,7 +338,7 @@ Partial Public Class frmPromotionPrice
 
             'Re-check lock
             If _eMode = enumFormOpeningMode.Edit Then
-                ' In edit mode the save proceeds only if the lock check returns cErrET_True. Any
+                ' In edit mode the save proceeds only if the lock check returns True. Any
                 ' other result aborts before anything is written.
                 If clsRecordLock.CheckLock(_lLockTypeID,
                                                 _typPromotionPrice.ID, True, _typConnection, "", "", 0) <> TrueFalseErrorType.True Then
