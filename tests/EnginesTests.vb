@@ -22,6 +22,10 @@ Public Class EngineDb
         chlHandler = New CentralHandlerLibrary.Handler With {.UserID = "1", .UserName = "admin", .SuppressMessages = True, .DatabaseObject = dbcConnector}
         Dim prmParameters As New ManageParameters.clsManageParameters With {.CentralHandler = chlHandler}
         typConnection = clsCommonFunctions.InitialiseConnectionVar(chlHandler, dbcConnector, chlHandler.MultiLingualObject, prmParameters)
+        ' As a program started on this database: the engines keep the preference groups they read once per run.
+        For Each fiPreferences In GetType(Pricing.clsTransportPricingInfo).Assembly.GetTypes.SelectMany(Function(t) t.GetFields(Reflection.BindingFlags.Static Or Reflection.BindingFlags.NonPublic)).Where(Function(fi) fi.FieldType Is GetType(clsDefaultValueVar))
+            fiPreferences.SetValue(Nothing, Nothing)
+        Next
     End Sub
 
     ''' <summary>Runs one statement; for an INSERT returns the new row's ID.</summary>
@@ -34,6 +38,12 @@ Public Class EngineDb
     Public Function ParamID(ByVal sParam As String, ByVal sCode As String) As Long
         Return CLng(dbcConnector.GetDataTable("SELECT ID FROM Param WHERE Param = '" & sParam & "' AND Code = '" & sCode & "'").Rows(0)(0))
     End Function
+
+    ''' <summary>The user's choice lID (an entry's ID) for the shipped client preference sKey of group sGroup.</summary>
+    Public Sub Preference(ByVal sGroup As String, ByVal sKey As String, ByVal lID As Long)
+        Assert.Single(dbcConnector.GetDataTable("SELECT ID FROM ClientPreferences WHERE PrefGroup = '" & sGroup & "' AND PrefKey = '" & sKey & "'").Rows)
+        Exec("UPDATE ClientPreferences SET DefaultID = " & lID & ", Value = '" & lID & "' WHERE PrefGroup = '" & sGroup & "' AND PrefKey = '" & sKey & "'")
+    End Sub
 
     Public Function Customer() As Long
         Return Exec("INSERT INTO Debtor (DebtorNo, DebtorName) VALUES ('C1', 'Customer one')")
@@ -261,6 +271,39 @@ Public Class EnginesTests
     End Sub
 
     <Fact>
+    Public Sub PromotionDiscountOnSeveralLinesCoversEachLineOnceAndTaxesItOnce()
+        Dim db As New EngineDb
+        Dim lCustomerID = db.Customer()
+        Dim lAID = db.Product("A")
+        Dim lBID = db.Product("B")
+        Dim lDiscountProductID = db.Product("PROMO")
+        Dim lUOMID = db.ParamID("UNIT_OF_MEASURE", "EA")
+        Dim lListID = db.Exec("INSERT INTO PriceLevel (Code, Description, DiscountLevel, UserID, LastUpdated) VALUES ('LIST', 'List price', 0, 1, '2024-01-01')")
+        ' 25% off A and B for the customer, one unit at a time.
+        Dim lPromotionID = db.Exec("INSERT INTO PromotionPrice (Code, Description, EffectiveDate, EndDate, EnteredDate, LastUpdated, EnteredByID, LastUpdatedByID, Active, PromotionTypeID, PriceType, IsPercentageDiscount, Discount, Qty, CustomerID, MultipleProductsFlag) VALUES ('AB25', 'A and B less 25%', '2025-01-01', '2025-12-31', '2025-01-01', '2025-01-01', 1, 1, 1, " &
+                                   db.ParamID("PROMOTION_TYPE", "DISCOUNT") & ", 1, 1, 25, 1, " & lCustomerID & ", 1)")
+        For Each oProduct In {({lAID, 40}), ({lBID, 30})}
+            db.Exec("INSERT INTO PromotionPriceProduct (PromotionPriceID, ProductID, UOMID) VALUES (" & lPromotionID & ", " & oProduct(0) & ", " & lUOMID & ")")
+            db.Exec("INSERT INTO ProductPriceLevel (ProductID, UOMID, EffectiveDate, PriceLevelID, Price) VALUES (" & oProduct(0) & ", " & lUOMID & ", '2024-01-01', " & lListID & ", " & oProduct(1) & ")")
+        Next
+        Dim fnOrder = Function(lTaxID As Long)
+                          Dim typOrder As New Pricing.cls_GetPromoPriceHeader With {.PriceDate = #6/1/2025#, .OrderDate = #6/1/2025#, .CustomerID = lCustomerID, .PromoProductID = lDiscountProductID, .IsSalesOrder = True}
+                          typOrder.Lines.Add(New Pricing.cls_GetPromoPriceLine With {.ID = 1, .ProductID = lAID, .ParamUOMID = lUOMID, .Qty = 2, .UnitPrice = 40, .ListPrice = 40, .TaxID = lTaxID})
+                          typOrder.Lines.Add(New Pricing.cls_GetPromoPriceLine With {.ID = 2, .ProductID = lBID, .ParamUOMID = lUOMID, .Qty = 3, .UnitPrice = 30, .ListPrice = 30, .TaxID = lTaxID})
+                          Return typOrder
+                      End Function
+
+        ' 25% of 2 x 40.00 + 3 x 30.00 = 170.00 is one discount line of -42.50; with 10% GST on each line, -46.75.
+        Assert.Equal(-42.5D, CDec(Assert.Single(Pricing.clsGetPromoPrice.CalcPromoPrice(fnOrder(0), db.chlHandler, db.typConnection.prmParameters).NewLines).UnitPrice))
+        Assert.Equal(-46.75D, CDec(Assert.Single(Pricing.clsGetPromoPrice.CalcPromoPrice(fnOrder(db.ParamID("TAX", "GST")), db.chlHandler, db.typConnection.prmParameters).NewLines).UnitPrice))
+        ' The best order price carries the same discount: 170.00 less 42.50 beats the list prices.
+        Dim typBest = New Pricing.Inventory_Pricing(db.typConnection).GetBestSalesOrderPricing(fnOrder(0), True)
+        Assert.Equal(-42.5D, CDec(Assert.Single(typBest.NewLines).UnitPrice))
+        Assert.Equal(42.5D, CDec(Assert.Single(typBest.AvailPromotions)._TotalDiscount))
+        db.AssertNoErrors()
+    End Sub
+
+    <Fact>
     Public Sub ProductPriceLevelGivesTheCustomersLevelAndTheListPriceInEffect()
         Dim db As New EngineDb
         Dim lProductID = db.Product("P1")
@@ -403,6 +446,35 @@ Public Class EnginesTests
         ' 4.00 + 40 items x 0.25 = 14.00; 4.00 + 2 x 0.25 = 4.50 is raised to the minimum of 10.00.
         Assert.Equal(14D, fnCost(40))
         Assert.Equal(10D, fnCost(2))
+        db.AssertNoErrors()
+    End Sub
+
+    <Fact>
+    Public Sub CheapestOfSeveralCarriersIsChosenByEachCarriersCost()
+        Dim db As New EngineDb
+        Dim lCustomerID = db.Customer()
+        ' The user costs consignments by the cheapest carrier, compares them by their CON_COST rates and lets the cheapest be chosen.
+        db.Preference("COSTING", "MAIN_CONSIGNMENT_COSTING", db.ParamID("PRICING_CODE", "CON_CHEAPEST"))
+        db.Preference("COSTING", "CON_CHEAPEST_CARRIER_COST", db.ParamID("PRICING_CODE", "CON_COST"))
+        db.Preference("COSTING", "CON_AUTOSELECT_SUBCONTRACTOR", clsYesNoVar.Yes(db.typConnection))
+        Dim lProportionID = db.ParamID("SUBCON_COST_CALC_METHOD", "PROPORTION")
+        Dim lKestrelID = db.Exec("INSERT INTO TMS_Subcontractor (CreditorID, CostCalculationMethodPID) VALUES (" & db.Exec("INSERT INTO Creditor (Code, Name) VALUES ('KESTREL', 'Kestrel')") & ", " & lProportionID & ")")
+        Dim lOspreyID = db.Exec("INSERT INTO TMS_Subcontractor (CreditorID, CostCalculationMethodPID) VALUES (" & db.Exec("INSERT INTO Creditor (Code, Name) VALUES ('OSPREY', 'Osprey')") & ", " & lProportionID & ")")
+        db.AddRate("CON_COST", {lKestrelID}, #1/1/2024#, 0D, 0D, {0D, 999999D, 4D, 0.25D})
+        db.AddRate("CON_COST", {lOspreyID}, #1/1/2024#, 0D, 12D, {0D, 999999D, 2D, 0.2D})
+        Dim fnCheapest = Function(iItems As Integer)
+                             Dim lID = db.Exec("INSERT INTO TMS_Consignment (Consignment_Number, Consignment_Date, DateEntered, DeliveryDate, DebtorID) VALUES ('CN" & iItems & "', '2025-06-01', '2025-06-01', '2025-06-02', " & lCustomerID & ")")
+                             db.Exec("INSERT INTO TMS_ConsignmentLine (ConsignmentID, LineNumber, Items, Weight) VALUES (" & lID & ", 1, " & iItems & ", 100)")
+                             Dim clsCosting As New Pricing.clsTransportMainCosting(db.typConnection) With {.Consignment = clsConsignment.GetConsignment(lID, db.typConnection, False)}
+                             clsCosting.Consignment.ConsignmentLines = clsConsignmentLine.GetConsignmentLines(lID, db.typConnection, clsConsignmentLine.EnumConsignmentLineTable.TMS_ConsignmentLine, False)
+                             Assert.True(clsCosting.Calculate())
+                             Dim lstMatches As List(Of Pricing.clsTransportCostingCommon.clsContractorCostDetail) = clsCosting.ReturnObject
+                             Return lstMatches.Select(Function(m) m.Consignment.ConsignmentCosts.TotalCost).Concat({clsCosting.Consignment.SubcontractorID, clsCosting.CarrierCost})
+                         End Function
+
+        ' 20 items: Kestrel 4.00 + 5.00 = 9.00 against Osprey's minimum 12.00; 80 items: Kestrel 24.00 against Osprey 2.00 + 16.00 = 18.00.
+        Assert.Equal({9D, 12D, lKestrelID, 9D}, fnCheapest(20))
+        Assert.Equal({24D, 18D, lOspreyID, 18D}, fnCheapest(80))
         db.AssertNoErrors()
     End Sub
 

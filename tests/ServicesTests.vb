@@ -113,13 +113,20 @@ Public Class ServicesTests
         db.AddRate("GF", {lCustomerID, lZoneID}, #1/1/2024#, 0D, 10D, {0D, 500D, 0D, 0.5D}, {500D, 999999D, 0D, 0.4D})
         db.AddRate("CUBIC", {lCustomerID, lZoneID}, #1/1/2024#, 250D, 20D)
         Dim dtpNone As New ICS_DX_Controls.ICS_DX_DateEdit With {.EditValue = Nothing}
+        ' The bulk-pricing form that ran this SQL is not in the program: it runs as the program runs its other changes
+        ' of chosen rates (clsPricing.PricingMarkActive), in one transaction on the connection's connector.
         Dim fnRun = Sub(dteFrom As Date, lID As Long, eMethod As Pricing.enumEffectiveDateUpdateMethod, eTargets As enumPricingUpdateTargets, decAmount As Decimal, eType As ePercentageAmountType, bBreaks As Boolean)
                         Dim sbSQL = New Pricing.clsPricingEffectiveDate().GetSQL_UpdatePricing_BulkPricing(dteFrom, dtpNone, dtpNone, New List(Of Long) From {lID}, eMethod, eTargets, decAmount, eType, bBreaks, 2, db.typConnection, False)
-                        Assert.True(db.dbcConnector.ExecSQL(sbSQL.ToString))
+                        Assert.True(db.typConnection.dbcConnector.BeginTransaction())
+                        Assert.True(db.typConnection.dbcConnector.ExecTransaction(sbSQL.ToString))
+                        Assert.True(db.typConnection.dbcConnector.CommitTransaction())
                     End Sub
-        ' From the period's own date: its breaks' per-unit values go up 10% in place.
+        ' From the period's own date: its breaks' per-unit values go up 10% in place, and 100 kg are priced at 0.55.
         fnRun(#1/1/2024#, 1, Pricing.enumEffectiveDateUpdateMethod.IncreaseBy, enumPricingUpdateTargets.ValuePerUnit, 10D, ePercentageAmountType.Percentage, True)
         Assert.Equal({"1|0.55", "1|0.44"}, Rates(db, "PricingQuantityBreak", "PricingEffectiveDateID, ValuePerUnit"))
+        Dim typConsignment = db.Consignment(lCustomerID, lZoneID, 100D, 0D)
+        Assert.True(New Pricing.Consignment(db.chlHandler).Calculate(typConsignment))
+        Assert.Equal(55D, typConsignment.SubTotal)
         ' From a later date: a new period takes the changed values and the old one ends there.
         fnRun(#7/1/2025#, 1, Pricing.enumEffectiveDateUpdateMethod.DecreaseBy, enumPricingUpdateTargets.ValuePerUnit Or enumPricingUpdateTargets.MinimumValue, 0.1D, ePercentageAmountType.Amount, True)
         fnRun(#7/1/2025#, 2, Pricing.enumEffectiveDateUpdateMethod.SetAmountTo, enumPricingUpdateTargets.FixedValue, 300D, ePercentageAmountType.Amount, False)
@@ -181,14 +188,20 @@ Public Class ServicesTests
     Public Sub MainPricingAndCostingAreReadFromThePreferences()
         Dim db As New EngineDb
         Dim tc = db.typConnection
-        ' As shipped no main code is chosen: freight is priced line by line and needs no costing; no cheapest-carrier code.
-        Assert.Equal(0L, Pricing.clsTransportPricingInfo.GetMainPricingCode(tc))
-        Assert.True(Pricing.clsTransportPricingInfo.DoesMainPricingCalculateEachLine(tc))
-        Assert.False(Pricing.clsTransportPricingInfo.DoesMainPricingRequireCosting(tc))
-        Dim eCheapest = Pricing.clsTransportPricingInfo.GetCheapestOfManyMatchingContext(Pricing.clsTransportPricingInfo.enumMainCostingContext.SalesOrder, tc)
-        Assert.Equal(Pricing.clsTransportPricingInfo.enumMainCostingContext.CheapestCarrierSalesOrder, eCheapest)
-        Assert.Equal(0L, Pricing.clsTransportPricingInfo.GetMainCostingCode(Pricing.clsTransportPricingInfo.enumMainCostingContext.CheapestCarrierConsignment, tc))
-        Assert.False(Pricing.clsTransportPricingInfo.DoesMainCostingDisplayMutlipleCarriers(eCheapest, tc))
+        ' The user prices consignments by their value-added costs, costs them by the cheapest carrier and compares the carriers by CON_COST.
+        Dim lPricingID = db.ParamID("PRICING_CODE", "VALUE_ADD")
+        Dim lCostingID = db.ParamID("PRICING_CODE", "CON_CHEAPEST")
+        Dim lCarrierID = db.ParamID("PRICING_CODE", "CON_COST")
+        db.Preference("PRICING", "MAIN_CONSIGNMENT_PRICING", lPricingID)
+        db.Preference("COSTING", "MAIN_CONSIGNMENT_COSTING", lCostingID)
+        db.Preference("COSTING", "CON_CHEAPEST_CARRIER_COST", lCarrierID)
+        Assert.Equal(lPricingID, Pricing.clsTransportPricingInfo.GetMainPricingCode(tc))
+        Assert.False(Pricing.clsTransportPricingInfo.DoesMainPricingCalculateEachLine(tc))
+        Assert.True(Pricing.clsTransportPricingInfo.DoesMainPricingRequireCosting(tc))
+        Assert.Equal(lCostingID, Pricing.clsTransportPricingInfo.GetMainCostingCode(tc))
+        Dim eCheapest = Pricing.clsTransportPricingInfo.GetCheapestOfManyMatchingContext(Pricing.clsTransportPricingInfo.enumMainCostingContext.Consignment, tc)
+        Assert.Equal(lCarrierID, Pricing.clsTransportPricingInfo.GetMainCostingCode(eCheapest, tc))
+        Assert.True(Pricing.clsTransportPricingInfo.DoesMainCostingDisplayMutlipleCarriers(tc))
         db.AssertNoErrors()
     End Sub
 

@@ -1125,14 +1125,12 @@ Public Class clsGetPromoPrice
                                     datLineResult.UnitPrice = 0
                                 End If
 
-                                ' Discount is already negative, so this builds up a credit on a
-                                ' single discount line of qty 1. Example: Qty 1, Discount -10,
-                                ' unit price 20 and line value 3 give 1 * 3 * (-0.10 * 20) = -6.
-                                datLineResult.UnitPrice += (typPromoPrice.Qty * (iLineValue * ((typPromoPrice.Discount / 100) * tmpLine.UnitPrice)))
-
                                 'Add tax
                                 Dim decTax As Decimal = clsParamVar.GetNumericValue(typConnection, "TAX", ReturnTypes.ID, tmpLine.TaxID, ReturnTypes.NumField1, False, False)
-                                datLineResult.UnitPrice = gcmlFunction.RoundNumber(datLineResult.UnitPrice * (1 + (decTax / 100)), 2)
+                                ' Discount is already negative, so this builds up a credit on a
+                                ' single discount line of qty 1, each line's part taxed once at its rate. Example: Qty 1, Discount -10,
+                                ' unit price 20 and line value 3 give 1 * 3 * (-0.10 * 20) = -6.
+                                datLineResult.UnitPrice += gcmlFunction.RoundNumber((typPromoPrice.Qty * (iLineValue * ((typPromoPrice.Discount / 100) * tmpLine.UnitPrice))) * (1 + (decTax / 100)), 2)
 
                             Else
                                 ' All other promotions ' Amount Off, Fixed Price, Quantity
@@ -1150,6 +1148,7 @@ Public Class clsGetPromoPrice
                                 End If
                             End If
 
+                            tmpLine._IsProcessed = True
                             iLineQtyRemaining -= (iLineValue * tmpLine._Multiplier)
 
                         End While

@@ -34,7 +34,8 @@ Public Class clsTransportCostingCommon
             ' flag decides which key and which save path apply.
             If typConsignment IsNot Nothing Then bIsQuote = typConsignment.IsQuote
 
-            typNewConsignmentCost = clsConsignmentCost.GetTMS_ConsignmentCost(typConsignment.ID, bIsQuote, typConnection)
+            ' Costs that are not saved are kept on the consignment only, so its own record holds the earlier ones.
+            typNewConsignmentCost = If(bSaveToDatabase OrElse typConsignment.ConsignmentCosts Is Nothing, clsConsignmentCost.GetTMS_ConsignmentCost(typConsignment.ID, bIsQuote, typConnection), typConsignment.ConsignmentCosts.Clone)
 
             Select Case eType
                 Case clsConsignmentCost.CostDetail.CostExtraCharge
