@@ -146,19 +146,12 @@ Public Class EnginesTests
         Dim lZoneID = db.Exec("INSERT INTO ChargeZone (Code, Description) VALUES ('Z1', 'Zone one')")
         ' The user makes the shipped zone pricing code the main consignment pricing and enters its rate.
         Dim lCodeID = db.ParamID("PRICING_CODE", "ZONE")
-        db.Exec("UPDATE ClientPreferences SET DefaultID = " & lCodeID & ", Value = '" & lCodeID & "' WHERE PrefGroup = 'PRICING' AND PrefKey = 'MAIN_CONSIGNMENT_PRICING'")
+        db.Preference("PRICING", "MAIN_CONSIGNMENT_PRICING", lCodeID)
         db.AddRate("ZONE", {lCustomerID, lZoneID}, #1/1/2024#, 0D, 0D, {0D, 999999D, 0D, 0.5D})
-        ' The main pricing preference is read once per process; this test's database is a new one.
-        Dim fiPref = GetType(Pricing.clsTransportPricingInfo).GetField("_typPricingClientPref", Reflection.BindingFlags.Static Or Reflection.BindingFlags.NonPublic)
-        fiPref.SetValue(Nothing, Nothing)
-        Try
-            Dim typConsignment = db.Consignment(lCustomerID, lZoneID, 100D, 0D)
-            Assert.True(New Pricing.Consignment(db.chlHandler).Calculate(typConsignment))
-            Assert.Equal(50D, typConsignment.SubTotal)
-            Assert.Equal(DBConnector.YesNoType.Yes, typConsignment.PricedOK)
-        Finally
-            fiPref.SetValue(Nothing, Nothing)
-        End Try
+        Dim typConsignment = db.Consignment(lCustomerID, lZoneID, 100D, 0D)
+        Assert.True(New Pricing.Consignment(db.chlHandler).Calculate(typConsignment))
+        Assert.Equal(50D, typConsignment.SubTotal)
+        Assert.Equal(DBConnector.YesNoType.Yes, typConsignment.PricedOK)
         db.AssertNoErrors()
     End Sub
 
