@@ -362,6 +362,26 @@ Public Class EnginesTests
     End Sub
 
     <Fact>
+    Public Sub LineHaulVariantRaisesTheConsignmentToTheCustomersMinimumInvoiceValue()
+        Dim db As New EngineDb
+        Dim lCustomerID, lZoneID, lFromID, lToID As Long
+        TransportRates(db, lCustomerID, lZoneID, lFromID, lToID)
+        db.AddRate("MIN", {lCustomerID}, #1/1/2024#, 60D, 0D)
+        Dim engPricing As Pricing.Consignment = db.LoadVariant("DalneLix", "DalneLix.Consignment", db.chlHandler)
+
+        ' 25 kg: 5.00 + 25 x 0.40 = 15.00 is raised to the FR minimum 30.00, then to the minimum invoice value 60.00.
+        Dim typSmall = db.Consignment(lCustomerID, lZoneID, 25D, 0D)
+        Assert.True(engPricing.Calculate(typSmall))
+        Assert.Equal(60D, typSmall.SubTotal)
+        Assert.Equal(66D, typSmall.Total)
+        ' 200 kg: 5.00 + 200 x 0.40 = 85.00 is above the minimum and stays.
+        Dim typLarge = db.Consignment(lCustomerID, lZoneID, 200D, 0D)
+        Assert.True(engPricing.Calculate(typLarge))
+        Assert.Equal(85D, typLarge.SubTotal)
+        db.AssertNoErrors()
+    End Sub
+
+    <Fact>
     Public Sub RetailInventoryVariantTakesTheCatalogueVolumePriceWhenItIsLower()
         Dim db As New EngineDb
         Dim lCustomerID = db.Customer()
@@ -379,6 +399,28 @@ Public Class EnginesTests
         Dim typTwelve = fnPrice(12D)
         Assert.Equal(9.5D, typTwelve.UnitPrice)
         Assert.Equal(114D, typTwelve.TotalAmount)
+        db.AssertNoErrors()
+    End Sub
+
+    <Fact>
+    Public Sub RetailInventoryVariantTakesTheCatalogueVolumePriceOverTheCustomersPriceLevel()
+        Dim db As New EngineDb
+        Dim lProductID = db.Product("D")
+        Dim lUOMID = db.ParamID("UNIT_OF_MEASURE", "EA")
+        Dim lListID = db.Exec("INSERT INTO PriceLevel (Code, Description, DiscountLevel, UserID, LastUpdated) VALUES ('LIST', 'List price', 0, 1, '2024-01-01')")
+        Dim lTradeID = db.Exec("INSERT INTO PriceLevel (Code, Description, DiscountLevel, UserID, LastUpdated) VALUES ('TRADE', 'Trade price', 1, 1, '2024-01-01')")
+        Dim lCodeID = db.Exec("INSERT INTO Param (Param, Code, Description, NumField1) VALUES ('DEBTOR_PRICING_CODE', 'TRADE', 'Trade customers', " & lTradeID & ")")
+        Dim lCustomerID = db.Exec("INSERT INTO Debtor (DebtorNo, DebtorName, PricingCodeID) VALUES ('C1', 'Customer one', " & lCodeID & ")")
+        For Each oRow In {({lListID, 12D}), ({lTradeID, 10.8D})}
+            db.Exec("INSERT INTO ProductPriceLevel (ProductID, UOMID, EffectiveDate, PriceLevelID, Price) VALUES (" & lProductID & ", " & lUOMID & ", '2024-01-01', " & oRow(0) & ", " & oRow(1) & ")")
+        Next
+        db.AddRate("CPPV", {0, lProductID, lUOMID}, #1/1/2024#, 0D, 0D, {0D, 999999D, 0D, 9D})
+        Dim engPricing As Pricing.Inventory_Pricing = db.LoadVariant("RETAILPricing", "RETAIL_Pricing.Inventory_Pricing", db.typConnection)
+
+        ' 4 at the catalogue's 9.00 (36.00) beats 4 at the trade level's 10.80 (43.20).
+        Dim typResult = engPricing.GetPrice(New Pricing.IMS_PricingDetail With {.CustomerID = lCustomerID, .ProductID = lProductID, .UnitOfMeasureID = lUOMID, .PricingDate = #6/1/2025#, .Qty = 4D})
+        Assert.Equal(9D, typResult.UnitPrice)
+        Assert.Equal(36D, typResult.TotalAmount)
         db.AssertNoErrors()
     End Sub
 

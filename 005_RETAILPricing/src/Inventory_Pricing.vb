@@ -123,6 +123,7 @@ Public Class Inventory_Pricing
                         With typResult1
                             typPriceResult.Message = .Message
                             typPriceResult.UnitPrice = .UnitPrice
+                            typPriceResult.TotalAmount = gcmlFunction.RoundNumber(typDetail.Qty * .UnitPrice, -1)
                             typPriceResult.UnitPriceFound = .PriceFound
                         End With
                 End Select

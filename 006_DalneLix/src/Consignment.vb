@@ -895,6 +895,9 @@ Public Class Consignment
 					Case "AQIS"
 						ExtraCharge_AQIS(typConsignment, iExtraChargeLine)
 
+					Case "MIN"
+						ExtraCharge_MinimumInvoiceValue(typConsignment, iExtraChargeLine)
+
 					Case Else
 						' An unpriced line with an unknown code is replaced by a blank row,
 						' which AddExtraCharge can reuse.
@@ -961,6 +964,13 @@ Public Class Consignment
 
 				.ExtraCharges += decFuelLevyAmt
 
+				If AddMinimumInvoiceCharge(typConsignment, decTotalOtherExtraCharges, decTotalOtherExtraCharges_Override, decMinInvAmt, decFuelLevyAmt, decFuelLevyRate, bOverrideFuelLevy, bOverrideMinInvAmount, decDamageWaiverAmount, decDGAmount, sErrorMessage) Then
+					If iFuelLevyLineNo > -1 Then UpdateFuelLevyAmount(typConsignment, iFuelLevyLineNo, decFuelLevyAmt)
+					' The other lines are filtered into a new array, so the FL and OPL indexes are found again.
+					MinInvAmtApplied_RemoveOtherExtraCharges(typConsignment, True, False)
+					iFuelLevyLineNo = GetExtraChargeRowIndex(.ExtraChargeLines, "FL")
+					iOnforwardingPalletRateRowIndex = GetExtraChargeRowIndex(.ExtraChargeLines, "OPL")
+				End If
 
 			End With
 
