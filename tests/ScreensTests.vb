@@ -360,19 +360,32 @@ Public Class ScreensTests
     <Fact>
     Public Sub RateCardDialogAsksForACustomerThenPrints()
         Using s As New RatesSession
+            s.EnterRate("mnuPricing_Entry", "FR", {"ACME", "SYD"}, #1/1/2025#, "10", "", New Decimal() {0, 5, 0.5D}, New Decimal() {100, 0, 0.4D}).Close()
             Dim frmPreview As Form = Nothing
+            Dim sPreviewPages = ""
+            Dim oArguments As Object() = Nothing
             RatesSession.OnDialog("frmCustomerRatePrinting", Sub(frmDialog)
                                                                  RatesSession.Ctl(frmDialog, "btnPrint").PerformClick()
                                                                  RatesSession.Lookup(frmDialog, "txtCustomer", "ACME")
                                                                  RatesSession.OnDialog("Form", Sub(frm)
                                                                                                    frmPreview = frm
+                                                                                                   sPreviewPages = frm.Controls.OfType(Of ToolStrip).First.Items.Cast(Of ToolStripItem).Last.Text
                                                                                                    frm.Close()
                                                                                                End Sub)
+                                                                 oArguments = {CType(frmDialog, frmCustomerRatePrinting).CustomerID, CType(frmDialog, frmCustomerRatePrinting).EffectiveDate, New String() {}, False}
                                                                  RatesSession.Ctl(frmDialog, "btnPrint").PerformClick()
                                                              End Sub)
-            Call New DalneLix.TransportPricingPrinting(s.Connection).PrintPriceList()
+            Dim prnRates As New DalneLix.TransportPricingPrinting(s.Connection)
+            Assert.True(prnRates.PrintPriceList())
             Assert.Equal("Print Preview", frmPreview?.Text)
             Assert.Contains(s.chlHandler.GetMLMessage("stdEmptyInvalid", "Customer"), s.chlHandler.MessageLog)
+            ' The card previewed is ACME's on the date asked for: the preview shows its pages, which list the customer and the two breaks of zone SYD.
+            Assert.True(prnRates.GetType().GetMethod("SetPrintingPages", Reflection.BindingFlags.Instance Or Reflection.BindingFlags.NonPublic).Invoke(prnRates, oArguments))
+            Assert.Equal(CType(oArguments(2), String()).Length & " page(s)", sPreviewPages)
+            Dim sTexts = String.Join("|", Text.RegularExpressions.Regex.Matches(String.Join("", CType(oArguments(2), String())), ">([^<]*)</LABEL>").Cast(Of Text.RegularExpressions.Match).Select(Function(m) m.Groups(1).Value))
+            Assert.Contains("ACME Acme Pty Ltd", sTexts)
+            Assert.Contains("|SYD Sydney||0|$0.5|0|", sTexts)
+            Assert.Contains("|SYD Sydney||100|$0.4|0|", sTexts)
             Assert.Empty(s.chlHandler.ErrorLog)
         End Using
     End Sub

@@ -62,8 +62,17 @@ Public Class ServicesTests
             Assert.True(mgrRates.DoesDebtorHaveRates())
             Assert.False(New Pricing.clsManagePrintRates(db.typConnection) With {.PricingCodeID = mgrRates.PricingCodeID, .MainCriteriaID = lCustomerID + 1, .EffectiveDate = #6/1/2025#}.DoesDebtorHaveRates())
             Assert.True(mgrRates.InitialisePrinting())
+            ' What is printed: the card's pages list the customer, each zone's breaks and the tail-lift charge, and the PDF holds those pages.
+            Dim oArguments As Object() = {New String() {}}
+            Assert.True(GetType(Pricing.clsManagePrintRates).GetMethod("SetPrintingPages", Reflection.BindingFlags.Instance Or Reflection.BindingFlags.NonPublic).Invoke(mgrRates, oArguments))
+            Dim sTexts = String.Join("|", Text.RegularExpressions.Regex.Matches(String.Join("", CType(oArguments(0), String())), ">([^<]*)</LABEL>").Cast(Of Text.RegularExpressions.Match).Select(Function(m) m.Groups(1).Value))
+            Assert.Contains("|C1|Debtor Desc|Customer one|General freight|", sTexts)
+            Assert.Contains("|Z1|Zone one|10.00|0.00|0.50|0|Z1|Zone one|10.00|0.00|0.40|500|Z2|Zone two|12.00|0.00|0.70|0|Value added charges|", sTexts)
+            Assert.Contains("|TAIL|Tail lift|0.00|0.00|Infinite|25.00|", sTexts)
             Assert.True(mgrRates.PrintPriceListToFile(sFile))
-            Assert.StartsWith("%PDF", IO.File.ReadAllText(sFile))
+            Dim sPdf = IO.File.ReadAllText(sFile)
+            Assert.StartsWith("%PDF", sPdf)
+            Assert.Equal(CType(oArguments(0), String()).Length, Text.RegularExpressions.Regex.Matches(sPdf, "/Type /Page /").Count)
             mgrRates.OwnerForm.Dispose()
         End Using
         db.AssertNoErrors()
@@ -210,8 +219,8 @@ Public Class ServicesTests
         ' The freight charge goes on the order once, rounded and taxed at its tax code's rate, and comes off again.
         Dim lFreightID = db.Exec("INSERT INTO Param (Param, Code, Description, NumField1) VALUES ('SALES_EXTRA_CHARGES', 'FRT', 'Freight', " & db.ParamID("TAX", "GST") & ")")
         Dim typOrder As New cls_SalesOrder With {.ID = 5, .OrderNo = "SO1", .BackOrderNo = 2, .CustomerID = lCustomerID, .OrderDate = #6/1/2025#, .DeliveryDate = #6/3/2025#, .SalesOrderExtraCharges = {}}
-        Pricing.clsTransportCostingCommon.AddChargeToSalesOrder(typOrder, lFreightID, True, 45.678D, tc)
-        Pricing.clsTransportCostingCommon.AddChargeToSalesOrder(typOrder, lFreightID, True, 50D, tc)
+        Assert.True(Pricing.clsTransportCostingCommon.AddChargeToSalesOrder(typOrder, lFreightID, True, 45.678D, tc))
+        Assert.True(Pricing.clsTransportCostingCommon.AddChargeToSalesOrder(typOrder, lFreightID, True, 50D, tc))
         Assert.Equal({"FRT 50 5.00"}, typOrder.SalesOrderExtraCharges.Select(Function(ec) ec._ChargeCode & " " & CDec(ec.ChargeTotal) & " " & CDec(ec.Tax).ToString("0.00")))
         Assert.True(Pricing.clsTransportCostingCommon.RemoveChargeFromSalesOrder(typOrder, lFreightID, tc))
         Assert.Empty(typOrder.SalesOrderExtraCharges)

@@ -459,6 +459,7 @@ Public Class clsTransportCostingCommon
             End If
 
             typSalesOrder.SalesOrderExtraCharges = lstSalesOrderCharges.ToArray()
+            bReturn = True
         Catch ex As Exception
             typConnection.chlHandler.Err_Handler(System.Reflection.MethodBase.GetCurrentMethod.Name, ex, MsgBoxStyle.Critical)
         End Try

@@ -540,7 +540,7 @@ Public Class TransportPricingPrinting
 
                 ' Prints only when the dialog reports Print; otherwise nothing happens.
                 If .Print Then
-                    Call PrintPriceList(.CustomerID, .EffectiveDate, .IncludesCommodityRates)
+                    PrintPriceList = PrintPriceList(.CustomerID, .EffectiveDate, .IncludesCommodityRates)
                 End If
             End With
         Catch ex As Exception
