@@ -194,6 +194,35 @@ Public Class RatesTests
     End Sub
 
     <Fact>
+    Public Sub NewRatesEnteredOneAfterAnotherOnOneScreenWriteNoChangeLog()
+        Using s As New RatesSession
+            Dim frmRate = s.EnterRate("mnuPricing_Entry", "GF", {"ACME", "SYD"}, #3/1/2026#, "18.5", "", GF_1)
+            ' Another period of the same customer and zone, typed on the same screen.
+            Dim actPeriod = Sub(dteEffective As Date, sMinimum As String)
+                                RatesSession.Lookup(frmRate, "txtPricingCode", "GF")
+                                RatesSession.Lookup(frmRate, "txtPricingTable_1", "ACME")
+                                RatesSession.Lookup(frmRate, "txtPricingTable_2", "SYD")
+                                CType(RatesSession.Ctl(frmRate, "dtpEffectiveDate"), DateTimePicker).Value = dteEffective
+                                RatesSession.Ctl(frmRate, "txtMinimumValue").Text = sMinimum
+                            End Sub
+            actPeriod(#1/1/2027#, "22")
+            RatesSession.Ctl(frmRate, "gdvQtyBreak").SetRowCellValue(0, "FixedValue", 12D)
+            RatesSession.Ctl(frmRate, "btnSaveAsNew").PerformClick()
+            ' The 2026 rate looked up, then the screen cleared for a new 2028 rate.
+            actPeriod(#3/1/2026#, "")
+            RatesSession.Ctl(frmRate, "btnRateSearch").PerformClick()
+            Assert.Equal("18.5", RatesSession.Ctl(frmRate, "txtMinimumValue").Text)
+            RatesSession.Ctl(frmRate, "btnClear").PerformClick()
+            actPeriod(#1/1/2028#, "30")
+            RatesSession.Ctl(frmRate, "gdvQtyBreak").SetRowCellValue(0, "FixedValue", 14D)
+            RatesSession.Ctl(frmRate, "btnSaveAsNew").PerformClick()
+            Assert.Equal(3, s.Rows("SELECT ID FROM PricingEffectiveDate").Count)
+            Assert.Empty(s.Rows("SELECT Description FROM PricingAuditLog").Cast(Of DataRow).Select(Function(dr) dr(0).ToString))
+            Assert.Empty(s.chlHandler.ErrorLog)
+        End Using
+    End Sub
+
+    <Fact>
     Public Sub ListingShowsRatesOpensOneAndDeletesOne()
         Using s As New RatesSession
             s.EnterRate("mnuPricing_Entry", "GF", {"ACME", "SYD"}, #7/1/2026#, "25", "", GF_1)

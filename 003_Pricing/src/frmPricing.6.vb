@@ -411,6 +411,8 @@ Partial Public Class frmPricing
     ''' </summary>
     Private Sub ClearScreen(Optional ByVal bFromClearButton As Boolean = False)
         Try
+            ' The next rate typed here is a new one: no earlier rate for the change log to compare.
+            _typOrig_PricingHeader = Nothing
 
             ' When the pricing code is retained after a save, the code ID is put back into the
             ' pricing object before the grid is reset, so SetGrid and InitialiseQtyBreakGrid see
