@@ -172,6 +172,19 @@ Public Class ScreensTests
     End Sub
 
     <Fact>
+    Public Sub ProductPriceLevelsFillWithNoLevelTickedAsksForOne()
+        Using s = NewSession()
+            Dim frmLevels = s.frmMainWindow.GetMenuForm("mnuProductPriceLevels", True)
+            RatesSession.Lookup(frmLevels, "txtProduct", "P1")
+            RatesSession.Ctl(frmLevels, "txtAmount").Text = "10"
+            RatesSession.Ctl(frmLevels, "btnPreviewResult").PerformClick()
+            Assert.Contains(s.chlHandler.GetMLMessage("frmProductPriceLevels_1"), s.chlHandler.MessageLog)
+            Assert.Equal(2, CType(RatesSession.Ctl(frmLevels, "grdPriceLevelSelect"), DataGridView).Rows.Count)
+            Assert.Empty(s.chlHandler.ErrorLog)
+        End Using
+    End Sub
+
+    <Fact>
     Public Sub PriceLevelListingPicksTheListPriceDateFromItsDialog()
         Using s = NewSession()
             s.Exec("INSERT INTO ProductPriceLevel (ProductID, UOMID, EffectiveDate, PriceLevelID, Price) VALUES (1, " & EA(s) & ", '2026-01-01', 1, 20), (1, " & EA(s) & ", '2026-01-01', 2, 18), (1, " & EA(s) & ", '2026-06-01', 1, 22)")

@@ -424,6 +424,8 @@ Partial Public Class frmProductPriceLevels
 
             dvDataView = CType(gdvPriceLevelSelect.DataSource, DataView)
             iRow = grdPriceLevelSelect.CurrentRowIndex
+            ' No row is current while a filter leaves the grid empty (Fill Price counting the ticked levels).
+            If iRow < 0 Then Exit Sub
 
             ' Or evaluates every operand, so the row is read even when chkApplyGridPct is
             ' unchecked.
