@@ -242,6 +242,31 @@ Public Class ServicesTests
     End Sub
 
     <Fact>
+    Public Sub ProductCostChangeAsksAboutTheOpenSalesOrderLinesThroughTheHandler()
+        Dim db As New EngineDb
+        Dim lProductID = db.Product("P1")
+        db.Exec("INSERT INTO SalesOrderLine (SalesOrderID, ProductID, UnitCost) VALUES (" & db.Exec("INSERT INTO SalesOrder (CustomerID, OrderDate) VALUES (" & db.Customer() & ", '2025-06-01')") & ", " & lProductID & ", 4)")
+        ' Messages are suppressed: a box that shows all the same is answered No, so that the run is not held.
+        Dim tmrUser As New Timer With {.Interval = 100}
+        AddHandler tmrUser.Tick, Sub()
+                                     For Each frmBox In Application.OpenForms.Cast(Of Form).Where(Function(frm) frm.GetType.Name = "MessageBoxForm").ToList
+                                         RatesSession.AllControls(frmBox).OfType(Of Button).First(Function(btn) btn.Text.Replace("&", "") = "No").PerformClick()
+                                     Next
+                                 End Sub
+        tmrUser.Start()
+        Dim typUpdate As cls_UpdateProductCost
+        Try
+            typUpdate = clsUpdateProductCosts.GetProductsToUpdate(New List(Of Long) From {lProductID}, eUpdateDocumentType.ProductCost, True, #6/1/2025#, db.typConnection)
+        Finally
+            tmrUser.Stop()
+        End Try
+        ' The question is kept and answered by its default button, Yes.
+        Assert.Equal({"1 sales order lines will take the new cost. Continue?"}, db.chlHandler.MessageLog)
+        Assert.False(typUpdate.CancelSave)
+        db.AssertNoErrors()
+    End Sub
+
+    <Fact>
     Public Sub CustomerOrderDeliveryCostIsTheCarriersRatePerCommodityToppedUpToItsMinimumWithFuelLevy()
         Dim db As New EngineDb
         Dim lCustomerID = db.Customer()

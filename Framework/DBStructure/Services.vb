@@ -293,7 +293,7 @@ Namespace DBStructure
                 If dstData Is Nothing Then
                     typUpdate.CancelSave = True
                 ElseIf CLng(dstData.Tables(0).Rows(0)(0)) > 0 Then
-                    typUpdate.CancelSave = MsgBox(dstData.Tables(0).Rows(0)(0).ToString & " sales order lines will take the new cost. Continue?", MsgBoxStyle.YesNo Or MsgBoxStyle.Question) <> MsgBoxResult.Yes
+                    typUpdate.CancelSave = typConnection.chlHandler.Msg_Handler(dstData.Tables(0).Rows(0)(0).ToString & " sales order lines will take the new cost. Continue?", MsgBoxStyle.YesNo Or MsgBoxStyle.Question) <> MsgBoxResult.Yes
                 End If
             Catch ex As Exception
                 typConnection.chlHandler.Err_Handler(Reflection.MethodBase.GetCurrentMethod.Name, ex)
