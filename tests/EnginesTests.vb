@@ -432,27 +432,59 @@ Public Class EnginesTests
     Public Sub CustomerPriceListIsLaidOutAndPreviewed()
         Dim db As New EngineDb
         Dim lProductID = db.Product("P1")
+        Dim lOtherID = db.Product("P2")
+        Dim lListID = db.Exec("INSERT INTO PriceLevel (Code, Description, DiscountLevel, UserID, LastUpdated) VALUES ('LIST', 'List price', 0, 1, '2024-01-01')")
         Dim lTradeID = db.Exec("INSERT INTO PriceLevel (Code, Description, DiscountLevel, UserID, LastUpdated) VALUES ('TRADE', 'Trade price', 1, 1, '2024-01-01')")
         Dim lCodeID = db.Exec("INSERT INTO Param (Param, Code, Description, NumField1) VALUES ('DEBTOR_PRICING_CODE', 'TRADE', 'Trade customers', " & lTradeID & ")")
         Dim lCustomerID = db.Exec("INSERT INTO Debtor (DebtorNo, DebtorName, PricingCodeID) VALUES ('C1', 'Customer one', " & lCodeID & ")")
-        db.Exec("INSERT INTO ProductPriceLevel (ProductID, UOMID, EffectiveDate, PriceLevelID, Price) VALUES (" & lProductID & ", " & db.ParamID("UNIT_OF_MEASURE", "EA") & ", '2024-01-01', " & lTradeID & ", 40)")
+        Dim actPrice = Sub(lProduct As Long, sDate As String, lLevel As Long, sPrice As String) db.Exec("INSERT INTO ProductPriceLevel (ProductID, UOMID, EffectiveDate, PriceLevelID, Price) VALUES (" &
+                                                                                                       lProduct & ", " & db.ParamID("UNIT_OF_MEASURE", "EA") & ", '" & sDate & "', " & lLevel & ", " & sPrice & ")")
+        ' The customer's level: P1 40 from 2024 and 45 from July 2025, P2 12.50; P1 and a third product at the list level.
+        actPrice(lProductID, "2024-01-01", lTradeID, "40")
+        actPrice(lProductID, "2025-07-01", lTradeID, "45")
+        actPrice(lOtherID, "2024-01-01", lTradeID, "12.5")
+        actPrice(lProductID, "2024-01-01", lListID, "50")
+        actPrice(db.Product("P3"), "2024-01-01", lListID, "60")
         Using frmMainWindow As New Pricing.frmMain(db.chlHandler, New CommonLibrary.CommonFunctions, db.typConnection.prmParameters)
             db.chlHandler.ApplicationObject = frmMainWindow
-            ' The preview is modal: it is read and closed from inside its own message loop.
-            Dim sPages As String = ""
-            Using tmrClose As New Timer With {.Interval = 100}
-                AddHandler tmrClose.Tick, Sub()
-                                              Dim frmPreview = Application.OpenForms.Cast(Of Form).FirstOrDefault(Function(f) f.Text = "Print Preview")
-                                              If frmPreview Is Nothing Then Exit Sub
-                                              tmrClose.Stop()
-                                              Dim tsTools = frmPreview.Controls.OfType(Of ToolStrip).First
-                                              sPages = tsTools.Items(tsTools.Items.Count - 1).Text
-                                              frmPreview.Close()
-                                          End Sub
-                tmrClose.Start()
-                Assert.True(New Pricing.CustomerPricingPrinting(db.typConnection).PrintPriceList(lCustomerID, #6/1/2025#, #6/1/2025#, #6/30/2025#, True, True, True, 0))
-            End Using
-            Assert.Equal("1 page(s)", sPages)
+            ' The preview is modal: its page count and first page as drawn are read, and it is closed, from inside its own message loop.
+            Dim fnPreview = Function(actPrint As Action) As Tuple(Of String, Bitmap)
+                                Dim sPages As String = ""
+                                Dim bmpPage As Bitmap = Nothing
+                                Using tmrClose As New Timer With {.Interval = 100}
+                                    AddHandler tmrClose.Tick, Sub()
+                                                                  Dim frmPreview = Application.OpenForms.Cast(Of Form).FirstOrDefault(Function(f) f.Text = "Print Preview")
+                                                                  If frmPreview Is Nothing Then Exit Sub
+                                                                  tmrClose.Stop()
+                                                                  Dim tsTools = frmPreview.Controls.OfType(Of ToolStrip).First
+                                                                  sPages = tsTools.Items(tsTools.Items.Count - 1).Text
+                                                                  bmpPage = New Bitmap(frmPreview.Controls.OfType(Of FlowLayoutPanel).First.Controls.OfType(Of PictureBox).First.Image)
+                                                                  frmPreview.Close()
+                                                              End Sub
+                                    tmrClose.Start()
+                                    actPrint()
+                                End Using
+                                Return Tuple.Create(sPages, bmpPage)
+                            End Function
+            Dim tplList = fnPreview(Sub() Assert.True(New Pricing.CustomerPricingPrinting(db.typConnection).PrintPriceList(lCustomerID, #6/1/2025#, #6/1/2025#, #6/30/2025#, True, True, True, 0)))
+            Assert.Equal("1 page(s)", tplList.Item1)
+            ' The same report drawn from the lines expected by hand: the customer's prices in force on 1 June 2025.
+            Dim dtExpected As New DataTable
+            For Each sColumn In {"PRODUCT_CODE", "PRODUCT_DESC", "UOM"}
+                dtExpected.Columns.Add(sColumn)
+            Next
+            dtExpected.Columns.Add("PRICE", GetType(Decimal))
+            dtExpected.Rows.Add("P1", "Product P1", "EA", 40D)
+            dtExpected.Rows.Add("P2", "Product P2", "EA", 12.5D)
+            Dim dsExpected As New DataSet
+            dsExpected.Tables.Add(dtExpected)
+            Dim sReport = CStr(db.dbcConnector.GetDataTable("SELECT ReportXML FROM PrintReport WHERE ReportName = 'PRICING_CUSTOMER_RATES'").Rows(0)(0))
+            Dim tplExpected = fnPreview(Sub() Call New Print_Preview.PrintPreview(False).PrintPreview(sReport, dsExpected, frmMainWindow, New Hashtable, Nothing))
+            ' Below the header (10 mm margin and 32 mm), four lines of 6 mm at the preview's 96 dpi: the same, pixel for pixel.
+            Dim fnLines = Function(bmpPage As Bitmap) String.Concat(From iY In Enumerable.Range(CInt(42 / 25.4 * 96), CInt(24 / 25.4 * 96)) From iX In Enumerable.Range(0, bmpPage.Width)
+                                                                    Select If(bmpPage.GetPixel(iX, iY).GetBrightness < 0.5, "#", "."))
+            Assert.Contains("#", fnLines(tplExpected.Item2))
+            Assert.True(fnLines(tplList.Item2) = fnLines(tplExpected.Item2), "The list's lines differ from P1 40.00 and P2 12.50.")
         End Using
         db.AssertNoErrors()
     End Sub

@@ -269,6 +269,10 @@ Public Class ScreensTests
             Dim frmEntry = s.frmMainWindow.GetMenuForm("mnuPurchasePromotionPrice_Entry", True)
             RatesSession.Ctl(frmEntry, "txtCode").Text = "MULTI"
             RatesSession.Ctl(frmEntry, "txtDescription").Text = "Two products"
+            RatesSession.Ctl(frmEntry, "rdoMultiCustomer").Checked = True
+            Dim grdCustomers As DataGridView = RatesSession.Ctl(frmEntry, "grdCustomers")
+            TypeCell(grdCustomers, 0, "CustomerCode", "ACME")
+            TypeCell(grdCustomers, 1, "CustomerCode", "BOLT")
             RatesSession.Ctl(frmEntry, "rdoMultiple").Checked = True
             Dim grdProducts As DataGridView = RatesSession.Ctl(frmEntry, "grdProducts")
             TypeCell(grdProducts, 0, "ProductCode", "P1")
@@ -277,8 +281,9 @@ Public Class ScreensTests
             RatesSession.Ctl(frmEntry, "rdoDiscount").Checked = True
             RatesSession.Ctl(frmEntry, "txtDiscount").Text = "2.5"
             RatesSession.Ctl(frmEntry, "btnSave").PerformClick()
-            Assert.Equal({"MULTI|2|1|2.5"}, Cells(s, "SELECT Code, PriceType, MultipleProductsFlag, Discount FROM PromotionPrice"))
+            Assert.Equal({"MULTI|2|1|1|2.5"}, Cells(s, "SELECT Code, PriceType, MultipleProductsFlag, MultipleCustomersFlag, Discount FROM PromotionPrice"))
             Assert.Equal({"1|EA", "2|EA"}, Cells(s, "SELECT L.ProductID, U.Code FROM PromotionPriceProduct L INNER JOIN Param U ON U.ID = L.UOMID ORDER BY L.ProductID"))
+            Assert.Equal({"1|ACME", "1|BOLT"}, Cells(s, "SELECT L.PromotionPriceID, D.DebtorNo FROM PromotionPriceCustomer L INNER JOIN Debtor D ON D.ID = L.CustomerID ORDER BY L.ID"))
             Assert.Empty(s.chlHandler.ErrorLog)
         End Using
     End Sub
