@@ -172,6 +172,19 @@ Public Class ScreensTests
     End Sub
 
     <Fact>
+    Public Sub ProductPriceLevelsFillWithNoLevelTickedAsksForOne()
+        Using s = NewSession()
+            Dim frmLevels = s.frmMainWindow.GetMenuForm("mnuProductPriceLevels", True)
+            RatesSession.Lookup(frmLevels, "txtProduct", "P1")
+            RatesSession.Ctl(frmLevels, "txtAmount").Text = "10"
+            RatesSession.Ctl(frmLevels, "btnPreviewResult").PerformClick()
+            Assert.Contains(s.chlHandler.GetMLMessage("frmProductPriceLevels_1"), s.chlHandler.MessageLog)
+            Assert.Equal(2, CType(RatesSession.Ctl(frmLevels, "grdPriceLevelSelect"), DataGridView).Rows.Count)
+            Assert.Empty(s.chlHandler.ErrorLog)
+        End Using
+    End Sub
+
+    <Fact>
     Public Sub PriceLevelListingPicksTheListPriceDateFromItsDialog()
         Using s = NewSession()
             s.Exec("INSERT INTO ProductPriceLevel (ProductID, UOMID, EffectiveDate, PriceLevelID, Price) VALUES (1, " & EA(s) & ", '2026-01-01', 1, 20), (1, " & EA(s) & ", '2026-01-01', 2, 18), (1, " & EA(s) & ", '2026-06-01', 1, 22)")
@@ -256,6 +269,10 @@ Public Class ScreensTests
             Dim frmEntry = s.frmMainWindow.GetMenuForm("mnuPurchasePromotionPrice_Entry", True)
             RatesSession.Ctl(frmEntry, "txtCode").Text = "MULTI"
             RatesSession.Ctl(frmEntry, "txtDescription").Text = "Two products"
+            RatesSession.Ctl(frmEntry, "rdoMultiCustomer").Checked = True
+            Dim grdCustomers As DataGridView = RatesSession.Ctl(frmEntry, "grdCustomers")
+            TypeCell(grdCustomers, 0, "CustomerCode", "ACME")
+            TypeCell(grdCustomers, 1, "CustomerCode", "BOLT")
             RatesSession.Ctl(frmEntry, "rdoMultiple").Checked = True
             Dim grdProducts As DataGridView = RatesSession.Ctl(frmEntry, "grdProducts")
             TypeCell(grdProducts, 0, "ProductCode", "P1")
@@ -264,8 +281,9 @@ Public Class ScreensTests
             RatesSession.Ctl(frmEntry, "rdoDiscount").Checked = True
             RatesSession.Ctl(frmEntry, "txtDiscount").Text = "2.5"
             RatesSession.Ctl(frmEntry, "btnSave").PerformClick()
-            Assert.Equal({"MULTI|2|1|2.5"}, Cells(s, "SELECT Code, PriceType, MultipleProductsFlag, Discount FROM PromotionPrice"))
+            Assert.Equal({"MULTI|2|1|1|2.5"}, Cells(s, "SELECT Code, PriceType, MultipleProductsFlag, MultipleCustomersFlag, Discount FROM PromotionPrice"))
             Assert.Equal({"1|EA", "2|EA"}, Cells(s, "SELECT L.ProductID, U.Code FROM PromotionPriceProduct L INNER JOIN Param U ON U.ID = L.UOMID ORDER BY L.ProductID"))
+            Assert.Equal({"1|ACME", "1|BOLT"}, Cells(s, "SELECT L.PromotionPriceID, D.DebtorNo FROM PromotionPriceCustomer L INNER JOIN Debtor D ON D.ID = L.CustomerID ORDER BY L.ID"))
             Assert.Empty(s.chlHandler.ErrorLog)
         End Using
     End Sub
