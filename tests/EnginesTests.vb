@@ -205,6 +205,22 @@ Public Class EnginesTests
     End Sub
 
     <Fact>
+    Public Sub CostPlusPriceIsTheCustomersCostPlusTheMarkupLessTheGroupDiscount()
+        Dim db As New EngineDb
+        Dim lCustomerID = db.Customer()
+        Dim lUOMID = db.ParamID("UNIT_OF_MEASURE", "EA")
+        Dim lProductID = db.Exec("INSERT INTO Product (Code, LongDescription, SOH_UOMID) VALUES ('P1', 'Product P1', " & lUOMID & ")")
+        db.Exec("INSERT INTO CustomerProductCost (CustomerID, ProductID, EffectiveDate, CostPrice, LastUpdated, UserID, MaterialCost, PackagingCost, ExternalProcCost) VALUES (" & lCustomerID & ", " & lProductID & ", '2024-01-01', 4, '2024-01-01', 1, 2, 0.5, 1.5)")
+        db.AddRate("CPLUS", {lCustomerID, lProductID, lUOMID}, #1/1/2024#, 0D, 0D, {0D, 999999D, 0D, 1D})
+        db.AddRate("GRP_PERC_DISC", {lCustomerID, 0, lProductID}, #1/1/2024#, 10D, 0D)
+        ' Cost 2.00 + 0.50 + 1.50 plus the markup of 1.00 is 5.00, less the group's 10% discount.
+        Dim typPrice = New Pricing.Inventory_Pricing(db.typConnection).GetPrice(New Pricing.IMS_PricingDetail With {.CustomerID = lCustomerID, .ProductID = lProductID, .UnitOfMeasureID = lUOMID, .PricingDate = #6/1/2025#, .Qty = 10D})
+        Assert.True(typPrice.UnitPriceFound)
+        Assert.Equal({5D, 4.5D, 45D}, {CDec(typPrice.SystemPrice), CDec(typPrice.UnitPrice), CDec(typPrice.TotalAmount)})
+        db.AssertNoErrors()
+    End Sub
+
+    <Fact>
     Public Sub PurchasePromotionDiscountBecomesADiscountLineWhileItRuns()
         Dim db As New EngineDb
         Dim lCustomerID = db.Customer()
@@ -342,6 +358,22 @@ Public Class EnginesTests
     End Sub
 
     <Fact>
+    Public Sub VariantChargesTheCustomersBasicChargeOnTheConsignment()
+        Dim db As New EngineDb
+        Dim lCustomerID, lZoneID, lFromID, lToID As Long
+        TransportRates(db, lCustomerID, lZoneID, lFromID, lToID)
+        db.AddRate("BC", {lCustomerID}, #1/1/2024#, 5D, 0D)
+        Dim engPricing As Pricing.Consignment = db.LoadVariant("RETAILPricing", "RETAIL_Pricing.Consignment", db.chlHandler)
+
+        ' The 67.00 freight plus the basic charge line of 5.00, taxed; the fuel levy line stays at 0.00 (the customer has no levy rate).
+        Dim typConsignment = db.Consignment(lCustomerID, lZoneID, 100D, 0.2D, lFromID, lToID)
+        Assert.True(CType(engPricing, Pricing.IConsignmentPricingInterface).Calculate(typConsignment))
+        Assert.Equal({"BC 5", "FL 0"}, typConsignment.ExtraChargeLines.Select(Function(ln) ln._ChargeCode & " " & CDec(ln.Total)))
+        Assert.Equal(79.2D, typConsignment.Total)
+        db.AssertNoErrors()
+    End Sub
+
+    <Fact>
     Public Sub LineHaulVariantChargesTheGreaterOfDeadAndCubicWeight()
         Dim db As New EngineDb
         Dim lCustomerID, lZoneID, lFromID, lToID As Long
@@ -429,6 +461,19 @@ Public Class EnginesTests
     End Sub
 
     <Fact>
+    Public Sub ManifestLineHaulCostIsTheRoutesDistanceAtTheVehicleRateRaisedToTheMinimum()
+        Dim db As New EngineDb
+        Dim lRouteID = db.Exec("INSERT INTO RouteHeader (Code, Description, TotalKm) VALUES ('R1', 'Route one', 160)")
+        Dim lVehicleID = db.Exec("INSERT INTO TMS_VehicleType (Code, Description) VALUES ('SEMI', 'Semi trailer')")
+        db.AddRate("LH_COST", {lVehicleID}, #1/1/2024#, 2.1D, 400D)
+        ' Depot 1 to depot 2 over 160 km: 160 x 2.10 = 336.00 is raised to the minimum of 400.00.
+        Dim typManifest As New cls_TMS_Manifest With {.ID = 1, .DateEntered = #6/1/2025#, .RouteCodeID = lRouteID, .VehicleTypeID = lVehicleID, .FromDepotID = 1, .ToDepotID = 2}
+        Assert.True(New Pricing.Transport_Costing(db.typConnection).GetCost(typManifest))
+        Assert.Equal(400D, CDec(Assert.Single(typManifest.ManifestExtraCosts).Total))
+        db.AssertNoErrors()
+    End Sub
+
+    <Fact>
     Public Sub CustomerPriceListIsLaidOutAndPreviewed()
         Dim db As New EngineDb
         Dim lProductID = db.Product("P1")
@@ -463,11 +508,6 @@ Public Class EnginesTests
         Dim lCustomerID = db.Customer()
         Dim lProductID = db.Product("P1")
         Dim lOtherID = db.Product("P2")
-        ' The user names the costing codes in the COSTING preferences.
-        For Each sKind In {"DELIVERY", "REBATE"}
-            Dim lCodeID = db.ParamID("PRICING_CODE", "SO_" & sKind & "_COST")
-            db.Exec("UPDATE ClientPreferences SET DefaultID = " & lCodeID & ", Value = '" & lCodeID & "' WHERE PrefGroup = 'COSTING' AND PrefKey = 'SALES_ORDER_LINE_" & sKind & "_COST'")
-        Next
         db.AddRate("SO_DELIVERY_COST", {lCustomerID, lProductID}, #1/1/2024#, 1.25D, 0D)
         db.AddRate("SO_REBATE_COST", {lCustomerID, lProductID}, #1/1/2024#, 0.5D, 0D)
         Dim typOrder As New cls_SalesOrder With {.CustomerID = lCustomerID, .OrderDate = #6/1/2025#, .DeliveryDate = #6/2/2025#}

@@ -293,6 +293,54 @@ Public Class RatesTests
     End Sub
 
     <Fact>
+    Public Sub CriteriaBoxesBrowseTheirRecords()
+        Using s As New RatesSession
+            s.Exec("INSERT INTO Product (Code, LongDescription) VALUES ('P1', 'Product one')")
+            For Each oCase In {New Object() {"mnuPricing_Entry", "GF", 1, "ACME"}, New Object() {"mnuPricing_Entry", "GF", 2, "SYD"},
+                               New Object() {"mnuWMSPricing_Entry", "SR", 2, "WH1"}, New Object() {"mnuIMSCustomerPricing_Entry", "CUST_PRICE", 2, "P1"}}
+                Dim frmRate As Form = s.frmMainWindow.GetMenuForm(oCase(0), True)
+                RatesSession.Lookup(frmRate, "txtPricingCode", oCase(1))
+                Dim txtBox = RatesSession.Ctl(frmRate, "txtPricingTable_" & oCase(2))
+                ' The browse button opens the listing of the box's records; the user picks the one listed.
+                Dim iListed As Integer = -1
+                RatesSession.OnDialog("Listing", Sub(frmList)
+                                                     iListed = RatesSession.Ctl(frmList, "dgListing").Rows_Count
+                                                     RatesSession.Ctl(frmList, "btnSelect").PerformClick()
+                                                 End Sub)
+                s.chlHandler.SuppressMessages = False
+                RatesSession.Ctl(frmRate, "btnPricingTable_" & oCase(2)).PerformClick()
+                s.chlHandler.SuppressMessages = True
+                Assert.Equal({"1", oCase(3)}, {iListed.ToString, txtBox.Text})
+                frmRate.Close()
+            Next
+            Assert.Empty(s.chlHandler.ErrorLog)
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub SpecialPriceIsSavedWithTheEndDateTyped()
+        Using s As New RatesSession
+            s.Exec("INSERT INTO Product (Code, LongDescription) VALUES ('P1', 'Product one')")
+            s.Exec("INSERT INTO Param (Param, Code, Description) VALUES ('CUSTOMER_GROUP', 'RETAIL', 'Retail customers')")
+            Dim frmRate As Form = s.frmMainWindow.GetMenuForm("mnuIMSCustomerPricing_Entry", True)
+            RatesSession.Lookup(frmRate, "txtPricingCode", "GRP_SPEC_PRC")
+            RatesSession.Lookup(frmRate, "txtPricingTable_1", "P1")
+            RatesSession.Lookup(frmRate, "txtPricingTable_2", "RETAIL")
+            RatesSession.Lookup(frmRate, "txtPricingTable_3", "EA")
+            CType(RatesSession.Ctl(frmRate, "dtpEffectiveDate"), DateTimePicker).Value = #7/1/2026#
+            ' The special runs to 31 March 2027, stored as the first day it no longer applies.
+            Dim dtpEnd As DateTimePicker = RatesSession.Ctl(frmRate, "dtpEndDate")
+            Assert.True(dtpEnd.Visible)
+            dtpEnd.Value = #3/31/2027#
+            dtpEnd.Checked = True
+            RatesSession.Ctl(frmRate, "gdvQtyBreak").SetRowCellValue(0, "FixedValue", 9.5D)
+            RatesSession.Ctl(frmRate, "btnSaveAsNew").PerformClick()
+            Assert.Equal(#4/1/2027#, CDate(s.Rows("SELECT EndDate FROM PricingEffectiveDate")(0)(0)))
+            Assert.Empty(s.chlHandler.ErrorLog)
+        End Using
+    End Sub
+
+    <Fact>
     Public Sub RateWithoutItsDateOrCriteriaIsRefused()
         Using s As New RatesSession
             Dim frmRate As Form = s.frmMainWindow.GetMenuForm("mnuPricing_Entry", True)

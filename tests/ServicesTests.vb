@@ -155,14 +155,17 @@ Public Class ServicesTests
         db.AddRate("FR", {lCustomerID, lZoneID}, #1/1/2024#, 0D, 10D, {0D, 500D, 0D, 0.5D}, {500D, 999999D, 0D, 0.4D})
         db.AddRate("CUBIC", {lCustomerID, lZoneID}, #1/1/2024#, 250D, 0D)
         db.AddRate("MIN", {lCustomerID, lZoneID}, #1/1/2024#, 35D, 0D)
+        For Each oFee In {New Object() {"CF", 4.5D, 0D}, New Object() {"DW", 2D, 0D}, New Object() {"POD", 1.5D, 0D}, New Object() {"OV", 3D, 20D}}
+            db.AddRate(oFee(0), {lCustomerID}, #1/1/2024#, oFee(1), oFee(2))
+        Next
         db.AddRate("FR", {lCustomerID, lZoneID}, #1/1/2026#, 0D, 10D, {0D, 999999D, 0D, 0.9D})
         db.chlHandler.ApplicationObject = New Pricing.frmMain(db.chlHandler, New CommonLibrary.CommonFunctions, db.typConnection.prmParameters)
         Dim prnRates As Pricing.TransportPricingPrinting = db.LoadVariant("DalneLix", "DalneLix.TransportPricingPrinting", db.typConnection)
-        ' The card of 1 June 2025: the line-haul breaks then in force with the zone's cubic allowance, and the minimum charge.
+        ' The card of 1 June 2025: the line-haul breaks then in force with the zone's cubic allowance, then the fees: consignment fee, minimum charge, damage waiver, non-online POD, overlength minimum and over.
         Dim oArguments As Object() = {lCustomerID, #6/1/2025#, New String() {}, True}
         Assert.True(prnRates.GetType().GetMethod("SetPrintingPages", Reflection.BindingFlags.Instance Or Reflection.BindingFlags.NonPublic).Invoke(prnRates, oArguments))
         Dim sCard = String.Join("", CType(oArguments(2), String()))
-        Assert.Equal({"C1 Customer one", "Z1 Zone one", "0", "$0.5", "250", "Z1 Zone one", "500", "$0.4", "250", "$35"},
+        Assert.Equal({"C1 Customer one", "Z1 Zone one", "0", "$0.5", "250", "Z1 Zone one", "500", "$0.4", "250", "$4.5", "$35", "$2", "$1.5", "$20", "$3"},
                      Text.RegularExpressions.Regex.Matches(sCard, ">([^<]+)</LABEL>").Cast(Of Text.RegularExpressions.Match).Select(Function(m) m.Groups(1).Value).
                          Where(Function(sText) sText.Contains("Customer one") OrElse sText.StartsWith("Z1") OrElse (IsNumeric(sText.TrimStart("$"c)) AndAlso sText <> "$0")).ToArray)
         ' As the user asks for it: customer and date on the print dialog, then the preview.
@@ -228,7 +231,6 @@ Public Class ServicesTests
         Dim lSenderAreaID = db.Exec("INSERT INTO PickupDeliveryArea (Code, Description, DepotID, DepotFlag) VALUES ('SYDA', 'Sydney area', " & lDepotID & ", 1)")
         typOrder.DestinationAreaID = db.Exec("INSERT INTO PickupDeliveryArea (Code, Description, DepotID) VALUES ('MELA', 'Melbourne area', 99)")
         Dim lZoneID = db.Exec("INSERT INTO ChargeZone (Code, Description, FromDepotID, ToDepotID, TransitDays) VALUES ('SM', 'Sydney-Melbourne', " & lDepotID & ", 99, 1)")
-        db.Exec("INSERT INTO Param (Param, Code, Description) VALUES ('SALES_ORDER_SINGLE_COMMODITY', 'GEN', 'General goods')")
         Dim lProductID = db.Product("P1")
         Dim lUnitID = db.Exec("INSERT INTO ProdAltUOM (ProductID, UOMID, Weight, Volume) VALUES (" & lProductID & ", " & db.ParamID("UNIT_OF_MEASURE", "EA") & ", 2.5, 0.01)")
         typOrder.SalesOrderLines = New List(Of cls_SalesOrderLine) From {New cls_SalesOrderLine With {.ProductID = lProductID, .Qty = 4, .WarehouseID = lWarehouseID, .ProductUOMID = lUnitID}}
@@ -245,16 +247,12 @@ Public Class ServicesTests
     Public Sub CustomerOrderDeliveryCostIsTheCarriersRatePerCommodityToppedUpToItsMinimumWithFuelLevy()
         Dim db As New EngineDb
         Dim lCustomerID = db.Customer()
-        ' A carrier costed by subcontractor zone, its Sydney zone, two commodities; a service code per costing code (line haul = transport service).
+        ' A carrier costed by subcontractor zone, its Sydney zone, two commodities (each costing code's service code is shipped).
         Dim lCarrierID = db.Exec("INSERT INTO TMS_Subcontractor (CreditorID, CostCalculationMethodPID) VALUES (" & db.Exec("INSERT INTO Creditor (Code, Name) VALUES ('TRUCKCO', 'Truck Co')") & ", " & db.ParamID("SUBCON_COST_CALC_METHOD", "SUBCON_ZONE") & ")")
         Dim lZoneID = db.Exec("INSERT INTO TMS_SubcontractorZone (SubcontractorID, Code, Description) VALUES (" & lCarrierID & ", 'METRO', 'Metro')")
         db.Exec("INSERT INTO TMS_SubcontractorZoneLine (SubcontractorZoneID, PostCodeID) VALUES (" & lZoneID & ", " & db.Exec("INSERT INTO Postcode (Postcode, Suburb) VALUES ('2000', 'Sydney')") & ")")
         Dim lPalletID = db.Exec("INSERT INTO Param (Param, Code, Description) VALUES ('COMMODITY', 'PAL', 'Pallet')")
         Dim lCartonID = db.Exec("INSERT INTO Param (Param, Code, Description) VALUES ('COMMODITY', 'CTN', 'Carton')")
-        For Each sCode In {"WMS_FREIGHT_COST", "WMS_FREIGHT_COST_BASIC", "WMS_FREIGHT_COST_MIN", "WMS_FREIGHT_COST_FUEL_LEVY", "WMS_FREIGHT_COST_VALUE_ADD"}
-            Dim lTypeID = If(sCode = "WMS_FREIGHT_COST", db.ParamID("SERVICE_CODE_TYPE", "TRANSPORT"), 0)
-            db.Exec("INSERT INTO Param (Param, Code, Description, NumField1, NumField2, NumField3) VALUES ('SERVICE_CODE', '" & sCode & "', 'Charge', " & db.ParamID("PRICING_CODE", sCode) & ", " & lTypeID & ", " & lTypeID & ")")
-        Next
         db.AddRate("WMS_FREIGHT_COST", {lCarrierID, lZoneID, lPalletID}, #1/1/2024#, 0D, 0D, {0D, 999999D, 10D, 2.5D})
         db.AddRate("WMS_FREIGHT_COST", {lCarrierID, lZoneID, lCartonID}, #1/1/2024#, 0D, 0D, {0D, 999999D, 0D, 1D})
         db.AddRate("WMS_FREIGHT_COST_MIN", {lCarrierID, lZoneID}, #1/1/2024#, 50D, 0D)
