@@ -469,7 +469,22 @@ Public Class EnginesTests
         ' Depot 1 to depot 2 over 160 km: 160 x 2.10 = 336.00 is raised to the minimum of 400.00.
         Dim typManifest As New cls_TMS_Manifest With {.ID = 1, .DateEntered = #6/1/2025#, .RouteCodeID = lRouteID, .VehicleTypeID = lVehicleID, .FromDepotID = 1, .ToDepotID = 2}
         Assert.True(New Pricing.Transport_Costing(db.typConnection).GetCost(typManifest))
-        Assert.Equal(400D, CDec(Assert.Single(typManifest.ManifestExtraCosts).Total))
+        Dim typCost = Assert.Single(typManifest.ManifestExtraCosts)
+        Assert.Equal("LH_COST 400", typCost._ChargeCode & " " & CDec(typCost.Total))
+        db.AssertNoErrors()
+    End Sub
+
+    <Fact>
+    Public Sub ManifestShippingCostCarriesTheCarriersFuelSurcharge()
+        Dim db As New EngineDb
+        Dim lRouteID = db.Exec("INSERT INTO RouteHeader (Code, Description, IsShipping) VALUES ('BASS', 'Bass Strait', 1)")
+        Dim lCarrierID = db.Exec("INSERT INTO Creditor (Code, Name) VALUES ('SHIPCO', 'Ship Co')")
+        db.AddRate("SHIP_COST", {lCarrierID, lRouteID}, #1/1/2024#, 500D, 0D)
+        db.AddRate("FL_COST", {lCarrierID}, #1/1/2024#, 10D, 0D)
+        ' The carrier's flat rate for the crossing, and its fuel surcharge of 10% on the shipping cost.
+        Dim typManifest As New cls_TMS_Manifest With {.DateEntered = #6/1/2025#, .RouteCodeID = lRouteID, .CarrierID = lCarrierID, .FromDepotID = 1, .ToDepotID = 1}
+        Assert.True(New Pricing.Transport_Costing(db.typConnection).GetCost(typManifest))
+        Assert.Equal({"SHIP_COST 500", "FL_COST 50"}, typManifest.ManifestExtraCosts.Select(Function(ec) ec._ChargeCode & " " & CDec(ec.Total).ToString("0.##")))
         db.AssertNoErrors()
     End Sub
 
