@@ -13,8 +13,30 @@ Namespace Pricing
         Private ReadOnly _typConnection As DBStructure.clsConnectionVars
         Private ReadOnly _mnuPricing As New ToolStripMenuItem("&Pricing")
 
-        ''' <summary>Menu key and caption of each screen on the menu, in menu order.</summary>
-        Public Shared ReadOnly MenuScreens As String(,) = New String(-1, 1) {}
+        ''' <summary>
+        ''' Menu key and caption of each screen a user opens directly, in menu order. The _Edit and _View
+        ''' screens open from their listings, which set the document first.
+        ''' </summary>
+        Public Shared ReadOnly MenuScreens As String(,) = {
+            {"mnuPricing_Entry", "TMS pricing rate entry"}, {"mnuPricing_Listing", "TMS pricing rate listing"},
+            {"mnuCosting_Entry", "TMS costing rate entry"}, {"mnuCosting_Listing", "TMS costing rate listing"},
+            {"mnuWMSPricing_Entry", "WMS pricing rate entry"}, {"mnuWMSPricing_Listing", "WMS pricing rate listing"},
+            {"mnuWMSCosting_Entry", "WMS costing rate entry"}, {"mnuWMSCosting_Listing", "WMS costing rate listing"},
+            {"mnuIMSCustomerPricing_Entry", "IMS customer pricing rate entry"}, {"mnuIMSCustomerPricing_Listing", "IMS customer pricing rate listing"},
+            {"mnuIMSVolumePricing_Entry", "IMS volume pricing rate entry"}, {"mnuIMSVolumePricing_Listing", "IMS volume pricing rate listing"},
+            {"mnuIMSCostPlusPricing_Entry", "IMS cost plus pricing rate entry"}, {"mnuIMSCostPlusPricing_Listing", "IMS cost plus pricing rate listing"},
+            {"mnuSupplierProductPricing_Entry", "Supplier product pricing rate entry"}, {"mnuSupplierProductPricing_Listing", "Supplier product pricing rate listing"},
+            {"mnuBasicProductPricing_Entry", "Basic product pricing rate entry"}, {"mnuBasicProductPricing_Listing", "Basic product pricing rate listing"},
+            {"mnuMicroLabTestPricing_Entry", "Micro lab test pricing rate entry"}, {"mnuMicroLabTestPricing_Listing", "Micro lab test pricing rate listing"},
+            {"mnuPriceLevel", "Price levels"}, {"mnuPricingMethodPriority", "Pricing method priority"}, {"mnuRounding", "Rounding"},
+            {"mnuProductPriceLevels_Entry", "Product price level entry"}, {"mnuProductPriceLevels_Listbox", "Product price level listing"},
+            {"mnuProductGroupPriceLevels", "Product group price levels"},
+            {"mnuProductCost_Entry", "Product cost entry"}, {"mnuProductCost_Enquiry", "Product cost enquiry"}, {"mnuProductCost_Listbox", "Product cost listing"},
+            {"mnuCustomerProductCost_Entry", "Customer product cost entry"}, {"mnuCustomerProductCost_Enquiry", "Customer product cost enquiry"},
+            {"mnuPromotionPricing_Entry", "Sales promotion price entry"}, {"mnuPromotionPricing_Listbox", "Sales promotion price listing"},
+            {"mnuPurchasePromotionPrice_Entry", "Purchase promotion price entry"}, {"mnuPurchasePromotionPrice_Listbox", "Purchase promotion price listing"},
+            {"mnuSpecialPrice_Entry", "Special price entry"}, {"mnuSpecialPrice_Listbox", "Special price listing"},
+            {"mnuCustomerPriceList", "Customer price list"}}
 
         Public Sub New(ByVal chlHandler As CentralHandlerLibrary.Handler, ByVal cmlFunction As CommonLibrary.CommonFunctions, ByVal prmParameters As ManageParameters.clsManageParameters)
             Handler = chlHandler
@@ -30,11 +52,24 @@ Namespace Pricing
             For iScreen As Integer = 0 To MenuScreens.GetUpperBound(0)
                 Dim sKey As String = MenuScreens(iScreen, 0)
                 Dim mnuItem As New ToolStripMenuItem(MenuScreens(iScreen, 1)) With {.Name = sKey}
-                AddHandler mnuItem.Click, Sub() GetMenuForm(sKey, True)
+                AddHandler mnuItem.Click, Sub() OpenMenuEntry(sKey)
                 _mnuPricing.DropDownItems.Add(mnuItem)
             Next
             MainMenuStrip = mnsMain
             Controls.Add(mnsMain)
+            ' Handler.ShowMsgOnStatusBar shows its texts in the first item of the status bar.
+            Dim stsMain As New StatusStrip
+            stsMain.Items.Add(New ToolStripStatusLabel)
+            Controls.Add(stsMain)
+        End Sub
+
+        ''' <summary>A menu entry chosen: the customer price list asks for its options and prints; any other entry opens its screen.</summary>
+        Private Sub OpenMenuEntry(ByVal sMenuKey As String)
+            If sMenuKey = "mnuCustomerPriceList" Then
+                Call New CustomerPricingPrinting(_typConnection).PrintPriceList()
+            Else
+                GetMenuForm(sMenuKey, True)
+            End If
         End Sub
 
         Public Property CursorOfApplication As Cursor Implements CentralHandlerLibrary.IApplicationObject.Cursor
@@ -53,14 +88,28 @@ Namespace Pricing
         Public Function GetMenuForm(ByVal sMenuKey As String, ByVal bShow As Boolean) As Form Implements CentralHandlerLibrary.IApplicationObject.GetMenuForm
             Dim frmScreen As Form = CreateForm(sMenuKey)
             If frmScreen IsNot Nothing Then
-                ' A screen opens at the top left of the working area, no larger than it, so its buttons stay in reach.
+                ' A screen opens at the top left of the working area; one larger than it scrolls within it, so its buttons stay in reach.
                 Dim recArea As Rectangle = Screen.FromControl(Me).WorkingArea
                 frmScreen.StartPosition = FormStartPosition.Manual
-                frmScreen.Bounds = New Rectangle(recArea.Location, New Size(Math.Min(frmScreen.Width, recArea.Width), Math.Min(frmScreen.Height, recArea.Height)))
+                frmScreen.Location = recArea.Location
+                AddHandler frmScreen.Shown, Sub() FitWorkingArea(frmScreen, recArea)
                 If bShow Then frmScreen.Show()
             End If
             Return frmScreen
         End Function
+
+        ''' <summary>
+        ''' A shown screen larger than the working area (as laid out, scaled to its font) is clamped to the area
+        ''' and scrolls over the size it was laid out in.
+        ''' </summary>
+        Private Shared Sub FitWorkingArea(ByVal frmScreen As Form, ByVal recArea As Rectangle)
+            If frmScreen.Width <= recArea.Width AndAlso frmScreen.Height <= recArea.Height Then Return
+            Dim sizLaidOut As Size = frmScreen.ClientSize
+            frmScreen.MinimumSize = Size.Empty
+            frmScreen.Bounds = New Rectangle(recArea.Location, New Size(Math.Min(frmScreen.Width, recArea.Width), Math.Min(frmScreen.Height, recArea.Height)))
+            frmScreen.AutoScrollMinSize = sizLaidOut
+            frmScreen.AutoScroll = True
+        End Sub
 
         Public Function GetForm(ByVal sMenuKey As String) As Form Implements CentralHandlerLibrary.IApplicationObject.GetForm
             Return GetMenuForm(sMenuKey, False)
@@ -76,10 +125,9 @@ Namespace Pricing
 
             If RatePricingTypes.ContainsKey(sScreen) Then
                 If sKey.EndsWith("_listing") Then Return New frmPricing_Listing(_typConnection) With {.PricingType = RatePricingTypes(sScreen)}
-                ' The type is set before the mode; callers that open a rate to edit set the mode themselves.
-                Dim frmRate As New frmPricing(Handler, _cmlFunction, _prmParameters) With {.PricingType = RatePricingTypes(sScreen)}
-                If eMode = ICS_Enums.enumFormOpeningMode.Entry Then frmRate.Mode = eMode
-                Return frmRate
+                ' The type is set before the mode (the mode's title reads it); in Edit mode the caller sets the
+                ' PricingHeader to load before it shows the screen.
+                Return New frmPricing(Handler, _cmlFunction, _prmParameters) With {.PricingType = RatePricingTypes(sScreen), .Mode = eMode}
             End If
 
             Select Case sScreen
@@ -123,7 +171,7 @@ Namespace Pricing
             {"mnuwmspricing", enumPricingType.WMS_Pricing}, {"mnuwmscosting", enumPricingType.WMS_Costing},
             {"mnuimscustomerpricing", enumPricingType.IMS_Customer_Pricing}, {"mnuimsvolumepricing", enumPricingType.IMS_Volume_Pricing},
             {"mnuimscostpluspricing", enumPricingType.IMS_CostPlus_Pricing}, {"mnusupplierproductpricing", enumPricingType.SupplierProductPricing},
-            {"mnumicrolabtestpricing", enumPricingType.MicroLabTestPricing}}
+            {"mnubasicproductpricing", enumPricingType.BasicProductPricing}, {"mnumicrolabtestpricing", enumPricingType.MicroLabTestPricing}}
 
     End Class
 End Namespace
