@@ -131,6 +131,8 @@ INSERT INTO ClientPreferences (PrefGroup, PrefKey, DefaultID, Value) SELECT 'COS
 -- The pricing code of the cheapest-carrier costing (0: none chosen)
 INSERT INTO ClientPreferences (PrefGroup, PrefKey, DefaultID, Value) SELECT 'COSTING', 'CON_CHEAPEST_CARRIER_COST', 0, CAST(0 AS NVARCHAR(20))
 INSERT INTO ClientPreferences (PrefGroup, PrefKey, DefaultID, Value) SELECT 'COSTING', 'MAIN_CONSIGNMENT_COSTING', 0, CAST(0 AS NVARCHAR(20))
+INSERT INTO ClientPreferences (PrefGroup, PrefKey, DefaultID, Value) SELECT 'COSTING', 'MAIN_SALESORDER_FREIGHT_COSTING', 0, CAST(0 AS NVARCHAR(20))
+INSERT INTO ClientPreferences (PrefGroup, PrefKey, DefaultID, Value) SELECT 'COSTING', 'SO_CHEAPEST_CARRIER_COST', 0, CAST(0 AS NVARCHAR(20))
 INSERT INTO ClientPreferences (PrefGroup, PrefKey, DefaultID, Value) SELECT 'COSTING', 'SALES_ORDER_LINE_DELIVERY_COST', 0, CAST(0 AS NVARCHAR(20))
 INSERT INTO ClientPreferences (PrefGroup, PrefKey, DefaultID, Value) SELECT 'COSTING', 'SALES_ORDER_LINE_REBATE_COST', 0, CAST(0 AS NVARCHAR(20))
 INSERT INTO ClientPreferences (PrefGroup, PrefKey, DefaultID, Value) SELECT 'CUSTOMER_ORDER', 'CUST_REQUIRE_EXTRA_CHARGE_RATE', (SELECT ID FROM Param WHERE Param = 'YES_NO' AND NumField1 = 0), CAST((SELECT ID FROM Param WHERE Param = 'YES_NO' AND NumField1 = 0) AS NVARCHAR(20))
@@ -155,7 +157,7 @@ INSERT INTO ClientPreferences (PrefGroup, PrefKey, DefaultID, Value) SELECT 'PRI
 INSERT INTO ClientPreferences (PrefGroup, PrefKey, DefaultID, Value) SELECT 'PRICING', 'PRICE_KIT_PICKS_ON_COMPONENT_LINE', (SELECT ID FROM Param WHERE Param = 'YES_NO' AND NumField1 = 0), CAST((SELECT ID FROM Param WHERE Param = 'YES_NO' AND NumField1 = 0) AS NVARCHAR(20))
 INSERT INTO ClientPreferences (PrefGroup, PrefKey, DefaultID, Value) SELECT 'PRICING', 'REVIEW_DATE_INTERVAL', (SELECT ID FROM Param WHERE Param = 'INTERVAL_TYPE' AND NumField1 = 4), CAST((SELECT ID FROM Param WHERE Param = 'INTERVAL_TYPE' AND NumField1 = 4) AS NVARCHAR(20))
 INSERT INTO ClientPreferences (PrefGroup, PrefKey, DefaultID, Value) SELECT 'PRICING', 'REVIEW_DATE_VALUE', 1, CAST(1 AS NVARCHAR(20))
-INSERT INTO ClientPreferences (PrefGroup, PrefKey, DefaultID, Value) SELECT 'PRICING', 'SECOND_CN_COMM_PRICING', (SELECT ID FROM Param WHERE Param = 'YES_NO' AND NumField1 = 0), CAST((SELECT ID FROM Param WHERE Param = 'YES_NO' AND NumField1 = 0) AS NVARCHAR(20))
+INSERT INTO ClientPreferences (PrefGroup, PrefKey, DefaultID, Value) SELECT 'PRICING', 'SECOND_CN_COMM_PRICING', 0, CAST(0 AS NVARCHAR(20))
 INSERT INTO ClientPreferences (PrefGroup, PrefKey, DefaultID, Value) SELECT 'PRICING', 'SUM_BY_TOTAL_CUBIC_OR_DEAD', (SELECT ID FROM Param WHERE Param = 'YES_NO' AND NumField1 = 0), CAST((SELECT ID FROM Param WHERE Param = 'YES_NO' AND NumField1 = 0) AS NVARCHAR(20))
 INSERT INTO ClientPreferences (PrefGroup, PrefKey, DefaultID, Value) SELECT 'PRICING', 'TMS_APPLY_MIN_TO_DOC', (SELECT ID FROM Param WHERE Param = 'YES_NO' AND NumField1 = 0), CAST((SELECT ID FROM Param WHERE Param = 'YES_NO' AND NumField1 = 0) AS NVARCHAR(20))
 INSERT INTO ClientPreferences (PrefGroup, PrefKey, DefaultID, Value) SELECT 'PRICING', 'TMS_EXCEEDS_DIMENSIONS_CAUSES_EXCEPTION', (SELECT ID FROM Param WHERE Param = 'YES_NO' AND NumField1 = 0), CAST((SELECT ID FROM Param WHERE Param = 'YES_NO' AND NumField1 = 0) AS NVARCHAR(20))
@@ -475,6 +477,7 @@ INSERT INTO Param (Param, Code, Description, TextField3, FlagField1, NumField1, 
 INSERT INTO Param (Param, Code, Description, TextField3, FlagField1, NumField1, NumField2, NumField3, NumField4) VALUES ('PRICING_CODE', 'GRP_PERC_DISC', 'Group percentage discount', '5', 0, (SELECT ID FROM Param WHERE Param = 'PRICING_TABLE' AND Code = 'CUSTOMER'), (SELECT ID FROM Param WHERE Param = 'PRICING_TABLE' AND Code = 'CUSTOMER_GROUP'), (SELECT ID FROM Param WHERE Param = 'PRICING_TABLE' AND Code = 'PRODUCT'), (SELECT ID FROM Param WHERE Param = 'PRICING_TABLE' AND Code = 'PRODUCT_GROUP'))
 INSERT INTO Param (Param, Code, Description, TextField3, FlagField1, NumField1, NumField2, NumField3, NumField4) VALUES ('PRICING_CODE', 'MAX_DISCOUNT', 'Maximum discount', '5', 0, (SELECT ID FROM Param WHERE Param = 'PRICING_TABLE' AND Code = 'CUSTOMER'), (SELECT ID FROM Param WHERE Param = 'PRICING_TABLE' AND Code = 'CUSTOMER_GROUP'), (SELECT ID FROM Param WHERE Param = 'PRICING_TABLE' AND Code = 'PRODUCT'), (SELECT ID FROM Param WHERE Param = 'PRICING_TABLE' AND Code = 'PRODUCT_GROUP'))
 INSERT INTO Param (Param, Code, Description, TextField3, FlagField1, NumField1, NumField2, NumField3) VALUES ('PRICING_CODE', 'CPLUS', 'Cost plus pricing', '7', 1, (SELECT ID FROM Param WHERE Param = 'PRICING_TABLE' AND Code = 'CUSTOMER'), (SELECT ID FROM Param WHERE Param = 'PRICING_TABLE' AND Code = 'PRODUCT'), (SELECT ID FROM Param WHERE Param = 'PRICING_TABLE' AND Code = 'UNIT_OF_MEASURE'))
+INSERT INTO Param (Param, Code, Description, TextField3, FlagField1, NumField1, NumField2, NumField3) VALUES ('PRICING_CODE', 'VOLPRI', 'Volume pricing', '6', 1, (SELECT ID FROM Param WHERE Param = 'PRICING_TABLE' AND Code = 'CUSTOMER'), (SELECT ID FROM Param WHERE Param = 'PRICING_TABLE' AND Code = 'PRODUCT'), (SELECT ID FROM Param WHERE Param = 'PRICING_TABLE' AND Code = 'UNIT_OF_MEASURE'))
 -- Micro lab test cost (slot 1 supplier, 2 product, 3 lab test)
 INSERT INTO Param (Param, Code, Description, TextField3, FlagField1, NumField1, NumField2) VALUES ('PRICING_CODE', 'LAB_COST', 'Micro lab test cost', '10', 0, (SELECT ID FROM Param WHERE Param = 'PRICING_TABLE' AND Code = 'CREDITOR'), (SELECT ID FROM Param WHERE Param = 'PRICING_TABLE' AND Code = 'PRODUCT'))
 -- Manifest pick-up and delivery cost (slot 1 load type, 2 route code; quantity breaks on weight)
@@ -501,11 +504,13 @@ INSERT INTO Param (Param, Code, Description, TextField3, FlagField1, NumField1, 
 UPDATE Param SET NumField2 = (SELECT ID FROM Param WHERE Param = 'PRICING_CODE' AND Code = 'CUST_PRICE') WHERE Param = 'PRICINGCODE_TYPE' AND NumField1 = 5
 UPDATE Param SET NumField2 = (SELECT ID FROM Param WHERE Param = 'PRICING_CODE' AND Code = 'LAB_COST') WHERE Param = 'PRICINGCODE_TYPE' AND NumField1 = 10
 UPDATE Param SET NumField2 = (SELECT ID FROM Param WHERE Param = 'PRICING_CODE' AND Code = 'CPLUS') WHERE Param = 'PRICINGCODE_TYPE' AND NumField1 = 7
+UPDATE Param SET NumField2 = (SELECT ID FROM Param WHERE Param = 'PRICING_CODE' AND Code = 'VOLPRI') WHERE Param = 'PRICINGCODE_TYPE' AND NumField1 = 6
 -- The sales order line costs: the shipped delivery and rebate cost codes
 UPDATE ClientPreferences SET DefaultID = (SELECT ID FROM Param WHERE Param = 'PRICING_CODE' AND Code = 'SO_DELIVERY_COST'), Value = CAST((SELECT ID FROM Param WHERE Param = 'PRICING_CODE' AND Code = 'SO_DELIVERY_COST') AS NVARCHAR(20)) WHERE PrefGroup = 'COSTING' AND PrefKey = 'SALES_ORDER_LINE_DELIVERY_COST'
 UPDATE ClientPreferences SET DefaultID = (SELECT ID FROM Param WHERE Param = 'PRICING_CODE' AND Code = 'SO_REBATE_COST'), Value = CAST((SELECT ID FROM Param WHERE Param = 'PRICING_CODE' AND Code = 'SO_REBATE_COST') AS NVARCHAR(20)) WHERE PrefGroup = 'COSTING' AND PrefKey = 'SALES_ORDER_LINE_REBATE_COST'
--- Rates closed by date (FlagField3: the rate screen asks for the end date): special prices, whose end date the inventory engine reports
-UPDATE Param SET FlagField3 = 1 WHERE Param = 'PRICING_CODE' AND Code = 'GRP_SPEC_PRC'
+-- Rates closed by date (FlagField3: the rate screen asks for the end date): warehouse storage rates and costs, and
+-- special prices, whose end date the inventory engine reports
+UPDATE Param SET FlagField3 = 1 WHERE Param = 'PRICING_CODE' AND Code IN ('SR', 'TSR', 'GRP_SPEC_PRC')
 
 -- Maximum quantity types (NumField1 = enumMaximumValueType, TextField1 = symbol shown)
 INSERT INTO Param (Param, Code, Description, NumField1, TextField1) VALUES ('PRICING_MAX_VALUE_TYPE', 'INFINITE', 'Infinite', 0, '')

@@ -262,6 +262,22 @@ Public Class EnginesTests
     End Sub
 
     <Fact>
+    Public Sub VolumePriceIsTheLevelPriceLessTheCustomersVolumeDiscount()
+        Dim db As New EngineDb
+        Dim lCustomerID = db.Customer()
+        Dim lProductID = db.Product("P1")
+        Dim lUOMID = db.ParamID("UNIT_OF_MEASURE", "EA")
+        Dim lListID = db.Exec("INSERT INTO PriceLevel (Code, Description, DiscountLevel, UserID, LastUpdated) VALUES ('LIST', 'List price', 0, 1, '2024-01-01')")
+        db.Exec("INSERT INTO ProductPriceLevel (ProductID, UOMID, EffectiveDate, PriceLevelID, Price) VALUES (" & lProductID & ", " & lUOMID & ", '2024-01-01', " & lListID & ", 20)")
+        db.AddRate("VOLPRI", {lCustomerID, lProductID, lUOMID}, #1/1/2024#, 0D, 0D, {0D, 10D, 0D, 5D}, {10D, 999999D, 0D, 15D})
+        ' 12 units take the 15% break: 20.00 less 15% is 17.00.
+        Dim typPrice = New Pricing.Inventory_Pricing(db.typConnection).GetPrice(New Pricing.IMS_PricingDetail With {.CustomerID = lCustomerID, .ProductID = lProductID, .UnitOfMeasureID = lUOMID, .PricingDate = #6/1/2025#, .Qty = 12D})
+        Assert.True(typPrice.UnitPriceFound, typPrice.Message)
+        Assert.Equal({15D, 204D}, {CDec(typPrice.DiscountPerc), CDec(typPrice.TotalAmount)})
+        db.AssertNoErrors()
+    End Sub
+
+    <Fact>
     Public Sub PurchasePromotionDiscountBecomesADiscountLineWhileItRuns()
         Dim db As New EngineDb
         Dim lCustomerID = db.Customer()

@@ -108,6 +108,12 @@ Public Class RatesSession
         Next
         ' Picked as a user picks it in the date box.
         CType(Ctl(frmRate, "dtpEffectiveDate"), DateTimePicker).Value = dteEffective
+        ' A code whose rates are closed by date asks for the end date: a year on.
+        Dim dtpEnd As DateTimePicker = Ctl(frmRate, "dtpEndDate")
+        If dtpEnd.Visible Then
+            dtpEnd.Value = dteEffective.AddYears(1)
+            dtpEnd.Checked = True
+        End If
         Ctl(frmRate, "txtMinimumValue").Text = sMinimum
         If Ctl(frmRate, "txtFixedValue").Visible Then Ctl(frmRate, "txtFixedValue").Text = sFixed
         Dim gdvBreaks = Ctl(frmRate, "gdvQtyBreak")
@@ -347,22 +353,19 @@ Public Class RatesTests
     End Sub
 
     <Fact>
-    Public Sub SpecialPriceIsSavedWithTheEndDateTyped()
+    Public Sub StorageRateIsSavedWithTheEndDateTyped()
         Using s As New RatesSession
-            s.Exec("INSERT INTO Product (Code, LongDescription) VALUES ('P1', 'Product one')")
-            s.Exec("INSERT INTO Param (Param, Code, Description) VALUES ('CUSTOMER_GROUP', 'RETAIL', 'Retail customers')")
-            Dim frmRate As Form = s.frmMainWindow.GetMenuForm("mnuIMSCustomerPricing_Entry", True)
-            RatesSession.Lookup(frmRate, "txtPricingCode", "GRP_SPEC_PRC")
-            RatesSession.Lookup(frmRate, "txtPricingTable_1", "P1")
-            RatesSession.Lookup(frmRate, "txtPricingTable_2", "RETAIL")
-            RatesSession.Lookup(frmRate, "txtPricingTable_3", "EA")
+            Dim frmRate As Form = s.frmMainWindow.GetMenuForm("mnuWMSPricing_Entry", True)
+            RatesSession.Lookup(frmRate, "txtPricingCode", "SR")
+            RatesSession.Lookup(frmRate, "txtPricingTable_1", "ACME")
+            RatesSession.Lookup(frmRate, "txtPricingTable_2", "WH1")
             CType(RatesSession.Ctl(frmRate, "dtpEffectiveDate"), DateTimePicker).Value = #7/1/2026#
-            ' The special runs to 31 March 2027, stored as the first day it no longer applies.
+            ' The rate runs to 31 March 2027, stored as the first day it no longer applies.
             Dim dtpEnd As DateTimePicker = RatesSession.Ctl(frmRate, "dtpEndDate")
             Assert.True(dtpEnd.Visible)
             dtpEnd.Value = #3/31/2027#
             dtpEnd.Checked = True
-            RatesSession.Ctl(frmRate, "gdvQtyBreak").SetRowCellValue(0, "FixedValue", 9.5D)
+            RatesSession.Ctl(frmRate, "txtFixedValue").Text = "9.5"
             RatesSession.Ctl(frmRate, "btnSaveAsNew").PerformClick()
             Assert.Equal(#4/1/2027#, CDate(s.Rows("SELECT EndDate FROM PricingEffectiveDate")(0)(0)))
             Assert.Empty(s.chlHandler.ErrorLog)
