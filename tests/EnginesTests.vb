@@ -669,26 +669,10 @@ Public Class EnginesTests
         Using frmMainWindow As New Pricing.frmMain(db.chlHandler, New CommonLibrary.CommonFunctions, db.typConnection.prmParameters)
             db.chlHandler.ApplicationObject = frmMainWindow
             ' The preview is modal: its page count and first page as drawn are read, and it is closed, from inside its own message loop.
-            Dim fnPreview = Function(actPrint As Action) As Tuple(Of String, Bitmap)
-                                Dim sPages As String = ""
-                                Dim bmpPage As Bitmap = Nothing
-                                Using tmrClose As New Timer With {.Interval = 100}
-                                    AddHandler tmrClose.Tick, Sub()
-                                                                  Dim frmPreview = Application.OpenForms.Cast(Of Form).FirstOrDefault(Function(f) f.Text = "Print Preview")
-                                                                  If frmPreview Is Nothing Then Exit Sub
-                                                                  tmrClose.Stop()
-                                                                  Dim tsTools = frmPreview.Controls.OfType(Of ToolStrip).First
-                                                                  sPages = tsTools.Items(tsTools.Items.Count - 1).Text
-                                                                  bmpPage = New Bitmap(frmPreview.Controls.OfType(Of FlowLayoutPanel).First.Controls.OfType(Of PictureBox).First.Image)
-                                                                  frmPreview.Close()
-                                                              End Sub
-                                    tmrClose.Start()
-                                    actPrint()
-                                End Using
-                                Return Tuple.Create(sPages, bmpPage)
-                            End Function
-            Dim tplList = fnPreview(Sub() Assert.True(New Pricing.CustomerPricingPrinting(db.typConnection).PrintPriceList(lCustomerID, #6/1/2025#, #6/1/2025#, #6/30/2025#, True, True, True, 0)))
-            Assert.Equal("1 page(s)", tplList.Item1)
+            Dim bmpPages As New List(Of Bitmap)
+            Dim fnPages = ServicesTests.OnPreview(bmpPages)
+            Assert.True(New Pricing.CustomerPricingPrinting(db.typConnection).PrintPriceList(lCustomerID, #6/1/2025#, #6/1/2025#, #6/30/2025#, True, True, True, 0))
+            Assert.Equal("1 page(s)", fnPages())
             ' The same report drawn from the lines expected by hand: the customer's prices in force on 1 June 2025.
             Dim dtExpected As New DataTable
             For Each sColumn In {"PRODUCT_CODE", "PRODUCT_DESC", "UOM"}
@@ -700,12 +684,13 @@ Public Class EnginesTests
             Dim dsExpected As New DataSet
             dsExpected.Tables.Add(dtExpected)
             Dim sReport = CStr(db.dbcConnector.GetDataTable("SELECT ReportXML FROM PrintReport WHERE ReportName = 'PRICING_CUSTOMER_RATES'").Rows(0)(0))
-            Dim tplExpected = fnPreview(Sub() Call New Print_Preview.PrintPreview(False).PrintPreview(sReport, dsExpected, frmMainWindow, New Hashtable, Nothing))
+            ServicesTests.OnPreview(bmpPages)
+            Call New Print_Preview.PrintPreview(False).PrintPreview(sReport, dsExpected, frmMainWindow, New Hashtable, Nothing)
             ' Below the header (10 mm margin and 32 mm), four lines of 6 mm at the preview's 96 dpi: the same, pixel for pixel.
             Dim fnLines = Function(bmpPage As Bitmap) String.Concat(From iY In Enumerable.Range(CInt(42 / 25.4 * 96), CInt(24 / 25.4 * 96)) From iX In Enumerable.Range(0, bmpPage.Width)
                                                                     Select If(bmpPage.GetPixel(iX, iY).GetBrightness < 0.5, "#", "."))
-            Assert.Contains("#", fnLines(tplExpected.Item2))
-            Assert.True(fnLines(tplList.Item2) = fnLines(tplExpected.Item2), "The list's lines differ from P1 40.00 and P2 12.50.")
+            Assert.Contains("#", fnLines(bmpPages(1)))
+            Assert.True(fnLines(bmpPages(0)) = fnLines(bmpPages(1)), "The list's lines differ from P1 40.00 and P2 12.50.")
         End Using
         db.AssertNoErrors()
     End Sub

@@ -146,8 +146,11 @@ Public Class ServicesTests
         db.AssertNoErrors()
     End Sub
 
-    ''' <summary>Closes the modal print preview once it shows; the function returned gives its page count.</summary>
-    Private Shared Function OnPreview() As Func(Of String)
+    ''' <summary>
+    ''' Closes the modal print preview once it shows; the function returned gives its page count. With bmpPages,
+    ''' the preview's first page as drawn is added to it.
+    ''' </summary>
+    Friend Shared Function OnPreview(Optional ByVal bmpPages As List(Of Bitmap) = Nothing) As Func(Of String)
         Dim sPages As String = ""
         Dim tmrWait As New Timer With {.Interval = 100}
         AddHandler tmrWait.Tick, Sub()
@@ -156,6 +159,7 @@ Public Class ServicesTests
                                      tmrWait.Stop()
                                      Dim tsTools = frmPreview.Controls.OfType(Of ToolStrip).First
                                      sPages = tsTools.Items(tsTools.Items.Count - 1).Text
+                                     bmpPages?.Add(New Bitmap(frmPreview.Controls.OfType(Of FlowLayoutPanel).First.Controls.OfType(Of PictureBox).First.Image))
                                      frmPreview.Close()
                                  End Sub
         tmrWait.Start()
