@@ -140,6 +140,26 @@ Public Class EnginesTests
     End Sub
 
     <Fact>
+    Public Sub ConsignmentCommodityLineIsPricedByItsCommodityChargeMethodBesideTheWeightLine()
+        Dim db As New EngineDb
+        Dim lCustomerID = db.Customer()
+        Dim lZoneID = db.Exec("INSERT INTO ChargeZone (Code, Description) VALUES ('Z1', 'Zone one')")
+        ' The user's commodity, charged by weight.
+        Dim lPalletID = db.Exec("INSERT INTO Param (Param, Code, Description, NumField1) VALUES ('COMMODITY', 'PAL', 'Pallet', " & db.ParamID("COMMODITY_CHARGE_METHOD", "WEIGHT") & ")")
+        db.AddRate("GF", {lCustomerID, lZoneID}, #1/1/2024#, 0D, 0D, {0D, 999999D, 0D, 0.5D})
+        Dim typConsignment = db.Consignment(lCustomerID, lZoneID, 100D, 0D)
+        db.Exec("INSERT INTO TMS_ConsignmentLine (ConsignmentID, LineNumber, CommodityID, Items, Weight, Cubic) VALUES (" & typConsignment.ID & ", 2, " & lPalletID & ", 2, 80, 0.1)")
+        typConsignment.ConsignmentLines = clsConsignmentLine.GetConsignmentLines(typConsignment.ID, db.typConnection, clsConsignmentLine.EnumConsignmentLineTable.TMS_ConsignmentLine, False)
+
+        ' The plain line by weight 100 x 0.50, the pallet line by its commodity's weight 80 x 0.50.
+        Assert.True(New Pricing.Consignment(db.chlHandler).Calculate(typConsignment))
+        Assert.Equal({50D, 40D}, typConsignment.ConsignmentLines.Select(Function(ln) CDec(ln.LineTotal)))
+        Assert.Equal(90D, typConsignment.SubTotal)
+        Assert.Equal(DBConnector.YesNoType.Yes, typConsignment.PricedOK)
+        db.AssertNoErrors()
+    End Sub
+
+    <Fact>
     Public Sub ConsignmentUnderAZoneMainCodeIsPricedAsGeneralFreight()
         Dim db As New EngineDb
         Dim lCustomerID = db.Customer()

@@ -705,7 +705,7 @@ Namespace Pricing
 
                         End If
 
-                        Exit Function
+                        Return decPrice
 
                 End Select
 

@@ -6,8 +6,8 @@ Namespace DBStructure
     ''' <summary>How a commodity is charged (Param COMMODITY_CHARGE_METHOD, NumField1).</summary>
     Public Enum eCommodityChargeMethodType
         Unit = 1
-        Weight = 2
-        Cubic = 3
+        Cubic = 2
+        Weight = 3
         Length = 4
         Spaces = 5
     End Enum
