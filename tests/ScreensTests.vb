@@ -142,8 +142,23 @@ Public Class ScreensTests
                             End Sub)
             ' 5.25 + 10% at the 4 decimals of COST_PRECISION_RESULT; P2 had no cost and stays unsaved.
             Assert.Equal({"1|5.775|4|0"}, Cells(s, "SELECT ProductID, CostPrice, FloorCost, ProvisionalFlag FROM ProductCost"))
-            Dim frmListing = s.frmMainWindow.GetMenuForm("mnuProductCost_Listbox", True)
-            RatesSession.Lookup(frmListing, "txtProduct", "P1")
+            Dim frmListing As frmProductCostListing = s.frmMainWindow.GetMenuForm("mnuProductCost_Listbox", True)
+            ' Opened for the warehouse system, the product box browses every principal's products; the user picks the first, P1.
+            frmListing.SystemType = DBStructure.WMS_CommonFunction.e_SystemType.WMS_System
+            ' (An empty listing, or an error box, is closed so that the run goes on.)
+            Using tmrUser As New Timer With {.Interval = 100}
+                AddHandler tmrUser.Tick, Sub()
+                                             For Each frmOpen In Application.OpenForms.Cast(Of Form).Where(Function(frm) frm.Visible AndAlso {"Listing", "MessageBoxForm"}.Contains(frm.GetType.Name)).ToList
+                                                 If frmOpen.GetType.Name = "Listing" Then RatesSession.Ctl(frmOpen, "btnSelect").PerformClick()
+                                                 frmOpen.Close()
+                                             Next
+                                         End Sub
+                tmrUser.Start()
+                s.chlHandler.SuppressMessages = False
+                RatesSession.Ctl(frmListing, "btnBrowseProduct").PerformClick()
+                s.chlHandler.SuppressMessages = True
+            End Using
+            Assert.Equal(1L, CLng(RatesSession.Ctl(frmListing, "txtProduct").ID))
             Assert.Equal(1, CType(RatesSession.Ctl(frmListing, "dgListing"), DataGridView).Rows.Count)
             Assert.Empty(s.chlHandler.ErrorLog)
         End Using

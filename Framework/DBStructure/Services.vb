@@ -212,9 +212,12 @@ Namespace DBStructure
             Return CStr(clsClientPreferences.GetClientPrefDefaultID("IMS_PRINCIPAL", typConnection))
         End Function
 
-        ''' <summary>The menu key of the product listing that the product look-up browses.</summary>
+        ''' <summary>
+        ''' The menu key of the product listing that the product look-up browses: the one the designers name, which
+        ''' lists the products of the look-up's principal (GetIMS_PrincipalID; every principal's for the warehouse system).
+        ''' </summary>
         Public Shared Function GetProduct_MenuName_Listbox(ByVal eSystemType As e_SystemType, ByVal typConnection As clsConnectionVars) As String
-            Return If(eSystemType = e_SystemType.WMS_System, "mnuWMS_Product_Listbox", "mnuProduct_Listbox")
+            Return "mnuIMS_Product_Listbox"
         End Function
     End Class
 
