@@ -180,7 +180,7 @@ Public Class CustomerPricingPrinting
     ''' </summary>
     Public Overridable Sub PrintPriceList()
 
-        Dim frmPrinting As frmCustomerPriceListPrinting
+        Dim frmPrinting As frmCustomerPriceListPrinting = Nothing
 
         Try
             frmPrinting = New frmCustomerPriceListPrinting(_typConnection)
@@ -201,10 +201,14 @@ Public Class CustomerPricingPrinting
                 frmPrinting.txtReportGroup.ID
                 )
 
+            frmPrinting.Dispose()
             frmPrinting = Nothing
 
         Catch ex As Exception
             _typConnection.chlHandler.Err_Handler(Reflection.MethodBase.GetCurrentMethod().Name, ex, MsgBoxStyle.Critical)
+
+        Finally
+            If Not IsNothing(frmPrinting) Then frmPrinting.Dispose()
 
         End Try
     End Sub
