@@ -586,11 +586,11 @@ lblExit:
             End If
             ' Year > 1 means the date was set, since an unset Date has year 1. A fixed pricing
             ' date replaces the pricing date for every rule.
-            If typDetail.DebtorFixedPricingDate.Year > 1 Then
-                typDetail.PricingDate = typDetail.DebtorFixedPricingDate
-            End If
             If typDetail.DebtorFixedPricingDate.Year <= 1 Then
                 typDetail.DebtorFixedPricingDate = GetFixedPricingDate(typDetail)
+            End If
+            If typDetail.DebtorFixedPricingDate.Year > 1 Then
+                typDetail.PricingDate = typDetail.DebtorFixedPricingDate
             End If
             ' Rules run in the configured priority order, and the first one that sets
             ' UnitPriceFound ends the loop. The group percentage discount rule writes only to
@@ -938,6 +938,12 @@ lblExit:
                 .ParentID = typPromoPriceDetail.ParentID
                 .PricingDate = typPromoPriceDetail.PriceDate
                 .DebtorFixedPricingDate = typPromoPriceDetail.DebtorFixedPricingDate
+                If .DebtorFixedPricingDate.Year <= 1 Then
+                    .DebtorFixedPricingDate = GetFixedPricingDate(typPriceDetail)
+                End If
+                If .DebtorFixedPricingDate.Year > 1 Then
+                    .PricingDate = .DebtorFixedPricingDate
+                End If
                 .WarehouseID = typPromoPriceDetail.WarehouseID
             End With
 
@@ -945,13 +951,13 @@ lblExit:
             For Each typLineDetail As cls_GetPromoPriceLine In typPromoPriceDetail.Lines
                 If typLineDetail.DiscPercentage > 0 Then
                     If Not dicProductPrices.ContainsKey(18) Then dicProductPrices.Add(18, New Dictionary(Of Long, Decimal))
-                    If dicProductPrices(18).ContainsKey(typLineDetail.ProductID) Then dicProductPrices(18).Clear()
+                    If dicProductPrices(18).ContainsKey(typLineDetail.ProductID) Then dicProductPrices(18).Remove(typLineDetail.ProductID)
                     ' Slot 18 holds the line's own percentage discount off ListPrice. Example: a
                     ' list price of 80.00 with 25% off gives 60.00.
                     dicProductPrices(18).Add(typLineDetail.ProductID, typLineDetail.ListPrice - (typLineDetail.ListPrice * typLineDetail.DiscPercentage / 100))
                 ElseIf typLineDetail.DiscountAmount > 0 Then
                     If Not dicProductPrices.ContainsKey(18) Then dicProductPrices.Add(18, New Dictionary(Of Long, Decimal))
-                    If dicProductPrices(18).ContainsKey(typLineDetail.ProductID) Then dicProductPrices(18).Clear()
+                    If dicProductPrices(18).ContainsKey(typLineDetail.ProductID) Then dicProductPrices(18).Remove(typLineDetail.ProductID)
                     ' Amount discount variant. Example: a list price of 80.00 less 15.00 gives
                     ' 65.00.
                     dicProductPrices(18).Add(typLineDetail.ProductID, typLineDetail.ListPrice - typLineDetail.DiscountAmount)
