@@ -41,8 +41,9 @@ Public Class ProductPricing
 #End Region
 
 	''' <summary>
-	''' Builds one batch that returns at most one row per effective date, with list and discount
+	''' Builds one batch that returns at most one row, with list and discount
 	''' prices side by side for the product and UOM in the detail.
+	''' EffectiveDate is the later of the two levels' dates.
 	''' </summary>
 	Private Function GetSQL_GetProductPriceLevel( _
 	 ByRef typProductPriceDetail As ProductPriceDetail) As String
@@ -103,7 +104,7 @@ Public Class ProductPricing
 				GetSQL_GetProductPriceLevel &= " SELECT "
 				GetSQL_GetProductPriceLevel &= " 	  ProductID "
 				GetSQL_GetProductPriceLevel &= " 	, UOMID "
-				GetSQL_GetProductPriceLevel &= " 	, EffectiveDate "
+				GetSQL_GetProductPriceLevel &= " 	, MAX(EffectiveDate) AS [EffectiveDate] "
 				GetSQL_GetProductPriceLevel &= " 	, SUM(ListPrice) AS [ListPrice] "
 				GetSQL_GetProductPriceLevel &= " 	, SUM([DiscountPrice]) AS [DiscountPrice] "
 				GetSQL_GetProductPriceLevel &= " 	, CASE WHEN SUM(ListPriceFound) > 0 THEN 1 ELSE 0 END AS [ListPriceFound] "
@@ -141,7 +142,6 @@ Public Class ProductPricing
 				GetSQL_GetProductPriceLevel &= " GROUP BY "
 				GetSQL_GetProductPriceLevel &= " 	 ProductID "
 				GetSQL_GetProductPriceLevel &= " 	,UOMID "
-				GetSQL_GetProductPriceLevel &= " 	,EffectiveDate"
 			End With
 		Catch exp As Exception
 			_typConnection.chlHandler.Err_Handler(System.Reflection.MethodBase.GetCurrentMethod.Name, exp, MsgBoxStyle.Critical)
@@ -208,7 +208,7 @@ Public Class ProductPricing
 				GetSQL_GetProductGroupPriceLevel &= " SELECT "
 				GetSQL_GetProductGroupPriceLevel &= " 	  ProductGroupID "
 				GetSQL_GetProductGroupPriceLevel &= " 	, UOMID "
-				GetSQL_GetProductGroupPriceLevel &= " 	, EffectiveDate "
+				GetSQL_GetProductGroupPriceLevel &= " 	, MAX(EffectiveDate) AS [EffectiveDate] "
 				GetSQL_GetProductGroupPriceLevel &= " 	, SUM(ListPrice) AS [ListPrice] "
 				GetSQL_GetProductGroupPriceLevel &= " 	, SUM([DiscountPrice]) AS [DiscountPrice] "
 				GetSQL_GetProductGroupPriceLevel &= " 	, CASE WHEN SUM(ListPriceFound) > 0 THEN 1 ELSE 0 END AS [ListPriceFound] "
@@ -243,7 +243,6 @@ Public Class ProductPricing
 				GetSQL_GetProductGroupPriceLevel &= " GROUP BY "
 				GetSQL_GetProductGroupPriceLevel &= " 	 ProductGroupID "
 				GetSQL_GetProductGroupPriceLevel &= " 	,UOMID "
-				GetSQL_GetProductGroupPriceLevel &= " 	,EffectiveDate"
 			End With
 		Catch exp As Exception
 			_typConnection.chlHandler.Err_Handler(System.Reflection.MethodBase.GetCurrentMethod.Name, exp, MsgBoxStyle.Critical)
