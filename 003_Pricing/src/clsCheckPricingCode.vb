@@ -240,7 +240,7 @@ Public Class clsCheckPricingCode
                 Next
 
                 If _typConnection.chlHandler.MLMsg_Handler("clsCheckPricingCode_7",
-                                                            vbQuestion Or vbCritical Or vbYesNo,
+                                                            vbQuestion Or vbYesNo,
                                                             New String() {sList}) = MsgBoxResult.Yes Then
                     ' This updates every mismatched header found by the same criteria, not only
                     ' the rows in the list. Headers that became mismatched since the list was read
