@@ -9,8 +9,8 @@ Imports DBStructure
 Namespace Pricing
     ''' <summary>
     ''' Loads the pricing headers, effective dates and quantity breaks for one pricing code and
-    ''' source table ID, then copies or removes them. The loaded lists are kept between calls and
-    ''' reused when the criteria match.
+    ''' source table ID, then copies or removes them. A copy or delete changes the loaded records,
+    ''' so the next call loads them again.
     ''' </summary>
     Public Class clsCopyPricingGeneric
         Implements IDisposable
@@ -70,10 +70,11 @@ Namespace Pricing
                 ''//Load Pricing Records
                 bln_Success = LoadPricingRecords(typFrom)
                 ' Copying is skipped when the load fails. An empty source still counts as success,
-                ' so the copy step then runs with the lists as they were.
+                ' so the copy step then runs with empty lists.
                 If bln_Success = False Then Exit Try
                 ''//Copy to a different table ID
                 bln_Success = CopyPricingToTableID(lToTableID, dteNewEffectiveDate, dteNewEndDate, dteNewReviewDate, sNotes)
+                _bPricingLoaded = False
 
 
             Catch ex As Exception
@@ -166,7 +167,8 @@ Namespace Pricing
                     ' the closest later one. The earlier date's EndDate becomes the later date's
                     ' EffectiveDate, which closes the gap left by the removed record. Example: for
                     ' active dates A < B < C, removing B sets A's EndDate to C.
-                    If _typPricingCodeParam.FlagField3 = YesNoType.No Then
+                    If _typPricingCodeParam.FlagField3 = YesNoType.No AndAlso _
+                            Not (bMarkInactiveOnly AndAlso typThisCriteria.dtEffectiveDate.HasValue AndAlso typThisCriteria.dtEffectiveDate.Value <> typEffectiveDate.EffectiveDate) Then
                         ' Both lookups read the database as it is before this batch runs, because
                         ' the DELETE or UPDATE statements above are only being built here and have
                         ' not executed yet.
@@ -195,7 +197,10 @@ Namespace Pricing
                 If strSql <> "" Then
                     ' All statements run as one batch inside the open transaction.
                     bln_Success = _typConnection.dbcConnector.ExecSQL(strSql)
-                    If bln_Success = False Then Exit Try
+                    If bln_Success = False Then
+                        _typConnection.dbcConnector.RollbackTransaction()
+                        Exit Try
+                    End If
                 End If
                 ''//If only mark inactive then skip this step and commit the code
                 If bMarkInactiveOnly = False Then
@@ -210,6 +215,10 @@ Namespace Pricing
                         strSql &= "AND ID NOT IN (SELECT TOP 1 PricingHeaderID FROM PricingEffectiveDate WHERE PricingHeaderID = " & typHead.ID & ")" & vbNewLine
                     Next
                     bln_Success = _typConnection.dbcConnector.ExecSQL(strSql)
+                    If bln_Success = False Then
+                        _typConnection.dbcConnector.RollbackTransaction()
+                        Exit Try
+                    End If
                 End If
                 ' If the commit fails, the transaction is rolled back.
                 bln_Success = _typConnection.dbcConnector.CommitTransaction()
@@ -295,6 +304,9 @@ Namespace Pricing
                 Select Case _typConnection.dbcConnector.DatasetIsEmpty(dsTemp)
                     Case TrueFalseErrorType.True
                         ''No Pricing was found for this table
+                        _lstAllHead.Clear()
+                        _lstAllEffDate.Clear()
+                        _lstAllQtyBreak.Clear()
                         bln_Success = True
                         Exit Try
                     Case TrueFalseErrorType.Error
@@ -381,12 +393,12 @@ Namespace Pricing
                 strSql &= "FROM [PricingHeader] PH" & vbNewLine
                 strSql &= "LEFT JOIN PricingEffectiveDate PED ON PED.PricingHeaderID = PH.ID " & vbNewLine
                 strSql &= "LEFT JOIN Param P" & strIndex & " ON P" & strIndex & ".ID = PH.PricingTableTypeID_" & strIndex & " " & vbNewLine
-                strSql &= "LEFT JOIN Param PTABLE" & strIndex & " ON PTABLE" & strIndex & ".ID = P1.NumField1 " & vbNewLine
+                strSql &= "LEFT JOIN Param PTABLE" & strIndex & " ON PTABLE" & strIndex & ".ID = P" & strIndex & ".NumField1 " & vbNewLine
                 strSql &= "LEFT JOIN Param PCODE ON PCODE.ID = PH.PricingCodeID " & vbNewLine
                 strSql &= "LEFT JOIN Debtor D ON D.ID = PH.PricingTableID_" & strIndex & " " & vbNewLine
                 strSql &= "WHERE " & vbNewLine
 
-                strSql &= "  PTABLE1.NumField1 = " & CInt(_eMainTableType) & vbNewLine
+                strSql &= "  PTABLE" & strIndex & ".NumField1 = " & CInt(_eMainTableType) & vbNewLine
                 strSql &= " AND PH.PricingTableID_" & strIndex & " = " & lFromTableID
                 ' This skips the date filter for the default Date passed when no effective date
                 ' was given.
@@ -503,6 +515,7 @@ Namespace Pricing
                         bln_Success = _typConnection.dbcConnector.ExecTransaction(strSql)
                         If bln_Success = False Then Exit For
                     Next
+                    If bln_Success = False Then Exit For
                 Next
                 ' The check for duplicate QtyFrom values runs after every header has been saved,
                 ' so one duplicate undoes all the copies in the transaction. Example: "12, 15, "
@@ -562,7 +575,8 @@ Namespace Pricing
                 If (other.dtEffectiveDate = Me.dtEffectiveDate) And _
                         other.lFromTableID = Me.lFromTableID And _
                         other.lPricingCode = Me.lPricingCode And _
-                        other.ActiveOnly = Me.ActiveOnly Then
+                        other.ActiveOnly = Me.ActiveOnly And _
+                        other.CopyMostRecentEffDateOnly = Me.CopyMostRecentEffDateOnly Then
                     Return True
                 Else
                     Return False
