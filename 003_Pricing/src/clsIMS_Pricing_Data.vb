@@ -225,8 +225,8 @@ Namespace Pricing
                     sSQL &= "  " & typConnection.dbcConnector.Str2SQL(.Code)
                     sSQL &= ", " & typConnection.dbcConnector.Str2SQL(.Description)
                     sSQL &= ", " & .DiscountLevel
-                    sSQL &= ", " & .DefaultDiscount
-                    sSQL &= ", " & .MarkUpPercent
+                    sSQL &= ", " & .DefaultDiscount.ToString(System.Globalization.CultureInfo.InvariantCulture)
+                    sSQL &= ", " & .MarkUpPercent.ToString(System.Globalization.CultureInfo.InvariantCulture)
                     sSQL &= ", " & .Active
                     ' LastUpdated comes from the database clock, so the object's LastUpdated is
                     ' ignored on insert.
@@ -254,8 +254,8 @@ Namespace Pricing
                     sSQL &= "  [Code] = " & typConnection.dbcConnector.Str2SQL(.Code)
                     sSQL &= ", [Description] = " & typConnection.dbcConnector.Str2SQL(.Description)
                     sSQL &= ", [DiscountLevel] = " & .DiscountLevel
-                    sSQL &= ", [DefaultDiscount] = " & .DefaultDiscount
-                    sSQL &= ", [MarkUpPercent] = " & .MarkUpPercent
+                    sSQL &= ", [DefaultDiscount] = " & .DefaultDiscount.ToString(System.Globalization.CultureInfo.InvariantCulture)
+                    sSQL &= ", [MarkUpPercent] = " & .MarkUpPercent.ToString(System.Globalization.CultureInfo.InvariantCulture)
                     sSQL &= ", [Active] = " & .Active
                     sSQL &= ", [LastUpdated] = getdate() "
                     ' UserID is the logged-in user, not typPriceLevel.UserID, and Editable is left
@@ -282,14 +282,14 @@ Namespace Pricing
                     sSQL = " UPDATE [PriceLevel] "
                     sSQL &= " SET "
                     sSQL &= "  [DiscountLevel] = " & .DiscountLevel
-                    sSQL &= ", [DefaultDiscount] = " & .DefaultDiscount
-                    sSQL &= ", [MarkUpPercent] = " & .MarkUpPercent
+                    sSQL &= ", [DefaultDiscount] = " & .DefaultDiscount.ToString(System.Globalization.CultureInfo.InvariantCulture)
+                    sSQL &= ", [MarkUpPercent] = " & .MarkUpPercent.ToString(System.Globalization.CultureInfo.InvariantCulture)
                     sSQL &= ", [Active] = " & .Active
                     sSQL &= ", [LastUpdated] = getdate() "
-                    sSQL &= ", [UserID] = " & .UserID
-                    ' Unlike the default-language statement, this one takes UserID from the object
-                    ' rather than the logged-in user, and it also writes Editable. It leaves Code
-                    ' and Description alone.
+                    sSQL &= ", [UserID] = " & typConnection.chlHandler.UserID
+                    ' Like the default-language statement, this one takes UserID from the logged-in
+                    ' user. Unlike it, this one also writes Editable. It leaves Code and Description
+                    ' alone.
                     sSQL &= ", [Editable] = " & .Editable
                     sSQL &= " WHERE "
                     sSQL &= " [ID] "
@@ -422,10 +422,11 @@ Namespace Pricing
             Dim typPriceLevels(-1) As cls_PriceLevel
 
             Try
+                Dim dtbViewRows As DataTable = dtvDataview.ToTable()
                 For intRow As Integer = 0 To dtvDataview.Count - 1
                     ' The array grows by one slot for each row read.
                     ReDim Preserve typPriceLevels(intRow)
-                    typPriceLevels(intRow) = Populate_PriceLevel(dtvDataview.Table, typConnection, intRow)
+                    typPriceLevels(intRow) = Populate_PriceLevel(dtbViewRows, typConnection, intRow)
                 Next intRow
             Catch ex As Exception
                 typConnection.chlHandler.Err_Handler(System.Reflection.MethodBase.GetCurrentMethod.Name, ex, MsgBoxStyle.Critical)
@@ -524,10 +525,15 @@ Namespace Pricing
 
                 For iLoop = 0 To typPriceLevels.Length - 1
                     ' An ID above 0 is treated as an existing row and updated. An ID of 0 or less
-                    ' is inserted. Updates always use the default-language statement, so Code and
-                    ' Description go to the base table whatever the current language is.
+                    ' is inserted. Outside the default language, Code and Description of an
+                    ' update go to PriceLevel_ML, not to the base table.
                     If typPriceLevels(iLoop).ID > 0 Then
-                        strSQL &= GetSQL_Update_PriceLevel(typPriceLevels(iLoop), typConnection) & vbNewLine
+                        If typConnection.chlHandler.Language.DefaultLanguageID = typConnection.chlHandler.Language.CurrentLanguageID Then
+                            strSQL &= GetSQL_Update_PriceLevel(typPriceLevels(iLoop), typConnection) & vbNewLine
+                        Else
+                            strSQL &= GetSQL_Update_PriceLevel_NonML(typPriceLevels(iLoop), typConnection) & vbNewLine
+                            strSQL &= If(clsPriceLevel_ML.IsExist_PriceLevel_ML(typPriceLevels(iLoop).ID, typConnection.chlHandler.Language.CurrentLanguageID, typConnection), clsPriceLevel_ML.GetSQL_Update_PriceLevel_ML(typPriceLevels(iLoop), typConnection), clsPriceLevel_ML.GetSQL_Insert_PriceLevel_ML(typPriceLevels(iLoop), typConnection)) & vbNewLine
+                        End If
                     Else
                         strSQL &= GetSQL_Insert_PriceLevel(typPriceLevels(iLoop), typConnection) & vbNewLine
                     End If
