@@ -33,6 +33,7 @@ Public Class clsManagePrintRates
     Private _bActiveOnly As Boolean = True
     Private _lCustomerGroupID As Long
     Private _colInactiveCriteria As Color = Color.LightGray
+    Private _dicInactiveFonts As New Dictionary(Of String, Font)
     Public Event GridRowClicked As EventHandler(Of DevExpress.XtraGrid.Views.Grid.RowClickEventArgs)
     Private _bEffDateColShown As Boolean = False
     Private _bRevDateColShown As Boolean = False
@@ -424,6 +425,12 @@ Public Class clsManagePrintRates
         End Try
     End Sub
 
+    Private Function GetInactiveFont(ByVal fntBase As Font) As Font
+        Dim sKey As String = fntBase.Name & "|" & fntBase.Size.ToString
+        If Not _dicInactiveFonts.ContainsKey(sKey) Then _dicInactiveFonts(sKey) = New Font(fntBase.Name, fntBase.Size, FontStyle.Bold Or FontStyle.Strikeout)
+        Return _dicInactiveFonts(sKey)
+    End Function
+
     Private Sub AnyGrid_RowStyle(sender As Object, e As DevExpress.XtraGrid.Views.Grid.RowStyleEventArgs)
         Try
             Dim gdvView As ICSGrid.XtraDBGridView = sender
@@ -437,7 +444,7 @@ Public Class clsManagePrintRates
             ' Only an Active value of 0 is drawn bold and struck out.
             If gdvView.GetRowCellValue(e.RowHandle, "Active") = 0 Then blnGridActive = False
 
-            If blnGridActive = False Then e.Appearance.Font = New Font(e.Appearance.Font.Name, e.Appearance.Font.Size, FontStyle.Bold Or FontStyle.Strikeout)
+            If blnGridActive = False Then e.Appearance.Font = GetInactiveFont(e.Appearance.Font)
         Catch ex As Exception
             _typConnection.chlHandler.Err_Handler(Reflection.MethodBase.GetCurrentMethod.Name, ex, MsgBoxStyle.Critical)
         End Try
@@ -475,7 +482,7 @@ Public Class clsManagePrintRates
             Next
 
             If blnGridActive = False Then
-                e.Appearance.Font = New Font(e.Appearance.Font.Name, e.Appearance.Font.Size, FontStyle.Bold Or FontStyle.Strikeout)
+                e.Appearance.Font = GetInactiveFont(e.Appearance.Font)
                 e.Appearance.BackColor = _colInactiveCriteria
             End If
         Catch ex As Exception
@@ -1198,13 +1205,18 @@ Public Class clsManagePrintRates
 #Region "******Print Functions******"
 
     ''' <summary>
-    ''' The grids are disposed by ClearTabs, not here. This drops the saved view states and detaches
-    ''' every GridRowClicked subscriber through the event's backing field.
+    ''' The grids are disposed by ClearTabs, not here. This drops the saved view states and the cached
+    ''' inactive-row fonts, and detaches every GridRowClicked subscriber through the event's backing
+    ''' field.
     ''' </summary>
     Protected Overridable Sub Dispose(disposing As Boolean)
         If Not Me.disposedValue Then
             If disposing Then
                 _lstGridState.Clear()
+                For Each fntInactive As Font In _dicInactiveFonts.Values
+                    fntInactive.Dispose()
+                Next
+                _dicInactiveFonts.Clear()
                 If GridRowClickedEvent IsNot Nothing Then
                     For Each dlgHandler As [Delegate] In GridRowClickedEvent.GetInvocationList()
                         RemoveHandler GridRowClicked, CType(dlgHandler, EventHandler(Of DevExpress.XtraGrid.Views.Grid.RowClickEventArgs))
@@ -1270,6 +1282,7 @@ Public Class clsManagePrintRates
                     Case TrueFalseErrorType.Error
                         _typConnection.chlHandler.Err_Handler(Reflection.MethodBase.GetCurrentMethod.Name, .GetErrorException, MsgBoxStyle.Critical)
                         blnSuccess = False
+                        Exit Try
                 End Select
             End With
             blnSuccess = True
@@ -1552,8 +1565,8 @@ Public Class clsManagePrintRates
                             sPages(sPages.Length - 1) = sDataLine
 
                             sDataLine = sPageHeader & sMainCriteriaInfo
-                            sDataLine &= BuildHeaderFromGrid(grdCode, iTop)
                             iTop = _hstXMLHeight("PRN_PAGE_HEADER") + _hstXMLHeight("PRN_MAIN_CRITERIA_INFO")
+                            sDataLine &= BuildHeaderFromGrid(grdCode, iTop)
                         Case Else
 
                     End Select
