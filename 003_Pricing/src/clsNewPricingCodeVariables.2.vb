@@ -183,10 +183,10 @@ Partial Public Class clsNewPricingCodeVariables
     End Sub
     Private Sub ResetReciprocalToNormal(ByRef typPricingSearch As cls_PricingSearch)
         Try
-            ' This only runs when ReciprocalDetailsSet is True, which holds the outcome of the
-            ' last reciprocal check made. When it runs, all four dimensions are written back from
+            ' This runs when the last reciprocal check succeeded or any dimension has been
+            ' swapped since InitReciprocal. When it runs, all four dimensions are written back from
             ' the original IDs.
-            If ReciprocalDetailsSet Then
+            If ReciprocalDetailsSet Or UsingReciprocalChargeZone Or UsingReciprocalDeliveryZones Or UsingReciprocalAreas Or UsingReciprocalDepots Then
                 SetPricingTableID(enumPricingTableType.ChargeZone, OriginalChargeZoneID)
                 AssignToPricingSearch(typPricingSearch, enumPricingTableType.ChargeZone)
 
