@@ -353,7 +353,7 @@ Partial Public Class clsNewPricingCodeVariables
                         ' whatever value it had before.
                         If lOrderLineIndex > 0 Then
                             _dicAllTableValues(lKey) = typServiceCharge.ServiceChargeLines(lOrderLineIndex).ChargeZoneID
-                        ElseIf typServiceCharge.ServiceChargeLines.Length > 0 Then
+                        ElseIf Not typServiceCharge.ServiceChargeLines Is Nothing AndAlso typServiceCharge.ServiceChargeLines.Length > 0 Then
                             'Should only have 1 zone per service charge
                             _dicAllTableValues(lKey) = typServiceCharge.ServiceChargeLines(0).ChargeZoneID
                         End If
