@@ -363,6 +363,7 @@ Partial Public Class clsNewPricingCodeVariables
 
             'Reciprocal search, if nothing found in non reciprocal search
             If bAllowReciprocalSearch And SearchPricingValues = TrueFalseErrorType.True Then
+                LastPricingSearch = CType(typPricingSearch.Clone, cls_PricingSearch)
                 bTryExtraCharge = ForceAttemptReciprocalSearch(typPricingSearch)
             End If
 
@@ -387,6 +388,7 @@ Partial Public Class clsNewPricingCodeVariables
                     ' returned value stays non-True.
                     If SearchPricingValues <> TrueFalseErrorType.True And bTryExtraCharge Then
                         'probably extra charge code
+                        ResetReciprocalToNormal(typPricingSearch)
                         InitReciprocal()
                         'search
                         typPricingSearch = CType(typSearchCopy.Clone, cls_PricingSearch)
