@@ -425,7 +425,7 @@ Partial Public Class clsNewPricingCodeVariables
 
 			'33213 Notes of pricing will display here.
 			'You cant add notes as attachment if all columns are hidden. 
-			If lstCols.Count = 1 Then
+			If Not lstCols.Exists(Function(c) c.ColWidth > 0) Then
 				SqlCol = New clsTableSQLInfo
 				SqlCol.ColumnName = "[Notes]"
 				SqlCol.GridCaption = "Notes"
