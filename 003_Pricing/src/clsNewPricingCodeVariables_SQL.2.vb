@@ -86,7 +86,7 @@ Partial Public Class clsNewPricingCodeVariables
           If blnDoCode = True Or blnDoFuzzyMatch = True Then
             typColumn = New clsTableSQLInfo
             typColumn.GeneralType = enumGeneralFieldType.Code
-            typColumn.GridCaption = GetSQL_TableColumnGridCaption(typTable.TableEnumParamClass.TextField1 & strSuffix, strTableCaption & " No" & strSuffix)
+            typColumn.GridCaption = GetSQL_TableColumnGridCaption(If(String.IsNullOrEmpty(typTable.TableEnumParamClass.TextField1), String.Empty, typTable.TableEnumParamClass.TextField1 & strSuffix), strTableCaption & " No" & strSuffix)
             typColumn.ColumnName = GetSQL_TableColumnInternalName(strTableName & "_No" & strSuffix)
             ' Debtor and Principal both read the DebtorNo and DebtorName columns. The '(non
             ' specific)' text fills the cell when neither table gives a value.
@@ -117,7 +117,7 @@ Partial Public Class clsNewPricingCodeVariables
           If blnDoCode = True Or blnDoFuzzyMatch = True Then
             typColumn = New clsTableSQLInfo
             typColumn.GeneralType = enumGeneralFieldType.Code
-            typColumn.GridCaption = GetSQL_TableColumnGridCaption(typTable.TableEnumParamClass.TextField1 & strSuffix, strTableCaption & " Code" & strSuffix)
+            typColumn.GridCaption = GetSQL_TableColumnGridCaption(If(String.IsNullOrEmpty(typTable.TableEnumParamClass.TextField1), String.Empty, typTable.TableEnumParamClass.TextField1 & strSuffix), strTableCaption & " Code" & strSuffix)
             typColumn.ColumnName = GetSQL_TableColumnInternalName(strTableName & "_Code" & strSuffix)
             typColumn.ColumnSQL = " ISNULL(" & typTable.SQLMLTableAlias & ".Code, " & typTable.SQLTableAlias & ".Code) AS " & typColumn.ColumnName
             typColumn.SetGridColInfo(100, _typConnection, System.Windows.Forms.HorizontalAlignment.Left, ICSGrid.FieldTypeEnum.Text, "")
@@ -145,7 +145,7 @@ Partial Public Class clsNewPricingCodeVariables
           If blnDoCode = True Or blnDoFuzzyMatch = True Then
             typColumn = New clsTableSQLInfo
             typColumn.GeneralType = enumGeneralFieldType.Code
-            typColumn.GridCaption = GetSQL_TableColumnGridCaption(typTable.TableEnumParamClass.TextField1 & strSuffix, strTableCaption & " Code" & strSuffix)
+            typColumn.GridCaption = GetSQL_TableColumnGridCaption(If(String.IsNullOrEmpty(typTable.TableEnumParamClass.TextField1), String.Empty, typTable.TableEnumParamClass.TextField1 & strSuffix), strTableCaption & " Code" & strSuffix)
             typColumn.ColumnName = GetSQL_TableColumnInternalName(strTableName & "_Code" & strSuffix)
             typColumn.ColumnSQL = " ISNULL(" & typTable.SQLMLTableAlias & ".Code, " & typTable.SQLTableAlias & ".Code) AS " & typColumn.ColumnName
             typColumn.SetGridColInfo(100, _typConnection, System.Windows.Forms.HorizontalAlignment.Left, ICSGrid.FieldTypeEnum.Text, "")
@@ -175,7 +175,7 @@ Partial Public Class clsNewPricingCodeVariables
           If blnDoCode = True Or blnDoFuzzyMatch = True Then
             typColumn = New clsTableSQLInfo
             typColumn.GeneralType = enumGeneralFieldType.Code
-            typColumn.GridCaption = GetSQL_TableColumnGridCaption(typTable.TableEnumParamClass.TextField1 & strSuffix, strTableCaption & " Code" & strSuffix)
+            typColumn.GridCaption = GetSQL_TableColumnGridCaption(If(String.IsNullOrEmpty(typTable.TableEnumParamClass.TextField1), String.Empty, typTable.TableEnumParamClass.TextField1 & strSuffix), strTableCaption & " Code" & strSuffix)
             typColumn.ColumnName = GetSQL_TableColumnInternalName(strTableName & "_Code" & strSuffix)
             typColumn.ColumnSQL = " ISNULL(" & typTable.SQLMLTableAlias & ".Code, " & typTable.SQLTableAlias & ".Code) AS " & typColumn.ColumnName
             typColumn.SetGridColInfo(100, _typConnection, System.Windows.Forms.HorizontalAlignment.Left, ICSGrid.FieldTypeEnum.Text, "")
@@ -221,7 +221,7 @@ Partial Public Class clsNewPricingCodeVariables
           If blnDoCode = True Or blnDoFuzzyMatch = True Then
             typColumn = New clsTableSQLInfo
             typColumn.GeneralType = enumGeneralFieldType.Code
-            typColumn.GridCaption = GetSQL_TableColumnGridCaption(typTable.TableEnumParamClass.TextField1 & strSuffix, strTableCaption & " Employee No" & strSuffix)
+            typColumn.GridCaption = GetSQL_TableColumnGridCaption(If(String.IsNullOrEmpty(typTable.TableEnumParamClass.TextField1), String.Empty, typTable.TableEnumParamClass.TextField1 & strSuffix), strTableCaption & " Employee No" & strSuffix)
             ' The space in "_Employee No" is removed by GetSQL_TableColumnInternalName, giving
             ' "[Driver_EmployeeNo]" when the caption is "Driver".
             typColumn.ColumnName = GetSQL_TableColumnInternalName(strTableName & "_Employee No" & strSuffix)
@@ -243,7 +243,7 @@ Partial Public Class clsNewPricingCodeVariables
           If blnDoCode = True Or blnDoFuzzyMatch = True Then
             typColumn = New clsTableSQLInfo
             typColumn.GeneralType = enumGeneralFieldType.Code
-            typColumn.GridCaption = GetSQL_TableColumnGridCaption(typTable.TableEnumParamClass.TextField1 & strSuffix, strTableCaption & " Code" & strSuffix)
+            typColumn.GridCaption = GetSQL_TableColumnGridCaption(If(String.IsNullOrEmpty(typTable.TableEnumParamClass.TextField1), String.Empty, typTable.TableEnumParamClass.TextField1 & strSuffix), strTableCaption & " Code" & strSuffix)
             typColumn.ColumnName = GetSQL_TableColumnInternalName(strTableName & "_Code" & strSuffix)
             typColumn.ColumnSQL = " ISNULL(" & typTable.SQLMLTableAlias & ".Code, " & typTable.SQLTableAlias & ".Code) AS " & typColumn.ColumnName
             typColumn.SetGridColInfo(100, _typConnection, System.Windows.Forms.HorizontalAlignment.Left, ICSGrid.FieldTypeEnum.Text, "")
@@ -263,7 +263,7 @@ Partial Public Class clsNewPricingCodeVariables
           If blnDoCode = True Or blnDoFuzzyMatch = True Then
             typColumn = New clsTableSQLInfo()
             typColumn.GeneralType = enumGeneralFieldType.Code
-            typColumn.GridCaption = GetSQL_TableColumnGridCaption(typTable.TableEnumParamClass.TextField1 & strSuffix, strTableCaption & " Code" & strSuffix)
+            typColumn.GridCaption = GetSQL_TableColumnGridCaption(If(String.IsNullOrEmpty(typTable.TableEnumParamClass.TextField1), String.Empty, typTable.TableEnumParamClass.TextField1 & strSuffix), strTableCaption & " Code" & strSuffix)
             typColumn.ColumnName = GetSQL_TableColumnInternalName(strTableName & "_Code" & strSuffix)
             typColumn.ColumnSQL = " ISNULL(" & typTable.SQLMLTableAlias & ".Code, " & typTable.SQLTableAlias & ".Code) AS " & typColumn.ColumnName
             typColumn.SetGridColInfo(100, _typConnection, System.Windows.Forms.HorizontalAlignment.Left, ICSGrid.FieldTypeEnum.Text, "")
