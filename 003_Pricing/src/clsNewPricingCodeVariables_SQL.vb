@@ -320,7 +320,7 @@ Namespace Pricing
                 End If
                 GetSQL_ParamJoin = GetSQL_ParamJoin & sAlias & ".ID = " & sFieldName
                 GetSQL_ParamJoin = GetSQL_ParamJoin & vbNewLine & vbTab & " LEFT JOIN [Param_ML] " & sMLAlias & " ON "
-                GetSQL_ParamJoin = GetSQL_ParamJoin & sMLAlias & ".ParamID = " & sAlias & ".ID "
+                GetSQL_ParamJoin = GetSQL_ParamJoin & sMLAlias & ".ParamID = " & sAlias & ".ID AND " & sMLAlias & ".LanguageID = " & _typConnection.chlHandler.Language.CurrentLanguageID.ToString & " "
 
             Catch ex As Exception
                 _typConnection.chlHandler.Err_Handler(MethodBase.GetCurrentMethod.Name, ex, MsgBoxStyle.Critical)
