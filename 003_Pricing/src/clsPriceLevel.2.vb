@@ -205,8 +205,8 @@ Public Class clsPriceLevel
             sSQL &= "  " & typConnection.dbcConnector.Str2SQL(typData.Code)
             sSQL &= ", " & typConnection.dbcConnector.Str2SQL(typData.Description)
             sSQL &= ", " & typData.DiscountLevel
-            sSQL &= ", " & typData.DefaultDiscount
-            sSQL &= ", " & typData.MarkUpPercent
+            sSQL &= ", " & typData.DefaultDiscount.ToString(System.Globalization.CultureInfo.InvariantCulture)
+            sSQL &= ", " & typData.MarkUpPercent.ToString(System.Globalization.CultureInfo.InvariantCulture)
             sSQL &= ", " & typData.Active
             ' LastUpdated comes from the database server's clock, not the client's.
             sSQL &= ", getdate() "
@@ -231,14 +231,13 @@ Public Class clsPriceLevel
             Dim typData As cls_PriceLevel = typPriceLevel
             sSQL = " UPDATE [PriceLevel] "
             sSQL &= " SET "
-            ' Names are written straight to PriceLevel. UpdatePriceLevel uses this only when the
-            ' current language is the default, while SavePriceLevels uses it for every level it
-            ' updates.
+            ' Names are written straight to PriceLevel. UpdatePriceLevel and SavePriceLevels use
+            ' this only when the current language is the default.
             sSQL &= "  [Code] = " & typConnection.dbcConnector.Str2SQL(typData.Code)
             sSQL &= ", [Description] = " & typConnection.dbcConnector.Str2SQL(typData.Description)
             sSQL &= ", [DiscountLevel] = " & typData.DiscountLevel
-            sSQL &= ", [DefaultDiscount] = " & typData.DefaultDiscount
-            sSQL &= ", [MarkUpPercent] = " & typData.MarkUpPercent
+            sSQL &= ", [DefaultDiscount] = " & typData.DefaultDiscount.ToString(System.Globalization.CultureInfo.InvariantCulture)
+            sSQL &= ", [MarkUpPercent] = " & typData.MarkUpPercent.ToString(System.Globalization.CultureInfo.InvariantCulture)
             sSQL &= ", [Active] = " & typData.Active
             sSQL &= ", [LastUpdated] = getdate() "
             ' Editable is not in this SET list, so this update never changes it.
@@ -267,15 +266,15 @@ Public Class clsPriceLevel
             sSQL = " UPDATE [PriceLevel] "
             sSQL &= " SET "
             ' Code and Description are left out so the base-language names stay as they are;
-            ' UpdatePriceLevel writes the translated names to the ML table afterwards.
+            ' UpdatePriceLevel and SavePriceLevels write the translated names to the ML table.
             sSQL &= "  [DiscountLevel] = " & typData.DiscountLevel
-            sSQL &= ", [DefaultDiscount] = " & typData.DefaultDiscount
-            sSQL &= ", [MarkUpPercent] = " & typData.MarkUpPercent
+            sSQL &= ", [DefaultDiscount] = " & typData.DefaultDiscount.ToString(System.Globalization.CultureInfo.InvariantCulture)
+            sSQL &= ", [MarkUpPercent] = " & typData.MarkUpPercent.ToString(System.Globalization.CultureInfo.InvariantCulture)
             sSQL &= ", [Active] = " & typData.Active
             sSQL &= ", [LastUpdated] = getdate() "
-            ' This takes UserID from typData, where the default-language statement uses the
-            ' handler's UserID, and it also sets Editable, which that statement leaves alone.
-            sSQL &= ", [UserID] = " & typData.UserID
+            ' Unlike the default-language statement, this also sets Editable, which that
+            ' statement leaves alone.
+            sSQL &= ", [UserID] = " & typConnection.chlHandler.UserID
             sSQL &= ", [Editable] = " & typData.Editable
             sSQL &= " WHERE "
             sSQL &= " [ID] "
@@ -412,15 +411,15 @@ Public Class clsPriceLevel
                                           ByVal typConnection As DBStructure.clsConnectionVars) As cls_PriceLevel()
         Dim typData(-1) As cls_PriceLevel
         Try
-            ' Index is taken before the filter, so it is the row's position among all view rows.
-            ' For Codes "A", "", "B" the kept indices are 0 and 2, and two levels are returned.
+            ' Rows with no Code are skipped. Each kept row is read from the table at its own
+            ' index, so a sorted or filtered view gives its own rows in its own order.
             Dim grdMember As Object = dtvDataview.Cast(Of DataRowView)() _
                                         .Select(Function(row, index) New With {.Row = row, .Index = index}) _
                                         .Where(Function(item) Not String.IsNullOrEmpty(item.Row.Item("Code").ToString())).ToList()
             ' With no kept rows this is typData(-1), a zero-length array.
             ReDim typData(grdMember.Count - 1)
             For x As Integer = 0 To grdMember.Count - 1
-                typData(x) = Populate_PriceLevel(dtvDataview.Table, typConnection, grdMember(x).Index)
+                typData(x) = Populate_PriceLevel(dtvDataview.Table, typConnection, dtvDataview.Table.Rows.IndexOf(grdMember(x).Row.Row))
             Next x
 
         Catch Exp As Exception
@@ -532,7 +531,12 @@ Public Class clsPriceLevel
                 If typPriceLevels(lRow).ID > 0 Then
                     ' All statements are joined with vbCrLf and passed as one string to
                     ' CompleteTransaction.
-                    sSQL &= GetSQL_Update_PriceLevel(typPriceLevels(lRow), typConnection) & vbCrLf
+                    If typConnection.chlHandler.Language.DefaultLanguageID = typConnection.chlHandler.Language.CurrentLanguageID Then
+                        sSQL &= GetSQL_Update_PriceLevel(typPriceLevels(lRow), typConnection) & vbCrLf
+                    Else
+                        sSQL &= GetSQL_Update_PriceLevel_NonML(typPriceLevels(lRow), typConnection) & vbCrLf
+                        sSQL &= If(clsPriceLevel_ML.IsExist_PriceLevel_ML(typPriceLevels(lRow).ID, typConnection.chlHandler.Language.CurrentLanguageID, typConnection), clsPriceLevel_ML.GetSQL_Update_PriceLevel_ML(typPriceLevels(lRow), typConnection), clsPriceLevel_ML.GetSQL_Insert_PriceLevel_ML(typPriceLevels(lRow), typConnection)) & vbCrLf
+                    End If
                 Else
                     sSQL &= GetSQL_Insert_PriceLevel(typPriceLevels(lRow), typConnection) & vbCrLf
                 End If
