@@ -172,6 +172,7 @@ Namespace Pricing
 				If File.Exists(fileName) Then
 
 					encrypt.File_UnLock(fileName, CommonLibrary.Crypto.Hash.Methods.ToMD5)
+					Try
 					Using file As New StreamReader(fileName)
 						Dim strLine As String = file.ReadLine()
 						Dim intStart As Integer = 0
@@ -190,11 +191,13 @@ Namespace Pricing
 						intStart = strLine.IndexOf(Common_Lib.clsCommon.EncHeaderHeaderDivider, intStart) + 1
 						typPriceLevel.DiscountLevel = Single.Parse(strLine.Substring(intStart, strLine.IndexOf(Common_Lib.clsCommon.EncHeaderHeaderDivider, intStart) - intStart))
 						intStart = strLine.IndexOf(Common_Lib.clsCommon.EncHeaderHeaderDivider, intStart) + 1
-						typPriceLevel.Active = Byte.Parse(strLine.Substring(intStart, strLine.IndexOf(Common_Lib.clsCommon.EncHeaderEndDivider, intStart) - intStart))
+						typPriceLevel.Active = Byte.Parse(strLine.Substring(intStart, strLine.IndexOf(Common_Lib.clsCommon.EncHeaderHeaderDivider, intStart) - intStart))
 						intStart = strLine.IndexOf(Common_Lib.clsCommon.EncHeaderEndDivider, intStart) + 1
 						LoadEmergencyPriceLevelFromFlatFile = typPriceLevel
 					End Using
+					Finally
 					encrypt.File_Lock(fileName, CommonLibrary.Crypto.Hash.Methods.ToMD5)
+					End Try
 				End If
 			Catch ex As Exception
 				Throw New Exception("   ")
