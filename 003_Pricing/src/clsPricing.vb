@@ -463,7 +463,7 @@ Namespace Pricing
             Dim sSQLString As String = ""
             Try
                 With typPricingHeader
-                    sSQLString = " UPDATE [PH], [PED] " & vbNewLine
+                    sSQLString = " UPDATE [PH] " & vbNewLine
                     sSQLString &= " SET " & vbNewLine
                     sSQLString &= " [PricingCodeID] = " & .PricingCodeID & ", " & vbNewLine
                     sSQLString &= " [PricingTableTypeID_1] = " & .PricingTableTypeID_1 & ", " & vbNewLine
@@ -490,9 +490,6 @@ Namespace Pricing
                     sSQLString &= " [PricingTableID_11] = " & .PricingTableID_11 & ", " & vbNewLine
                     sSQLString &= " [PricingTableTypeID_12] = " & .PricingTableTypeID_12 & ", " & vbNewLine
                     sSQLString &= " [PricingTableID_12] = " & .PricingTableID_12 & ", " & vbNewLine
-                    sSQLString &= " [FixedValue] = " & .PricingEffectiveDate.FixedValue & ", " & vbNewLine
-                    sSQLString &= " [MinimumValue] = " & .PricingEffectiveDate.MinimumValue & ", " & vbNewLine
-                    sSQLString &= " [ReviewDate] = " & typConnection.dbcConnector.Date2SQL(.PricingEffectiveDate.ReviewDate) & ", " & vbNewLine
                     sSQLString &= " [LastUpdated] = getdate(), " & vbNewLine
                     sSQLString &= " [PricingTypeID] = " & .PricingTypeID & " " & vbNewLine
                     sSQLString &= " FROM " & vbNewLine
@@ -558,6 +555,15 @@ Namespace Pricing
                         sSQLString &= " AND " & vbNewLine
                         sSQLString &= " [PricingTableID_12] = " & .PricingTableID_12 & " " & vbNewLine
                     End If
+                    ' The effective date columns are set by a second UPDATE that shares the same
+                    ' FROM and WHERE as the header UPDATE above.
+                    Dim sFromWhere As String = sSQLString.Substring(sSQLString.IndexOf(" FROM " & vbNewLine))
+                    sSQLString &= " UPDATE [PED] " & vbNewLine
+                    sSQLString &= " SET " & vbNewLine
+                    sSQLString &= " [FixedValue] = " & .PricingEffectiveDate.FixedValue & ", " & vbNewLine
+                    sSQLString &= " [MinimumValue] = " & .PricingEffectiveDate.MinimumValue & ", " & vbNewLine
+                    sSQLString &= " [ReviewDate] = " & typConnection.dbcConnector.Date2SQL(.PricingEffectiveDate.ReviewDate) & " " & vbNewLine
+                    sSQLString &= sFromWhere
                 End With
             Catch ex As Exception
                 typConnection.chlHandler.Err_Handler(Reflection.MethodBase.GetCurrentMethod().Name, ex, MsgBoxStyle.Critical)
@@ -1913,7 +1919,11 @@ Namespace Pricing
                 Dim bUpdateEndDate As Boolean
                 Dim sSQLSearch As String
 
+                Dim sBatchIDs As String = "0"
                 If hstIDs IsNot Nothing Then
+                    For Each lBatchID As Long In hstIDs.Keys
+                        sBatchIDs &= ", " & lBatchID
+                    Next
                     For Each lPricingEffectiveDateID As Long In hstIDs.Keys
                         ' Each Hashtable value must be the cls_PricingHeader for the effective
                         ' date ID used as its key. DirectCast throws InvalidCastException
@@ -1938,13 +1948,15 @@ Namespace Pricing
                         End If
 
                         If bUpdateEndDate = True Then
-                            ' The successor is the earliest active entry of the same header
-                            ' starting after this one. Its start becomes the new end date.
+                            ' The successor is the earliest active entry of the same header starting
+                            ' after this one, leaving out, on deactivation, the entries of this
+                            ' call. Its start becomes the new end date.
                             sSQLSearch = "SELECT TOP 1 ID, EffectiveDate FROM PricingEffectiveDate " &
                                          "WHERE PricingHeaderID = " & typPH.ID
                             sSQLSearch &= " AND EffectiveDate > "
                             sSQLSearch &= typConnection.chlHandler.DatabaseObject.Date2SQL(typPH.PricingEffectiveDate.EffectiveDate)
                             sSQLSearch &= " AND Active = " & DBConnector.YesNoType.YES
+                            If Not bAsActive Then sSQLSearch &= " AND ID NOT IN (" & sBatchIDs & ")"
                             sSQLSearch &= " ORDER BY EffectiveDate "
 
                             Dim dtsResults As DataSet = typConnection.dbcConnector.GetDataSet(sSQLSearch)
@@ -1963,13 +1975,15 @@ Namespace Pricing
                                     Return False
                             End Select
 
-                            ' The predecessor is the latest active entry of the same header
-                            ' starting before this one. Its end date is the one rewritten below.
+                            ' The predecessor is the latest active entry of the same header starting
+                            ' before this one, leaving out, on deactivation, the entries of this
+                            ' call. Its end date is the one rewritten below.
                             sSQLSearch = "SELECT TOP 1 ID, EffectiveDate FROM PricingEffectiveDate " &
                             "WHERE PricingHeaderID = " & typPH.ID
                             sSQLSearch &= " AND EffectiveDate < "
                             sSQLSearch &= typConnection.chlHandler.DatabaseObject.Date2SQL(typPH.PricingEffectiveDate.EffectiveDate)
                             sSQLSearch &= " AND Active = " & DBConnector.YesNoType.YES
+                            If Not bAsActive Then sSQLSearch &= " AND ID NOT IN (" & sBatchIDs & ")"
                             sSQLSearch &= " ORDER BY EffectiveDate DESC"
                             dtsResults = typConnection.dbcConnector.GetDataSet(sSQLSearch)
                             Select Case typConnection.dbcConnector.DatasetIsEmpty(dtsResults)
