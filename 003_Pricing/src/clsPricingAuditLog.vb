@@ -19,8 +19,8 @@ Public Class clsPricingAuditLog
 
     ''' <summary>
     ''' Returns an empty cls_PricingAuditLog when the dataset is empty or the check fails. iRow
-    ''' indexes Tables(0) and must be below its row count. The table must also carry a UserName
-    ''' column besides the PricingAuditLog columns.
+    ''' indexes Tables(0) and must be below its row count. A UserName column, when the table
+    ''' carries one besides the PricingAuditLog columns, fills _UserName.
     ''' </summary>
     Public Shared Function Populate_PricingAuditLog(ByVal dtsDataset As DataSet, ByVal typConnection As clsConnectionVars, Optional ByVal iRow As Integer = 0) As cls_PricingAuditLog
         Dim typPricingAuditLog As New cls_PricingAuditLog
@@ -49,7 +49,9 @@ Public Class clsPricingAuditLog
                     typPricingAuditLog.SourcePCName = drwTemp("SourcePCName").ToString
                     typPricingAuditLog.LangID = CLng(drwTemp("LangID"))
                     typPricingAuditLog.Description = drwTemp("Description").ToString
-                    typPricingAuditLog._UserName = drwTemp("UserName").ToString
+                    If dtsDataset.Tables(0).Columns.Contains("UserName") Then
+                        typPricingAuditLog._UserName = drwTemp("UserName").ToString
+                    End If
                     drwTemp = Nothing
                 Case TrueFalseErrorType.Error
                     'Handle Error
@@ -284,8 +286,7 @@ Public Class clsPricingAuditLog
     ''' <summary>
     ''' sCondition is appended verbatim after the FROM clause. It must therefore begin with its own
     ''' keyword, for example " WHERE [ID] = 5". UserName is not selected, so
-    ''' Populate_PricingAuditLog fails on this result at the UserName read. It still returns the
-    ''' object filled with the earlier columns.
+    ''' Populate_PricingAuditLog leaves _UserName empty for this result.
     ''' </summary>
     Public Shared Function GetSQL_PricingAuditLog(ByVal typConnection As clsConnectionVars, Optional ByVal sCondition As String = "") As String
         Dim strSQL As String = ""
@@ -421,6 +422,7 @@ Public Class clsPricingAuditLog
                 frmPricingAuditLogDialogue.PricingAuditLog = typPricingAuditLogClass
 
                 frmPricingAuditLogDialogue.ShowDialog()
+                frmPricingAuditLogDialogue.Dispose()
             End If
 
         Catch AnyExc As Exception
