@@ -160,8 +160,8 @@ Public Class clsPricingEffectiveDate
                 sSQL &= ", " & typConnection.chlHandler.DatabaseObject.Date2SQL(.EffectiveDate.Date)
                 sSQL &= ", " & typConnection.chlHandler.DatabaseObject.Date2SQL(.EndDate)
                 sSQL &= ", " & typConnection.chlHandler.DatabaseObject.Date2SQL(.ReviewDate.Date)
-                sSQL &= ", " & CType(.FixedValue, String)
-                sSQL &= ", " & CType(.MinimumValue, String)
+                sSQL &= ", " & .FixedValue.ToString(System.Globalization.CultureInfo.InvariantCulture)
+                sSQL &= ", " & .MinimumValue.ToString(System.Globalization.CultureInfo.InvariantCulture)
                 sSQL &= ", " & CType(.Active, String)
                 sSQL &= ", " & CType(typConnection.chlHandler.UserID, String)
                 sSQL &= ", GETDATE() "
@@ -169,9 +169,9 @@ Public Class clsPricingEffectiveDate
                 sSQL &= ", " & typConnection.chlHandler.DatabaseObject.Date2SQL(.DateUpdated)
                 sSQL &= ", " & typConnection.chlHandler.DatabaseObject.Str2SQL(.Notes)
                 sSQL &= ", " & CStr(.SupplierID)
-                sSQL &= ", " & CStr(.ClaimAmount)
+                sSQL &= ", " & .ClaimAmount.ToString(System.Globalization.CultureInfo.InvariantCulture)
                 sSQL &= ", " & CStr(.MaximumQtyTypeEnum)
-                sSQL &= ", " & CStr(.MaximumQty)
+                sSQL &= ", " & .MaximumQty.ToString(System.Globalization.CultureInfo.InvariantCulture)
                 sSQL &= " ) "
 
             End With
@@ -207,8 +207,8 @@ Public Class clsPricingEffectiveDate
                 sSQL &= " ,[EffectiveDate] = " & typConnection.chlHandler.DatabaseObject.Date2SQL(.EffectiveDate.Date)
                 sSQL &= " ,[EndDate] = " & typConnection.chlHandler.DatabaseObject.Date2SQL(.EndDate)
                 sSQL &= " ,[ReviewDate] = " & typConnection.chlHandler.DatabaseObject.Date2SQL(.ReviewDate.Date)
-                sSQL &= " ,[FixedValue] = " & CType(.FixedValue, String)
-                sSQL &= " ,[MinimumValue] = " & CType(.MinimumValue, String)
+                sSQL &= " ,[FixedValue] = " & .FixedValue.ToString(System.Globalization.CultureInfo.InvariantCulture)
+                sSQL &= " ,[MinimumValue] = " & .MinimumValue.ToString(System.Globalization.CultureInfo.InvariantCulture)
                 sSQL &= " ,[Active] = " & CType(.Active, String)
                 sSQL &= " ,[CreatedByID] = " & CType(.CreatedByID, String)
                 sSQL &= " ,[DateCreated] = " & typConnection.chlHandler.DatabaseObject.Date2SQL(.DateCreated)
@@ -216,9 +216,9 @@ Public Class clsPricingEffectiveDate
                 sSQL &= " ,[DateUpdated] = GETDATE() "
                 sSQL &= " ,[Notes] = " & typConnection.chlHandler.DatabaseObject.Str2SQL(.Notes)
                 sSQL &= ", [SupplierID] = " & CType(.SupplierID, String)
-                sSQL &= ", [ClaimAmount] = " & CType(.ClaimAmount, String)
+                sSQL &= ", [ClaimAmount] = " & .ClaimAmount.ToString(System.Globalization.CultureInfo.InvariantCulture)
                 sSQL &= ", [MaximumQtyTypeEnum] = " & CType(.MaximumQtyTypeEnum, String)
-                sSQL &= ", [MaximumQty] = " & CType(.MaximumQty, String)
+                sSQL &= ", [MaximumQty] = " & .MaximumQty.ToString(System.Globalization.CultureInfo.InvariantCulture)
                 sSQL &= " WHERE "
                 sSQL &= " [ID] = " & CType(.ID, String)
 
@@ -1167,6 +1167,9 @@ Public Class clsPricingEffectiveDate
             ElseIf bQtyBreak And Not eUpdateTargets = enumPricingUpdateTargets.MinimumValue Then
 
                 sSQL.AppendLine(GetSQL_UpdateQtyBreak_BulkPricing(sEffectiveDateID, eCalcType, decAmount, eUpdateType, eUpdateTargets, decNoOfDecimalPlacesForResult, sNotes, typConnection))
+                If dtpReviewDate.Checked Then
+                    sSQL.AppendLine("      UPDATE [PricingEffectiveDate] SET [ReviewDate] = '" & typConnection.chlHandler.DatabaseObject.Date2SQL(dtpReviewDate.Value) & "' WHERE [ID] = " & sEffectiveDateID)
+                End If
 
             Else
                 ' In-place update: no new period is created. Only the targeted values, the review
@@ -1211,20 +1214,20 @@ Public Class clsPricingEffectiveDate
             ' in both calculation types.
             Select Case eCalcType
                 Case ePercentageAmountType.Percentage
-                    sFixedPlusTXT = " 'ROUND([FixedValue] + ([FixedValue] * " & CType(decAmount / 100, String) & "), " & decNoOfDecimalPlacesForResult & ") '"
-                    sFixedMinusTXT = " 'ROUND([FixedValue] - ([FixedValue] * " & CType(decAmount / 100, String) & "), " & decNoOfDecimalPlacesForResult & ") '"
-                    sFixedAmountTXT = " 'ROUND(" & decAmount & ", " & decNoOfDecimalPlacesForResult & ") '"
-                    sValuePlusTXT = " 'ROUND([MinimumValue] + ([MinimumValue] * " & CType(decAmount / 100, String) & "), " & decNoOfDecimalPlacesForResult & ") '"
-                    sValueMinusTXT = " 'ROUND([MinimumValue] - ([MinimumValue] * " & CType(decAmount / 100, String) & "), " & decNoOfDecimalPlacesForResult & ") '"
-                    sValueAmountTXT = " 'ROUND(" & decAmount & ", " & decNoOfDecimalPlacesForResult & ") '"
+                    sFixedPlusTXT = " 'ROUND([FixedValue] + ([FixedValue] * " & (decAmount / 100).ToString(System.Globalization.CultureInfo.InvariantCulture) & "), " & decNoOfDecimalPlacesForResult.ToString(System.Globalization.CultureInfo.InvariantCulture) & ") '"
+                    sFixedMinusTXT = " 'ROUND([FixedValue] - ([FixedValue] * " & (decAmount / 100).ToString(System.Globalization.CultureInfo.InvariantCulture) & "), " & decNoOfDecimalPlacesForResult.ToString(System.Globalization.CultureInfo.InvariantCulture) & ") '"
+                    sFixedAmountTXT = " 'ROUND(" & decAmount.ToString(System.Globalization.CultureInfo.InvariantCulture) & ", " & decNoOfDecimalPlacesForResult.ToString(System.Globalization.CultureInfo.InvariantCulture) & ") '"
+                    sValuePlusTXT = " 'ROUND([MinimumValue] + ([MinimumValue] * " & (decAmount / 100).ToString(System.Globalization.CultureInfo.InvariantCulture) & "), " & decNoOfDecimalPlacesForResult.ToString(System.Globalization.CultureInfo.InvariantCulture) & ") '"
+                    sValueMinusTXT = " 'ROUND([MinimumValue] - ([MinimumValue] * " & (decAmount / 100).ToString(System.Globalization.CultureInfo.InvariantCulture) & "), " & decNoOfDecimalPlacesForResult.ToString(System.Globalization.CultureInfo.InvariantCulture) & ") '"
+                    sValueAmountTXT = " 'ROUND(" & decAmount.ToString(System.Globalization.CultureInfo.InvariantCulture) & ", " & decNoOfDecimalPlacesForResult.ToString(System.Globalization.CultureInfo.InvariantCulture) & ") '"
 
                 Case ePercentageAmountType.Amount
-                    sFixedPlusTXT = " 'ROUND([FixedValue] + " & CType(decAmount, String) & ", " & decNoOfDecimalPlacesForResult & ") '"
-                    sFixedMinusTXT = " 'ROUND([FixedValue] - " & CType(decAmount, String) & ", " & decNoOfDecimalPlacesForResult & ") '"
-                    sFixedAmountTXT = " 'ROUND(" & decAmount & ", " & decNoOfDecimalPlacesForResult & ") '"
-                    sValuePlusTXT = " 'ROUND([MinimumValue] + " & CType(decAmount, String) & ", " & decNoOfDecimalPlacesForResult & ") '"
-                    sValueMinusTXT = " 'ROUND([MinimumValue] - " & CType(decAmount, String) & ", " & decNoOfDecimalPlacesForResult & ") '"
-                    sValueAmountTXT = " 'ROUND(" & decAmount & ", " & decNoOfDecimalPlacesForResult & ") '"
+                    sFixedPlusTXT = " 'ROUND([FixedValue] + " & decAmount.ToString(System.Globalization.CultureInfo.InvariantCulture) & ", " & decNoOfDecimalPlacesForResult.ToString(System.Globalization.CultureInfo.InvariantCulture) & ") '"
+                    sFixedMinusTXT = " 'ROUND([FixedValue] - " & decAmount.ToString(System.Globalization.CultureInfo.InvariantCulture) & ", " & decNoOfDecimalPlacesForResult.ToString(System.Globalization.CultureInfo.InvariantCulture) & ") '"
+                    sFixedAmountTXT = " 'ROUND(" & decAmount.ToString(System.Globalization.CultureInfo.InvariantCulture) & ", " & decNoOfDecimalPlacesForResult.ToString(System.Globalization.CultureInfo.InvariantCulture) & ") '"
+                    sValuePlusTXT = " 'ROUND([MinimumValue] + " & decAmount.ToString(System.Globalization.CultureInfo.InvariantCulture) & ", " & decNoOfDecimalPlacesForResult.ToString(System.Globalization.CultureInfo.InvariantCulture) & ") '"
+                    sValueMinusTXT = " 'ROUND([MinimumValue] - " & decAmount.ToString(System.Globalization.CultureInfo.InvariantCulture) & ", " & decNoOfDecimalPlacesForResult.ToString(System.Globalization.CultureInfo.InvariantCulture) & ") '"
+                    sValueAmountTXT = " 'ROUND(" & decAmount.ToString(System.Globalization.CultureInfo.InvariantCulture) & ", " & decNoOfDecimalPlacesForResult.ToString(System.Globalization.CultureInfo.InvariantCulture) & ") '"
 
             End Select
 
@@ -1344,22 +1347,22 @@ Public Class clsPricingEffectiveDate
 
                 Select Case eCalcType
                     Case ePercentageAmountType.Percentage
-                        sValuePerUnitPlusUpdate = " [ValuePerUnit] = ROUND([ValuePerUnit] + ([ValuePerUnit] * " & CType(decAmount / 100, String) & ") , " & decNoOfDecimalPlacesForResult & ") "
-                        sValuePerUnitMinusUpdate = " [ValuePerUnit] = ROUND([ValuePerUnit] - ([ValuePerUnit] * " & CType(decAmount / 100, String) & ") , " & decNoOfDecimalPlacesForResult & ") "
-                        sValuePerUnitAmountUpdate = " [ValuePerUnit] = ROUND(" & decAmount & ", " & decNoOfDecimalPlacesForResult & ") "
+                        sValuePerUnitPlusUpdate = " [ValuePerUnit] = ROUND([ValuePerUnit] + ([ValuePerUnit] * " & (decAmount / 100).ToString(System.Globalization.CultureInfo.InvariantCulture) & ") , " & decNoOfDecimalPlacesForResult.ToString(System.Globalization.CultureInfo.InvariantCulture) & ") "
+                        sValuePerUnitMinusUpdate = " [ValuePerUnit] = ROUND([ValuePerUnit] - ([ValuePerUnit] * " & (decAmount / 100).ToString(System.Globalization.CultureInfo.InvariantCulture) & ") , " & decNoOfDecimalPlacesForResult.ToString(System.Globalization.CultureInfo.InvariantCulture) & ") "
+                        sValuePerUnitAmountUpdate = " [ValuePerUnit] = ROUND(" & decAmount.ToString(System.Globalization.CultureInfo.InvariantCulture) & ", " & decNoOfDecimalPlacesForResult.ToString(System.Globalization.CultureInfo.InvariantCulture) & ") "
 
-                        sFixedValuePlusUpdate = " [FixedValue] = ROUND([FixedValue] + ([FixedValue] * " & CType(decAmount / 100, String) & "), " & decNoOfDecimalPlacesForResult & ") "
-                        sFixedValueMinusUpdate = " [FixedValue] = ROUND([FixedValue] - ([FixedValue] * " & CType(decAmount / 100, String) & "), " & decNoOfDecimalPlacesForResult & ") "
-                        sFixedValueAmountUpdate = " [FixedValue] = ROUND(" & decAmount & ", " & decNoOfDecimalPlacesForResult & ") "
+                        sFixedValuePlusUpdate = " [FixedValue] = ROUND([FixedValue] + ([FixedValue] * " & (decAmount / 100).ToString(System.Globalization.CultureInfo.InvariantCulture) & "), " & decNoOfDecimalPlacesForResult.ToString(System.Globalization.CultureInfo.InvariantCulture) & ") "
+                        sFixedValueMinusUpdate = " [FixedValue] = ROUND([FixedValue] - ([FixedValue] * " & (decAmount / 100).ToString(System.Globalization.CultureInfo.InvariantCulture) & "), " & decNoOfDecimalPlacesForResult.ToString(System.Globalization.CultureInfo.InvariantCulture) & ") "
+                        sFixedValueAmountUpdate = " [FixedValue] = ROUND(" & decAmount.ToString(System.Globalization.CultureInfo.InvariantCulture) & ", " & decNoOfDecimalPlacesForResult.ToString(System.Globalization.CultureInfo.InvariantCulture) & ") "
 
                     Case ePercentageAmountType.Amount
-                        sValuePerUnitPlusUpdate = " [ValuePerUnit] = ROUND([ValuePerUnit] + " & CType(decAmount, String) & ", " & decNoOfDecimalPlacesForResult & ") "
-                        sValuePerUnitMinusUpdate = " [ValuePerUnit] = ROUND([ValuePerUnit] - " & CType(decAmount, String) & ", " & decNoOfDecimalPlacesForResult & ") "
-                        sValuePerUnitAmountUpdate = " [ValuePerUnit] = ROUND(" & decAmount & ", " & decNoOfDecimalPlacesForResult & ") "
+                        sValuePerUnitPlusUpdate = " [ValuePerUnit] = ROUND([ValuePerUnit] + " & decAmount.ToString(System.Globalization.CultureInfo.InvariantCulture) & ", " & decNoOfDecimalPlacesForResult.ToString(System.Globalization.CultureInfo.InvariantCulture) & ") "
+                        sValuePerUnitMinusUpdate = " [ValuePerUnit] = ROUND([ValuePerUnit] - " & decAmount.ToString(System.Globalization.CultureInfo.InvariantCulture) & ", " & decNoOfDecimalPlacesForResult.ToString(System.Globalization.CultureInfo.InvariantCulture) & ") "
+                        sValuePerUnitAmountUpdate = " [ValuePerUnit] = ROUND(" & decAmount.ToString(System.Globalization.CultureInfo.InvariantCulture) & ", " & decNoOfDecimalPlacesForResult.ToString(System.Globalization.CultureInfo.InvariantCulture) & ") "
 
-                        sFixedValuePlusUpdate = " [FixedValue] = ROUND([FixedValue] + " & CType(decAmount, String) & ", " & decNoOfDecimalPlacesForResult & ") "
-                        sFixedValueMinusUpdate = " [FixedValue] = ROUND([FixedValue] - " & CType(decAmount, String) & ", " & decNoOfDecimalPlacesForResult & ") "
-                        sFixedValueAmountUpdate = " [FixedValue] = ROUND(" & decAmount & ", " & decNoOfDecimalPlacesForResult & ") "
+                        sFixedValuePlusUpdate = " [FixedValue] = ROUND([FixedValue] + " & decAmount.ToString(System.Globalization.CultureInfo.InvariantCulture) & ", " & decNoOfDecimalPlacesForResult.ToString(System.Globalization.CultureInfo.InvariantCulture) & ") "
+                        sFixedValueMinusUpdate = " [FixedValue] = ROUND([FixedValue] - " & decAmount.ToString(System.Globalization.CultureInfo.InvariantCulture) & ", " & decNoOfDecimalPlacesForResult.ToString(System.Globalization.CultureInfo.InvariantCulture) & ") "
+                        sFixedValueAmountUpdate = " [FixedValue] = ROUND(" & decAmount.ToString(System.Globalization.CultureInfo.InvariantCulture) & ", " & decNoOfDecimalPlacesForResult.ToString(System.Globalization.CultureInfo.InvariantCulture) & ") "
                 End Select
 
                 sSQL = "    UPDATE [PricingQuantityBreak] SET "
@@ -1435,22 +1438,22 @@ Public Class clsPricingEffectiveDate
 
             Select Case eCalcType
                 Case ePercentageAmountType.Percentage
-                    sValuePerUnitPlusUpdate = " ROUND([ValuePerUnit] + ([ValuePerUnit] * " & CType(decAmount / 100, String) & "), " & decNoOfDecimalPlacesForResult & ") "
-                    sValuePerUnitMinusUpdate = " ROUND([ValuePerUnit] - ([ValuePerUnit] * " & CType(decAmount / 100, String) & "), " & decNoOfDecimalPlacesForResult & ") "
-                    sValuePerUnitAmountUpdate = " ROUND(" & decAmount & ", " & decNoOfDecimalPlacesForResult & ") "
+                    sValuePerUnitPlusUpdate = " ROUND([ValuePerUnit] + ([ValuePerUnit] * " & (decAmount / 100).ToString(System.Globalization.CultureInfo.InvariantCulture) & "), " & decNoOfDecimalPlacesForResult.ToString(System.Globalization.CultureInfo.InvariantCulture) & ") "
+                    sValuePerUnitMinusUpdate = " ROUND([ValuePerUnit] - ([ValuePerUnit] * " & (decAmount / 100).ToString(System.Globalization.CultureInfo.InvariantCulture) & "), " & decNoOfDecimalPlacesForResult.ToString(System.Globalization.CultureInfo.InvariantCulture) & ") "
+                    sValuePerUnitAmountUpdate = " ROUND(" & decAmount.ToString(System.Globalization.CultureInfo.InvariantCulture) & ", " & decNoOfDecimalPlacesForResult.ToString(System.Globalization.CultureInfo.InvariantCulture) & ") "
 
-                    sFixedValuePlusUpdate = " ROUND([FixedValue] + ([FixedValue] * " & CType(decAmount / 100, String) & "), " & decNoOfDecimalPlacesForResult & ") "
-                    sFixedValueMinusUpdate = " ROUND([FixedValue] - ([FixedValue] * " & CType(decAmount / 100, String) & "), " & decNoOfDecimalPlacesForResult & ") "
-                    sFixedValueAmountUpdate = " ROUND(" & decAmount & ", " & decNoOfDecimalPlacesForResult & ") "
+                    sFixedValuePlusUpdate = " ROUND([FixedValue] + ([FixedValue] * " & (decAmount / 100).ToString(System.Globalization.CultureInfo.InvariantCulture) & "), " & decNoOfDecimalPlacesForResult.ToString(System.Globalization.CultureInfo.InvariantCulture) & ") "
+                    sFixedValueMinusUpdate = " ROUND([FixedValue] - ([FixedValue] * " & (decAmount / 100).ToString(System.Globalization.CultureInfo.InvariantCulture) & "), " & decNoOfDecimalPlacesForResult.ToString(System.Globalization.CultureInfo.InvariantCulture) & ") "
+                    sFixedValueAmountUpdate = " ROUND(" & decAmount.ToString(System.Globalization.CultureInfo.InvariantCulture) & ", " & decNoOfDecimalPlacesForResult.ToString(System.Globalization.CultureInfo.InvariantCulture) & ") "
 
                 Case ePercentageAmountType.Amount
-                    sValuePerUnitPlusUpdate = " ROUND([ValuePerUnit] + " & CType(decAmount, String) & ", " & decNoOfDecimalPlacesForResult & ") "
-                    sValuePerUnitMinusUpdate = " ROUND([ValuePerUnit] - " & CType(decAmount, String) & ", " & decNoOfDecimalPlacesForResult & ") "
-                    sValuePerUnitAmountUpdate = " ROUND(" & decAmount & ", " & decNoOfDecimalPlacesForResult & ") "
+                    sValuePerUnitPlusUpdate = " ROUND([ValuePerUnit] + " & decAmount.ToString(System.Globalization.CultureInfo.InvariantCulture) & ", " & decNoOfDecimalPlacesForResult.ToString(System.Globalization.CultureInfo.InvariantCulture) & ") "
+                    sValuePerUnitMinusUpdate = " ROUND([ValuePerUnit] - " & decAmount.ToString(System.Globalization.CultureInfo.InvariantCulture) & ", " & decNoOfDecimalPlacesForResult.ToString(System.Globalization.CultureInfo.InvariantCulture) & ") "
+                    sValuePerUnitAmountUpdate = " ROUND(" & decAmount.ToString(System.Globalization.CultureInfo.InvariantCulture) & ", " & decNoOfDecimalPlacesForResult.ToString(System.Globalization.CultureInfo.InvariantCulture) & ") "
 
-                    sFixedValuePlusUpdate = " ROUND([FixedValue] + " & CType(decAmount, String) & ", " & decNoOfDecimalPlacesForResult & ") "
-                    sFixedValueMinusUpdate = " ROUND([FixedValue] - " & CType(decAmount, String) & ", " & decNoOfDecimalPlacesForResult & ") "
-                    sFixedValueAmountUpdate = " ROUND(" & decAmount & ", " & decNoOfDecimalPlacesForResult & ") "
+                    sFixedValuePlusUpdate = " ROUND([FixedValue] + " & decAmount.ToString(System.Globalization.CultureInfo.InvariantCulture) & ", " & decNoOfDecimalPlacesForResult.ToString(System.Globalization.CultureInfo.InvariantCulture) & ") "
+                    sFixedValueMinusUpdate = " ROUND([FixedValue] - " & decAmount.ToString(System.Globalization.CultureInfo.InvariantCulture) & ", " & decNoOfDecimalPlacesForResult.ToString(System.Globalization.CultureInfo.InvariantCulture) & ") "
+                    sFixedValueAmountUpdate = " ROUND(" & decAmount.ToString(System.Globalization.CultureInfo.InvariantCulture) & ", " & decNoOfDecimalPlacesForResult.ToString(System.Globalization.CultureInfo.InvariantCulture) & ") "
             End Select
 
             sSQL &= " INSERT INTO [PricingQuantityBreak] " & vbNewLine
