@@ -142,12 +142,12 @@ Public Class clsPricingQuantityBreak
                     GetSQL_Insert_PricingQuantityBreak &= "  " & ._SQL_ReferenceID & vbNewLine
                 End If
 
-                ' Values are concatenated as text, so the statement carries whatever ToString
-                ' gives for each Decimal.
-                GetSQL_Insert_PricingQuantityBreak &= ", " & .QtyFrom & vbNewLine
-                GetSQL_Insert_PricingQuantityBreak &= ", " & .QtyTo & vbNewLine
-                GetSQL_Insert_PricingQuantityBreak &= ", " & .FixedValue & vbNewLine
-                GetSQL_Insert_PricingQuantityBreak &= ", " & .ValuePerUnit & vbNewLine
+                ' Values are concatenated as text, each Decimal formatted with the invariant
+                ' culture so the decimal separator is always a point.
+                GetSQL_Insert_PricingQuantityBreak &= ", " & .QtyFrom.ToString(System.Globalization.CultureInfo.InvariantCulture) & vbNewLine
+                GetSQL_Insert_PricingQuantityBreak &= ", " & .QtyTo.ToString(System.Globalization.CultureInfo.InvariantCulture) & vbNewLine
+                GetSQL_Insert_PricingQuantityBreak &= ", " & .FixedValue.ToString(System.Globalization.CultureInfo.InvariantCulture) & vbNewLine
+                GetSQL_Insert_PricingQuantityBreak &= ", " & .ValuePerUnit.ToString(System.Globalization.CultureInfo.InvariantCulture) & vbNewLine
                 GetSQL_Insert_PricingQuantityBreak &= " ) " & vbNewLine
 
             End With
@@ -178,10 +178,10 @@ Public Class clsPricingQuantityBreak
                 GetSQL_Update_PricingQuantityBreak = " UPDATE [PricingQuantityBreak] "
                 GetSQL_Update_PricingQuantityBreak &= " SET "
                 GetSQL_Update_PricingQuantityBreak &= " [PricingEffectiveDateID] = " & .PricingEffectiveDateID & ", "
-                GetSQL_Update_PricingQuantityBreak &= " [QtyFrom] = " & .QtyFrom & ", "
-                GetSQL_Update_PricingQuantityBreak &= " [QtyTo] = " & .QtyTo & ", "
-                GetSQL_Update_PricingQuantityBreak &= " [FixedValue] = " & .FixedValue & ", "
-                GetSQL_Update_PricingQuantityBreak &= " [ValuePerUnit] = " & .ValuePerUnit & " "
+                GetSQL_Update_PricingQuantityBreak &= " [QtyFrom] = " & .QtyFrom.ToString(System.Globalization.CultureInfo.InvariantCulture) & ", "
+                GetSQL_Update_PricingQuantityBreak &= " [QtyTo] = " & .QtyTo.ToString(System.Globalization.CultureInfo.InvariantCulture) & ", "
+                GetSQL_Update_PricingQuantityBreak &= " [FixedValue] = " & .FixedValue.ToString(System.Globalization.CultureInfo.InvariantCulture) & ", "
+                GetSQL_Update_PricingQuantityBreak &= " [ValuePerUnit] = " & .ValuePerUnit.ToString(System.Globalization.CultureInfo.InvariantCulture) & " "
                 GetSQL_Update_PricingQuantityBreak &= " WHERE "
                 GetSQL_Update_PricingQuantityBreak &= " [ID] "
                 GetSQL_Update_PricingQuantityBreak &= " = "
