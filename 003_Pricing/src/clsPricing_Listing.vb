@@ -695,6 +695,8 @@ Public Class clsPricing_Listing
             colColumns.Add(New DataColumn("DateFrom", GetType(Date)))
             colColumns.Add(New DataColumn("DateTo", GetType(Date)))
             colColumns.Add(New DataColumn("ReviewDate", GetType(Date)))
+            colColumns.Add(New DataColumn("MaximumQty", GetType(Double)))
+            colColumns.Add(New DataColumn("MaximumQtyTypeText", GetType(String)))
             colColumns.Add(New DataColumn("FixedValue", GetType(Double)))
             colColumns.Add(New DataColumn("MinimumValue", GetType(Double)))
             colColumns.Add(New DataColumn("ID", GetType(Long)))
@@ -828,8 +830,8 @@ Public Class clsPricing_Listing
 
             tlbTable = .Tables(0)
             colColumns = tlbTable.Columns
-            colColumns.Add(New DataColumn("DateFrom", GetType(Date)))
-            colColumns.Add(New DataColumn("DateTo", GetType(Date)))
+            colColumns.Add(New DataColumn("QtyFromDesc", GetType(String)))
+            colColumns.Add(New DataColumn("QtyToDesc", GetType(String)))
             colColumns.Add(New DataColumn("FixedValue", GetType(Double)))
             colColumns.Add(New DataColumn("ValuePerUnit", GetType(Double)))
             colColumns.Add(New DataColumn("ID", GetType(Long)))
@@ -1177,7 +1179,7 @@ Public Class clsPricing_Listing
                 End If
 
 
-                If .NumField10 > 0 Then
+                If .NumField11 > 0 Then
 
                     cTableCode = typConnection.prmParameters.GetParamClass("PRICING_TABLE", CLng(.NumField11))
 
@@ -1207,7 +1209,7 @@ Public Class clsPricing_Listing
                     End If
                 End If
 
-                If .NumField11 > 0 Then
+                If .NumField12 > 0 Then
 
                     cTableCode = typConnection.prmParameters.GetParamClass("PRICING_TABLE", CLng(.NumField12))
 
@@ -1236,7 +1238,7 @@ Public Class clsPricing_Listing
 
                     End If
                 End If
-                If .NumField12 > 0 Then
+                If .NumField13 > 0 Then
 
                     cTableCode = typConnection.prmParameters.GetParamClass("PRICING_TABLE", CLng(.NumField13))
 
@@ -1570,25 +1572,53 @@ Public Class clsPricing_Listing
                 .Tables(0).Columns.Add("TableDesc3", GetType(String))
                 .Tables(0).Columns.Add("TableDesc4", GetType(String))
                 .Tables(0).Columns.Add("TableDesc5", GetType(String))
+                .Tables(0).Columns.Add("TableDesc6", GetType(String))
+                .Tables(0).Columns.Add("TableDesc7", GetType(String))
+                .Tables(0).Columns.Add("TableDesc8", GetType(String))
+                .Tables(0).Columns.Add("TableDesc9", GetType(String))
+                .Tables(0).Columns.Add("TableDesc10", GetType(String))
+                .Tables(0).Columns.Add("TableDesc11", GetType(String))
+                .Tables(0).Columns.Add("TableDesc12", GetType(String))
 
                 With .Tables(0).Columns
 
-                    .Add("[PricingCodeID]", GetType(Long))
+                    .Add("PricingCodeID", GetType(Long))
 
-                    .Add("[PricingTableTypeID_1]", GetType(Long))
-                    .Add("[PricingTableID_1]", GetType(Long))
+                    .Add("PricingTableTypeID_1", GetType(Long))
+                    .Add("PricingTableID_1", GetType(Long))
 
-                    .Add("[PricingTableTypeID_2]", GetType(Long))
-                    .Add("[PricingTableID_2]", GetType(Long))
+                    .Add("PricingTableTypeID_2", GetType(Long))
+                    .Add("PricingTableID_2", GetType(Long))
 
-                    .Add("[PricingTableTypeID_3]", GetType(Long))
-                    .Add("[PricingTableID_3]", GetType(Long))
+                    .Add("PricingTableTypeID_3", GetType(Long))
+                    .Add("PricingTableID_3", GetType(Long))
 
-                    .Add("[PricingTableTypeID_4]", GetType(Long))
-                    .Add("[PricingTableID_4]", GetType(Long))
+                    .Add("PricingTableTypeID_4", GetType(Long))
+                    .Add("PricingTableID_4", GetType(Long))
 
-                    .Add("[PricingTableTypeID_5]", GetType(Long))
-                    .Add("[PricingTableID_5]", GetType(Long))
+                    .Add("PricingTableTypeID_5", GetType(Long))
+                    .Add("PricingTableID_5", GetType(Long))
+
+                    .Add("PricingTableTypeID_6", GetType(Long))
+                    .Add("PricingTableID_6", GetType(Long))
+
+                    .Add("PricingTableTypeID_7", GetType(Long))
+                    .Add("PricingTableID_7", GetType(Long))
+
+                    .Add("PricingTableTypeID_8", GetType(Long))
+                    .Add("PricingTableID_8", GetType(Long))
+
+                    .Add("PricingTableTypeID_9", GetType(Long))
+                    .Add("PricingTableID_9", GetType(Long))
+
+                    .Add("PricingTableTypeID_10", GetType(Long))
+                    .Add("PricingTableID_10", GetType(Long))
+
+                    .Add("PricingTableTypeID_11", GetType(Long))
+                    .Add("PricingTableID_11", GetType(Long))
+
+                    .Add("PricingTableTypeID_12", GetType(Long))
+                    .Add("PricingTableID_12", GetType(Long))
 
                 End With
 
