@@ -7,7 +7,8 @@ Namespace Pricing
 Public Class clsProductPriceLevel
 
     ''' <summary>
-    ''' Builds a pivot with one row per ProductID, UOMID and EffectiveDate, and one column per price
+    ''' Builds a pivot with one row per ProductID and UOMID (EffectiveDate is the latest of its
+    ''' levels' dates), and one column per price
     ''' level named by that level's ID. On any exception Err_Handler is called and the text built so
     ''' far is returned, which is an empty string if the failure came before the SELECT started.
     ''' </summary>
@@ -24,7 +25,7 @@ Public Class clsProductPriceLevel
             GetSQL_ProductPriceLevels = " SELECT " & vbNewLine
             GetSQL_ProductPriceLevels &= "  ProductID " & vbNewLine
             GetSQL_ProductPriceLevels &= " ,UOMID " & vbNewLine
-            GetSQL_ProductPriceLevels &= " ,EffectiveDate " & vbNewLine
+            GetSQL_ProductPriceLevels &= " ,MAX(EffectiveDate) AS [EffectiveDate] " & vbNewLine
 
             For i As Integer = 0 To typPriceLevel.Length - 1
                 GetSQL_ProductPriceLevels &= "   , SUM([" & typPriceLevel(i).ID & "]) AS [" & typPriceLevel(i).ID & "] " & vbNewLine
@@ -49,9 +50,8 @@ Public Class clsProductPriceLevel
             GetSQL_ProductPriceLevels &= "   WHERE "
             GetSQL_ProductPriceLevels &= "       [EffectiveDate] <= " & sSQLdteEffectiveDate
             ' The correlated subquery keeps, for each product, UOM and level, only the row with
-            ' the latest EffectiveDate on or before the given date. A level whose latest date
-            ' differs from another level's still lands on its own output row, because the outer
-            ' query also groups by EffectiveDate.
+            ' the latest EffectiveDate on or before the given date. Levels last changed on
+            ' different dates still fold into one output row.
             GetSQL_ProductPriceLevels &= "       AND [ID] = (SELECT TOP 1 [ID] FROM [ProductPriceLevel] PPL_IN WHERE PPL_IN.ProductID = PPL.ProductID AND PPL_IN.UOMID = PPL.UOMID"
             GetSQL_ProductPriceLevels &= " AND PPL_IN.PriceLevelID = PPL.PriceLevelID AND [EffectiveDate] <= " & sSQLdteEffectiveDate & " ORDER BY EffectiveDate DESC) " & vbNewLine
             GetSQL_ProductPriceLevels &= "   GROUP BY " & vbNewLine
@@ -61,13 +61,9 @@ Public Class clsProductPriceLevel
             GetSQL_ProductPriceLevels &= "       ,PriceLevelID " & vbNewLine
             GetSQL_ProductPriceLevels &= " )" & vbNewLine
             GetSQL_ProductPriceLevels &= " AS [ProductPriceLevel] " & vbNewLine
-            ' Grouping by EffectiveDate means a product whose levels were last changed on
-            ' different dates comes back as several rows, each holding zeros for the levels it
-            ' lacks.
             GetSQL_ProductPriceLevels &= " GROUP BY " & vbNewLine
             GetSQL_ProductPriceLevels &= "  ProductID " & vbNewLine
             GetSQL_ProductPriceLevels &= " ,UOMID " & vbNewLine
-            GetSQL_ProductPriceLevels &= " ,EffectiveDate " & vbNewLine
         Catch ex As Exception
             typConnection.chlHandler.Err_Handler(System.Reflection.MethodBase.GetCurrentMethod.Name, ex, MsgBoxStyle.Critical)
         End Try
@@ -89,7 +85,7 @@ Public Class clsProductPriceLevel
             GetSQL_ProductGroupPriceLevels = " SELECT " & vbNewLine
             GetSQL_ProductGroupPriceLevels &= "  ProductGroupID " & vbNewLine
             GetSQL_ProductGroupPriceLevels &= " ,UOMID " & vbNewLine
-            GetSQL_ProductGroupPriceLevels &= " ,EffectiveDate " & vbNewLine
+            GetSQL_ProductGroupPriceLevels &= " ,MAX(EffectiveDate) AS [EffectiveDate] " & vbNewLine
 
             For i As Integer = 0 To typPriceLevel.Length - 1
                 GetSQL_ProductGroupPriceLevels &= "   , SUM([" & typPriceLevel(i).ID & "]) AS [" & typPriceLevel(i).ID & "] " & vbNewLine
@@ -123,7 +119,6 @@ Public Class clsProductPriceLevel
             GetSQL_ProductGroupPriceLevels &= " GROUP BY " & vbNewLine
             GetSQL_ProductGroupPriceLevels &= "  ProductGroupID " & vbNewLine
             GetSQL_ProductGroupPriceLevels &= " ,UOMID " & vbNewLine
-            GetSQL_ProductGroupPriceLevels &= " ,EffectiveDate " & vbNewLine
         Catch ex As Exception
             typConnection.chlHandler.Err_Handler(System.Reflection.MethodBase.GetCurrentMethod.Name, ex, MsgBoxStyle.Critical)
         End Try
@@ -160,7 +155,7 @@ Public Class clsProductPriceLevel
             GetSQL_InsertProductPriceLevel &= " ," & lUOMID
             GetSQL_InsertProductPriceLevel &= " ," & sEffectiveDate
             GetSQL_InsertProductPriceLevel &= " ," & lPriceLevelID
-            GetSQL_InsertProductPriceLevel &= " ," & decPrice
+            GetSQL_InsertProductPriceLevel &= " ," & decPrice.ToString(System.Globalization.CultureInfo.InvariantCulture)
             GetSQL_InsertProductPriceLevel &= " ,getdate() "
             GetSQL_InsertProductPriceLevel &= " ," & typConnection.chlHandler.UserID
             GetSQL_InsertProductPriceLevel &= " ) " & vbNewLine
@@ -186,7 +181,7 @@ Public Class clsProductPriceLevel
         Try
             GetSQL_UpdateProductPriceLevel &= " UPDATE [ProductPriceLevel] "
             GetSQL_UpdateProductPriceLevel &= " SET "
-            GetSQL_UpdateProductPriceLevel &= "  Price = " & decPrice
+            GetSQL_UpdateProductPriceLevel &= "  Price = " & decPrice.ToString(System.Globalization.CultureInfo.InvariantCulture)
             GetSQL_UpdateProductPriceLevel &= "  ,LastUpdated = getdate() "
             GetSQL_UpdateProductPriceLevel &= "  ,UserID = " & typConnection.chlHandler.UserID
             GetSQL_UpdateProductPriceLevel &= " WHERE "
@@ -230,7 +225,7 @@ Public Class clsProductPriceLevel
             GetSQL_InsertProductGroupPriceLevel &= " ," & lUOMID
             GetSQL_InsertProductGroupPriceLevel &= " ," & sEffectiveDate
             GetSQL_InsertProductGroupPriceLevel &= " ," & lPriceLevelID
-            GetSQL_InsertProductGroupPriceLevel &= " ," & decPrice
+            GetSQL_InsertProductGroupPriceLevel &= " ," & decPrice.ToString(System.Globalization.CultureInfo.InvariantCulture)
             GetSQL_InsertProductGroupPriceLevel &= " ,getdate() "
             GetSQL_InsertProductGroupPriceLevel &= " ," & typConnection.chlHandler.UserID
             GetSQL_InsertProductGroupPriceLevel &= " ) " & vbNewLine
@@ -252,7 +247,7 @@ Public Class clsProductPriceLevel
         Try
             GetSQL_UpdateProductGroupPriceLevel &= " UPDATE [ProductPriceLevel] "
             GetSQL_UpdateProductGroupPriceLevel &= " SET "
-            GetSQL_UpdateProductGroupPriceLevel &= "  Price = " & decPrice
+            GetSQL_UpdateProductGroupPriceLevel &= "  Price = " & decPrice.ToString(System.Globalization.CultureInfo.InvariantCulture)
             GetSQL_UpdateProductGroupPriceLevel &= "  ,LastUpdated = getdate() "
             GetSQL_UpdateProductGroupPriceLevel &= "  ,UserID = " & typConnection.chlHandler.UserID
             GetSQL_UpdateProductGroupPriceLevel &= " WHERE "
@@ -340,7 +335,7 @@ Public Class clsProductPriceLevel
         Try
             GetSQL_SaveProductStylePriceLevels &= " UPDATE [ProductPriceLevel] "
             GetSQL_SaveProductStylePriceLevels &= " SET "
-            GetSQL_SaveProductStylePriceLevels &= "  Price = " & decPrice
+            GetSQL_SaveProductStylePriceLevels &= "  Price = " & decPrice.ToString(System.Globalization.CultureInfo.InvariantCulture)
             GetSQL_SaveProductStylePriceLevels &= "  ,LastUpdated = getdate() "
             GetSQL_SaveProductStylePriceLevels &= "  ,UserID = " & typConnection.chlHandler.UserID
             GetSQL_SaveProductStylePriceLevels &= " FROM Product " & vbNewLine
@@ -369,7 +364,7 @@ Public Class clsProductPriceLevel
             GetSQL_SaveProductStylePriceLevels &= " ," & lUOMID & vbNewLine
             GetSQL_SaveProductStylePriceLevels &= " ," & sSQLFormatted_EffectiveDate & vbNewLine
             GetSQL_SaveProductStylePriceLevels &= " ," & lPriceLevelID & vbNewLine
-            GetSQL_SaveProductStylePriceLevels &= " ," & decPrice & vbNewLine
+            GetSQL_SaveProductStylePriceLevels &= " ," & decPrice.ToString(System.Globalization.CultureInfo.InvariantCulture) & vbNewLine
             GetSQL_SaveProductStylePriceLevels &= " ,getdate() " & vbNewLine
             GetSQL_SaveProductStylePriceLevels &= " ," & typConnection.chlHandler.UserID & vbNewLine
             GetSQL_SaveProductStylePriceLevels &= " FROM Product " & vbNewLine
