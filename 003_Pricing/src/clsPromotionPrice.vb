@@ -317,23 +317,23 @@ Public Class clsPromotionPrice
                 sReturn += ", " & .ProductID
                 sReturn += ", " & .ProductGroupID
                 sReturn += ", " & .ProductStyleID
-                sReturn += ", " & .Qty
+                sReturn += ", " & .Qty.ToString(System.Globalization.CultureInfo.InvariantCulture)
                 sReturn += ", " & .UOMID
                 sReturn += ", " & .LimitRepeatFlag
                 sReturn += ", " & .MaxRepeats
                 sReturn += ", " & .WarehouseID
                 sReturn += ", " & .PromotionTypeID
-                sReturn += ", " & .FreeQty
-                sReturn += ", " & .Discount
+                sReturn += ", " & .FreeQty.ToString(System.Globalization.CultureInfo.InvariantCulture)
+                sReturn += ", " & .Discount.ToString(System.Globalization.CultureInfo.InvariantCulture)
                 sReturn += ", " & .IsPercentageDiscount
                 sReturn += ", " & .SupplyAltProdGroupID
                 sReturn += ", " & .SupplyAltProductID
                 sReturn += ", " & .SupplyAltProductStyleID
                 sReturn += ", " & .SupplyAltUOMID
-                sReturn += ", " & .SupplyAltPrice
-                sReturn += ", " & .SupplyAltDiscount
+                sReturn += ", " & .SupplyAltPrice.ToString(System.Globalization.CultureInfo.InvariantCulture)
+                sReturn += ", " & .SupplyAltDiscount.ToString(System.Globalization.CultureInfo.InvariantCulture)
                 sReturn += ", " & .SupplyAltDiscountPercFlag
-                sReturn += ", " & .SupplyAltQty
+                sReturn += ", " & .SupplyAltQty.ToString(System.Globalization.CultureInfo.InvariantCulture)
                 sReturn += ", " & .SupplierInitiatedFlag
                 sReturn += ", " & .SupplierID
                 sReturn += ", " & .SupplierCreditClaimID
@@ -383,23 +383,23 @@ Public Class clsPromotionPrice
                 sReturn += ", [ProductID] = " & .ProductID
                 sReturn += ", [ProductGroupID] = " & .ProductGroupID
                 sReturn += ", [ProductStyleID] = " & .ProductStyleID
-                sReturn += ", [Qty] = " & .Qty
+                sReturn += ", [Qty] = " & .Qty.ToString(System.Globalization.CultureInfo.InvariantCulture)
                 sReturn += ", [UOMID] = " & .UOMID
                 sReturn += ", [LimitRepeatFlag] = " & .LimitRepeatFlag
                 sReturn += ", [MaxRepeats] = " & .MaxRepeats
                 sReturn += ", [WarehouseID] = " & .WarehouseID
                 sReturn += ", [PromotionTypeID] = " & .PromotionTypeID
-                sReturn += ", [FreeQty] = " & .FreeQty
-                sReturn += ", [Discount] = " & .Discount
+                sReturn += ", [FreeQty] = " & .FreeQty.ToString(System.Globalization.CultureInfo.InvariantCulture)
+                sReturn += ", [Discount] = " & .Discount.ToString(System.Globalization.CultureInfo.InvariantCulture)
                 sReturn += ", [IsPercentageDiscount] = " & .IsPercentageDiscount
                 sReturn += ", [SupplyAltProdGroupID] = " & .SupplyAltProdGroupID
                 sReturn += ", [SupplyAltProductID] = " & .SupplyAltProductID
                 sReturn += ", [SupplyAltProductStyleID] = " & .SupplyAltProductStyleID
                 sReturn += ", [SupplyAltUOMID] = " & .SupplyAltUOMID
-                sReturn += ", [SupplyAltPrice] = " & .SupplyAltPrice
-                sReturn += ", [SupplyAltDiscount] = " & .SupplyAltDiscount
+                sReturn += ", [SupplyAltPrice] = " & .SupplyAltPrice.ToString(System.Globalization.CultureInfo.InvariantCulture)
+                sReturn += ", [SupplyAltDiscount] = " & .SupplyAltDiscount.ToString(System.Globalization.CultureInfo.InvariantCulture)
                 sReturn += ", [SupplyAltDiscountPercFlag] = " & .SupplyAltDiscountPercFlag
-                sReturn += ", [SupplyAltQty] = " & .SupplyAltQty
+                sReturn += ", [SupplyAltQty] = " & .SupplyAltQty.ToString(System.Globalization.CultureInfo.InvariantCulture)
                 sReturn += ", [SupplierInitiatedFlag] = " & .SupplierInitiatedFlag
                 sReturn += ", [SupplierID] = " & .SupplierID
                 sReturn += ", [SupplierCreditClaimID] = " & .SupplierCreditClaimID
@@ -544,9 +544,7 @@ Public Class clsPromotionPrice
                 sReturn += " AND "
                 sReturn += " DeliveryRunExclude.ID IS NULL "
 
-                If sCondition <> "" Then
-                    sReturn += " AND "
-                End If
+                sReturn += " AND "
 
                 sReturn += " CustExclude.ID IS NULL "
 
@@ -631,7 +629,7 @@ Public Class clsPromotionPrice
             sSearchClause += " AND UOMID = " & typPromotionPrice.UOMID
             ' Qty is matched with plain equality on a double, so it must be stored exactly as
             ' given to count as the same.
-            sSearchClause += " AND Qty = " & typPromotionPrice.Qty
+            sSearchClause += " AND Qty = " & typPromotionPrice.Qty.ToString(System.Globalization.CultureInfo.InvariantCulture)
             sSearchClause += " AND WarehouseID = " & typPromotionPrice.WarehouseID
 
             ' A saved promotion leaves itself out of the search. An unsaved one with ID zero or
