@@ -219,9 +219,9 @@ Public Class clsPromotionPriceProduct
                     sSQL += ", " & CStr(.ProductID)
                     sSQL += ", " & CStr(.ProductGroupID)
                     sSQL += ", " & CStr(.UOMID)
-                    sSQL += ", " & CStr(.Multiplier)
+                    sSQL += ", " & .Multiplier.ToString(System.Globalization.CultureInfo.InvariantCulture)
                     sSQL += ", " & CStr(.MinOrderDays)
-                    sSQL += ", " & CStr(.Quantity)
+                    sSQL += ", " & .Quantity.ToString(System.Globalization.CultureInfo.InvariantCulture)
                     sSQL += ", " & CStr(.ProductStyleID)
                     sSQL += " ) "
                 End With
@@ -247,9 +247,9 @@ Public Class clsPromotionPriceProduct
                     sSQL += ", [ProductID] = " & CStr(.ProductID)
                     sSQL += ", [ProductGroupID] = " & CStr(.ProductGroupID)
                     sSQL += ", [UOMID] = " & CStr(.UOMID)
-                    sSQL += ", [Multiplier] = " & CStr(.Multiplier)
+                    sSQL += ", [Multiplier] = " & .Multiplier.ToString(System.Globalization.CultureInfo.InvariantCulture)
                     sSQL += ", [MinOrderDays] = " & CStr(.MinOrderDays)
-                    sSQL += ", [Quantity] = " & CStr(.Quantity)
+                    sSQL += ", [Quantity] = " & .Quantity.ToString(System.Globalization.CultureInfo.InvariantCulture)
                     sSQL += ", [ProductStyleID] = " & CStr(.ProductStyleID)
                     sSQL += " WHERE "
                     sSQL += " [ID] "
