@@ -363,7 +363,7 @@ Public Class clsRounding
             ' unchanged.
             lDigit = Val(sAmount.Substring(lStrLen - lDigitLen))
 
-            decDigit = InStrRev(sAmount, ".")
+            decDigit = InStrRev(sAmount, Globalization.CultureInfo.CurrentCulture.NumberFormat.NumberDecimalSeparator)
 
             If decDigit > 0 Then
                 ' The step is one unit of the last printed place: in "12.34" the point is at
@@ -383,16 +383,16 @@ Public Class clsRounding
                     Case enumRoundingDirection.Up
                         ' Up with a target at or below the digit carries into the next place.
                         ' Digit 4 to target 2 adds (10 + 2 - 4) = 8 steps, so 12.34 becomes 12.42.
-                        ' A target equal to the digit adds a full 10 steps, so 12.34 becomes
-                        ' 12.44.
+                        ' A target equal to the digit adds a full cycle of steps (10 for one
+                        ' digit), so 12.34 becomes 12.44.
                         If typRounding.NearestValue <= lDigit Then
                             ' Zero and negative amounts take the Else branch, which applies the
                             ' same step with the opposite sign.
                             If decAmount > 0 Then
-                                Rounding = decAmount + ((10 + (typRounding.NearestValue - lDigit)) * decDigit)
+                                Rounding = decAmount + ((CDec(10 ^ lDigitLen) + (typRounding.NearestValue - lDigit)) * decDigit)
 
                             Else
-                                Rounding = decAmount - ((10 + (typRounding.NearestValue - lDigit)) * decDigit)
+                                Rounding = decAmount - ((CDec(10 ^ lDigitLen) + (typRounding.NearestValue - lDigit)) * decDigit)
 
                             End If
 
@@ -411,13 +411,13 @@ Public Class clsRounding
                     Case enumRoundingDirection.Down
                         ' Down with a target at or above the digit borrows from the next place.
                         ' Digit 4 to target 9 subtracts (10 - 5) = 5 steps, so 12.34 becomes
-                        ' 12.29. An equal target subtracts a full 10 steps.
+                        ' 12.29. An equal target subtracts a full cycle of steps (10 for one digit).
                         If typRounding.NearestValue >= lDigit Then
                             If decAmount > 0 Then
-                                Rounding = decAmount - ((10 - (typRounding.NearestValue - lDigit)) * decDigit)
+                                Rounding = decAmount - ((CDec(10 ^ lDigitLen) - (typRounding.NearestValue - lDigit)) * decDigit)
 
                             Else
-                                Rounding = decAmount + ((10 - (typRounding.NearestValue - lDigit)) * decDigit)
+                                Rounding = decAmount + ((CDec(10 ^ lDigitLen) - (typRounding.NearestValue - lDigit)) * decDigit)
 
                             End If
 
