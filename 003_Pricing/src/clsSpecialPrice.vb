@@ -34,7 +34,7 @@ Class clsSpecialPrice
                 sCondition = sCondition & " [ProductID] = " & .ProductID
                 sCondition = sCondition & " AND [Active] = " & 1
                 sCondition = sCondition & " AND [UOMID] = " & .UOMID
-                If (.CustomerID > 0) Then sCondition = sCondition & " AND [CustomerID] = " & .CustomerID
+                If (.CustomerID > 0) Then sCondition = sCondition & " AND [CustomerID] = " & .CustomerID Else sCondition = sCondition & " AND [CustomerID] = 0"
             End With
 
             ' sCondition always holds the product clause at this point, so WHERE is always added.
@@ -232,7 +232,7 @@ Class clsSpecialPrice
                 GetSQL_Insert_SpecialPrice = GetSQL_Insert_SpecialPrice & "  " & .ProductID
                 GetSQL_Insert_SpecialPrice = GetSQL_Insert_SpecialPrice & ", " & .UOMID
                 GetSQL_Insert_SpecialPrice = GetSQL_Insert_SpecialPrice & ", " & .CustomerID
-                GetSQL_Insert_SpecialPrice = GetSQL_Insert_SpecialPrice & ", " & .Price
+                GetSQL_Insert_SpecialPrice = GetSQL_Insert_SpecialPrice & ", " & .Price.ToString(System.Globalization.CultureInfo.InvariantCulture)
                 ' Both dates go through Date2SQL, so their format is up to the connector.
                 GetSQL_Insert_SpecialPrice = GetSQL_Insert_SpecialPrice & ", " & typConnection.dbcConnector.Date2SQL(.StartDate)
                 GetSQL_Insert_SpecialPrice = GetSQL_Insert_SpecialPrice & ", " & typConnection.dbcConnector.Date2SQL(.EndDate)
@@ -266,7 +266,7 @@ Class clsSpecialPrice
                 GetSQL_Update_SpecialPrice = GetSQL_Update_SpecialPrice & "  [ProductID] = " & .ProductID
                 GetSQL_Update_SpecialPrice = GetSQL_Update_SpecialPrice & ", [UOMID] = " & .UOMID
                 GetSQL_Update_SpecialPrice = GetSQL_Update_SpecialPrice & ", [CustomerID] = " & .CustomerID
-                GetSQL_Update_SpecialPrice = GetSQL_Update_SpecialPrice & ", [Price] = " & .Price
+                GetSQL_Update_SpecialPrice = GetSQL_Update_SpecialPrice & ", [Price] = " & .Price.ToString(System.Globalization.CultureInfo.InvariantCulture)
                 GetSQL_Update_SpecialPrice = GetSQL_Update_SpecialPrice & ", [StartDate] = " & typConnection.dbcConnector.Date2SQL(.StartDate)
                 GetSQL_Update_SpecialPrice = GetSQL_Update_SpecialPrice & ", [EndDate] = " & typConnection.dbcConnector.Date2SQL(.EndDate)
                 GetSQL_Update_SpecialPrice = GetSQL_Update_SpecialPrice & ", [Active] = " & CInt(.Active)
@@ -305,7 +305,7 @@ Class clsSpecialPrice
                 GetSQL_Update_SpecialPrice_NonML = GetSQL_Update_SpecialPrice_NonML & "  [ProductID] = " & .ProductID
                 GetSQL_Update_SpecialPrice_NonML = GetSQL_Update_SpecialPrice_NonML & ", [UOMID] = " & .UOMID
                 GetSQL_Update_SpecialPrice_NonML = GetSQL_Update_SpecialPrice_NonML & ", [CustomerID] = " & .CustomerID
-                GetSQL_Update_SpecialPrice_NonML = GetSQL_Update_SpecialPrice_NonML & ", [Price] = " & .Price
+                GetSQL_Update_SpecialPrice_NonML = GetSQL_Update_SpecialPrice_NonML & ", [Price] = " & .Price.ToString(System.Globalization.CultureInfo.InvariantCulture)
                 GetSQL_Update_SpecialPrice_NonML = GetSQL_Update_SpecialPrice_NonML & ", [StartDate] = " & typConnection.dbcConnector.Date2SQL(.StartDate)
                 GetSQL_Update_SpecialPrice_NonML = GetSQL_Update_SpecialPrice_NonML & ", [EndDate] = " & typConnection.dbcConnector.Date2SQL(.EndDate)
                 GetSQL_Update_SpecialPrice_NonML = GetSQL_Update_SpecialPrice_NonML & ", [Active] = " & CInt(.Active)
@@ -551,8 +551,11 @@ Class clsSpecialPrice
                 GetSQL_SearchSpecialPricing &= " AND [EndDate] >= " & typConnection.dbcConnector.Date2SQL(.PricingDate.Date)
                 GetSQL_SearchSpecialPricing &= " AND [ProductID] = " & .ProductID
                 GetSQL_SearchSpecialPricing &= " AND [UOMID] = " & .UnitOfMeasureID
+                GetSQL_SearchSpecialPricing &= " AND [Active] = 1"
                 If .CustomerID > 0 Then
                     GetSQL_SearchSpecialPricing &= " AND [CustomerID] = " & .CustomerID
+                Else
+                    GetSQL_SearchSpecialPricing &= " AND [CustomerID] = 0"
                 End If
                 ' The second SELECT adds the all-customer price as a fallback in the same round
                 ' trip. It is only needed when a specific customer was asked for.
@@ -565,6 +568,7 @@ Class clsSpecialPrice
                     GetSQL_SearchSpecialPricing &= " AND [ProductID] = " & .ProductID
                     GetSQL_SearchSpecialPricing &= " AND [UOMID] = " & .UnitOfMeasureID
                     GetSQL_SearchSpecialPricing &= " AND [CustomerID] = 0 "
+                    GetSQL_SearchSpecialPricing &= " AND [Active] = 1"
                 End If
                 ' The descending order puts a customer's own row (CustomerID above 0) ahead of the
                 ' all-customer row (CustomerID 0). Rows(0) is therefore the customer price when
