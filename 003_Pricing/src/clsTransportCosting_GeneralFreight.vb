@@ -204,6 +204,8 @@ Public Class clsTransportCosting_GeneralFreight
 
                     oConsignment.SetLineQuoteValues()
 
+                    objPricingSearchContractorSpecificProductPricingCode.SearchQuantity = 1
+
                     'for weight based subcontractors, we get the cost per item, then multiplied them by their consolidted weight/volume
                     For Each oConsLine In oConsignment.ConsignmentLines
                         Dim oCommodity = clsCommodityFunction.GetChargeableCommodity(oConsLine.CommodityID, oConsLine._CommodityCode, _typConnection, typCommodityVariables)
@@ -502,6 +504,7 @@ Public Class clsTransportCosting_GeneralFreight
 
 
                     bWasABreak = False
+                    objPricingSearchManifoldLegCategoriesByShipCode.SearchQuantity = 1
 
                     ' Detection pass, as in the delivery costing: it finds whether any line's rate
                     ' is weight-based and adds nothing.
