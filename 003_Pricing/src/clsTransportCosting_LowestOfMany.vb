@@ -373,8 +373,8 @@ Public Class clsTransportCosting_LowestOfMany
 
     ''' <summary>
     ''' Unlike the sales-order overload, this search uses the pricing code from the
-    ''' CON_CHEAPEST_CARRIER_COST preference. It also matches on every table except contractor, zone
-    ''' and product.
+    ''' CON_CHEAPEST_CARRIER_COST preference when one is set, else the code given to the constructor.
+    ''' It also matches on every table except contractor, zone and product.
     ''' </summary>
     Private Function GetAllMatchingSubcontractors(ByRef typConsignment As DBStructure.cls_TMS_Consignment, ByRef lstSubcontractorID As List(Of Long)) As DBConnector.TrueFalseErrorType
         Dim terrOperationComplete As DBConnector.TrueFalseErrorType = DBConnector.TrueFalseErrorType.False  'Return value!!!
@@ -382,8 +382,10 @@ Public Class clsTransportCosting_LowestOfMany
         Try
             Dim lCarrierCostingCodeID As Long = 0   'The pricing code to do carrier selection with
             lCarrierCostingCodeID = Me._lPieceRatePricingCodeID   'default value is the code selected by the user
-            ' A value of zero or below returns Error_Found before any search is made.
-            lCarrierCostingCodeID = Val(_typCostingClientPref.GetValue("CON_CHEAPEST_CARRIER_COST", CType(1, DBStructure.clsDefaultValueVar.EnumReturnValue)))
+            ' A preference of zero or below keeps the user's code. A resulting code of zero or below
+            ' returns Error_Found before any search is made.
+            Dim lPreferenceCodeID As Long = CLng(Val(_typCostingClientPref.GetValue("CON_CHEAPEST_CARRIER_COST", CType(1, DBStructure.clsDefaultValueVar.EnumReturnValue))))
+            If lPreferenceCodeID > 0 Then lCarrierCostingCodeID = lPreferenceCodeID
             If lCarrierCostingCodeID <= 0 Then
                 terrOperationComplete = DBConnector.TrueFalseErrorType.Error
                 Exit Try
