@@ -74,7 +74,7 @@ Public Class clsTransportCosting_TripRate
 
             Dim dsData As DataSet = _typConnection.dbcConnector.GetDataSet(strSQL)
 
-            If _typConnection.dbcConnector.DatasetIsEmpty(dsData) <> DBConnector.TrueFalseErrorType.False Then Exit Try
+            If _typConnection.dbcConnector.DatasetIsEmpty(dsData) = DBConnector.TrueFalseErrorType.True Then Exit Try
 
             dsData = _typConnection.dbcConnector.GetDataSet(strSQL)
 
