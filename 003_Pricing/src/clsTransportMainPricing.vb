@@ -13,13 +13,13 @@ Public Class clsTransportMainPricing
     Private _lMainPricingCodeID As Long
 
     ''' <summary>
-    ''' These fields are shared across all instances and connections. The consignment defaults and
-    ''' tax values load once, on the first RoundExtraCharges call, and are not read again.
+    ''' These fields belong to each instance and its connection. The consignment defaults and
+    ''' tax values load once per instance, on the first RoundExtraCharges call, and are not read again.
     ''' </summary>
-    Private Shared _typConsignmentDefaults As DBStructure.clsDefaultValueVar
-    Private Shared _typPricingDefaults As DBStructure.clsDefaultValueVar
-    Private Shared _lDefaultTaxID As Long
-    Private Shared _decDefaultTaxRate As Decimal
+    Private _typConsignmentDefaults As DBStructure.clsDefaultValueVar
+    Private _typPricingDefaults As DBStructure.clsDefaultValueVar
+    Private _lDefaultTaxID As Long
+    Private _decDefaultTaxRate As Decimal
     Private _typConnection As clsConnectionVars
 
     Public Sub New(typConnection As clsConnectionVars)
@@ -36,8 +36,7 @@ Public Class clsTransportMainPricing
                 _eMasterPricingInUse = clsPricingCode.GetPricingCodeInternalEnum(_typConnection, _lMainPricingCodeID)
             End If
 
-            ' Every new instance reassigns the shared pricing defaults, so the last one built
-            ' wins.
+            ' Each instance loads the pricing defaults for its own connection.
             _typPricingDefaults = New clsDefaultValueVar(_typConnection, "PRICING")
 
         Catch ex As Exception
