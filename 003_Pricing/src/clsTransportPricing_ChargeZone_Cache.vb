@@ -10,6 +10,8 @@ Namespace Pricing
 
         Private Shared _dtsChargeZone As DataSet = New DataSet
         Private Shared _dtsPickupDeliveryArea As DataSet = New DataSet
+        Private Shared ReadOnly _objChargeZoneLock As New Object
+        Private Shared ReadOnly _objPickupDeliveryAreaLock As New Object
         ''' <summary>
         ''' Starts True so that the first lookup loads both tables.
         ''' </summary>
@@ -42,7 +44,7 @@ Namespace Pricing
 
                 If EnsureDataIsLoaded(typConnection) = False Then Exit Function
 
-                SyncLock _dtsChargeZone
+                SyncLock _objChargeZoneLock
                     Dim dvw As DataView
                     dvw = _dtsChargeZone.Tables(0).DefaultView
 
@@ -93,7 +95,7 @@ Namespace Pricing
                     GetChargeZoneByArea = GetChargeZone(a2aClsVb.ChargeZoneID, typConnection)
                 Else
                     Dim sFilterCondition As String = ""
-                    SyncLock _dtsPickupDeliveryArea
+                    SyncLock _objPickupDeliveryAreaLock
                         Dim dvw As DataView
                         dvw = _dtsPickupDeliveryArea.Tables(0).DefaultView
 
@@ -140,7 +142,7 @@ Namespace Pricing
                 ' empty object.
                 sSQL &= " WHERE CZ.Active = " & 1
 
-                SyncLock _dtsChargeZone
+                SyncLock _objChargeZoneLock
                     _dtsChargeZone = typConnection.dbcConnector.GetDataSet(sSQL)
                 End SyncLock
 
@@ -150,7 +152,7 @@ Namespace Pricing
                 sSQL &= " FROM [PickupDeliveryArea] PDA "
                 sSQL &= " WHERE PDA.Active = " & 1
 
-                SyncLock _dtsPickupDeliveryArea
+                SyncLock _objPickupDeliveryAreaLock
                     _dtsPickupDeliveryArea = typConnection.dbcConnector.GetDataSet(sSQL)
                 End SyncLock
 
@@ -167,11 +169,12 @@ Namespace Pricing
                 If _bResetOnNextCall OrElse
                         _dtsChargeZone.Tables.Count = 0 OrElse
                         _dtsPickupDeliveryArea.Tables.Count = 0 Then
+                    ' The flag is cleared before loading, so a Reset made during the load
+                    ' causes another load. LoadData handles its own errors, so the flag is
+                    ' cleared even when loading failed.
+                    _bResetOnNextCall = False
                     LoadData(typConnection)
                 End If
-                ' LoadData handles its own errors, so the flag is cleared even when loading
-                ' failed.
-                _bResetOnNextCall = False
                 EnsureDataIsLoaded = True
             Catch ex As Exception
                 typConnection.chlHandler.Err_Handler(System.Reflection.MethodInfo.GetCurrentMethod.Name, ex, MsgBoxStyle.Critical)
