@@ -6,6 +6,7 @@ Namespace Pricing
 
         Private Shared _dtsDataset As DataSet = New DataSet
         Private Shared _bResetOnNextCall As Boolean = True
+        Private Shared ReadOnly _objLock As Object = New Object
 
         Public Shared Sub Reset()
             _bResetOnNextCall = True
@@ -21,7 +22,7 @@ Namespace Pricing
 
                 If EnsureDataIsLoaded(typConnection) = False Then Exit Function
 
-                SyncLock _dtsDataset
+                SyncLock _objLock
                     Dim dvw As DataView
                     dvw = _dtsDataset.Tables(0).DefaultView
 
@@ -42,7 +43,7 @@ Namespace Pricing
 
                 If EnsureDataIsLoaded(typConnection) = False Then Exit Function
 
-                SyncLock _dtsDataset
+                SyncLock _objLock
                     Dim dvw As DataView
                     dvw = _dtsDataset.Tables(0).DefaultView
                     dvw.RowFilter = "ID = " & lExtraChargeID.ToString
@@ -63,13 +64,15 @@ Namespace Pricing
                 ' Unlike the charge zone cache, a dataset with no tables does not trigger a reload
                 ' here. Only the flag or Nothing does.
                 If _bResetOnNextCall OrElse _dtsDataset Is Nothing Then
-                    SyncLock _dtsDataset
+                    ' The flag is cleared before loading, so a Reset made during the load
+                    ' causes another load.
+                    _bResetOnNextCall = False
+                    SyncLock _objLock
                         ' No Active filter, so inactive extra charges are cached and can be
                         ' returned.
                         _dtsDataset = typConnection.dbcConnector.GetDataSet("SELECT * FROM [ExtraCharge]")
                     End SyncLock
                 End If
-                _bResetOnNextCall = False
                 EnsureDataIsLoaded = True
             Catch ex As Exception
                 typConnection.chlHandler.Err_Handler(System.Reflection.MethodInfo.GetCurrentMethod.Name, ex, MsgBoxStyle.Critical)
