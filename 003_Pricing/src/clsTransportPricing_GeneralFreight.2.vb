@@ -57,7 +57,7 @@ Partial Public Class clsTransportPricing_GeneralFreight
                 strSQL &= " AND TMS_ManifestLine.ManifestType = " & 2 & ")"
             Else
                 strSQL &= " AND TMS_ManifestLine.ManifestType = " & 3
-                strSQL &= " AND TMS_ManifestLine.LineStatusID <> " & DBStructure.clsParamVar.GetID(_typConnection, "TRACKING_STATUS", 10) & ")"
+                strSQL &= " AND TMS_ManifestLine.LineStatusID <> " & DBStructure.clsParamVar.GetID(_typConnection, "MANIFEST_STATUS", 10) & ")"
             End If
             ' The consignment itself is left out here because it is added to the group separately,
             ' further down.
