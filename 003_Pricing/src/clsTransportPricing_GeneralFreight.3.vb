@@ -80,7 +80,7 @@ Partial Public Class clsTransportPricing_GeneralFreight : Implements IConsignmen
                             If typExtra._ChargeCode = "FL" Then
                                 'Calculate the total for a pickup depot
 
-                                If typExtra.Total <> 0 Then
+                                If typExtra.Total <> 0 AndAlso decTotalOfConsignments <> 0 Then
                                     ' Each pickup-depot consignment gets fuel levy in proportion
                                     ' to its share of the lines total, e.g. levy 30 with subtotal
                                     ' 200 of 600 gives 30 * (200 / 600) = 10 before rounding. The
