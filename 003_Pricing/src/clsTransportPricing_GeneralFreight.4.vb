@@ -543,6 +543,8 @@ Implements IConsignmentPricingInterface
                 Else
                   If (decPrice >= pSearch.MinimumValue) Then
                     'nothing to do here... price and minmium all good
+                  Else
+                    decPrice = pSearch.MinimumValue
                   End If
                 End If
 
