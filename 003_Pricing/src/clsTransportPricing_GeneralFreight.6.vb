@@ -130,8 +130,8 @@ Partial Public Class clsTransportPricing_GeneralFreight
                                 'Describe the missing volume / weight if both are 0
                                 conLine.CalcDescription.AppendLine($"Metric details missing.")
                             End If
-                            ' typConsignment.CubicWeight is only added to in this method and never
-                            ' reset, so it must start from the value the caller expects.
+                            ' typConsignment.CubicWeight is never reset in this method, so it must
+                            ' start from the value the caller expects.
                             typConsignment.CubicWeight += CDbl(conLine.CubicWeight)
                             dtWeightTotal += charge.ChargedWeight
                             dtVolumeTotal += conLine.Metrics.Cubic
@@ -416,6 +416,8 @@ Partial Public Class clsTransportPricing_GeneralFreight
                                             If _prcCode Is typMainPricingCode Then
                                                 conLine.CommodityDetailDesc.AppendLine($"Weight {FormQty(CDec(conLine.Metrics.Weight))} {_sCubicUOM}s")
                                                 intConvUnit = GetCubicConversionUnit(typConsignment, intLine, typMainPricingCode)
+                                                'Take out the line weight added in the first part before it is set again below
+                                                typConsignment.CubicWeight -= CDbl(conLine.CubicWeight)
                                                 If conLine.Metrics.Cubic = 0 Then
                                                     decCollectionQtyBreakItem = CDec(conLine.Metrics.Weight)
                                                     If _typPricingDefaultVar.GetValue_DefaultValue("ALWAYS_POPULATE_CUBIC_WEIGHT") = clsYesNoVar.Yes(_typConnection) Then
@@ -444,8 +446,11 @@ Partial Public Class clsTransportPricing_GeneralFreight
                                                 End If
                                             Else
                                                 'for associated pricing codes only
-                                                If conLine.Metrics.Cubic = 0 Or (conLine.Metrics.Cubic * intConvUnit) > conLine.Metrics.Weight Then
+                                                intConvUnit = GetCubicConversionUnit(typConsignment, intLine, typMainPricingCode)
+                                                If conLine.Metrics.Cubic = 0 Or (conLine.Metrics.Cubic * intConvUnit) <= conLine.Metrics.Weight Then
                                                     decCollectionQtyBreakItem = CDec(conLine.Metrics.Weight)
+                                                Else
+                                                    decCollectionQtyBreakItem = CDec(conLine.Metrics.Cubic * intConvUnit)
                                                 End If
                                                 ' Only this associated-code path converts the item
                                                 ' weight to tonnes here.
@@ -662,7 +667,7 @@ Partial Public Class clsTransportPricing_GeneralFreight
                                                         If .OverrideSubTotal = YesNoType.No And ._ChargeOverrideSubtotal = YesNoType.No Then
                                                             'Fixed Portion
                                                             If dtWeightTotal > 0 And prcSearch.FixedValue > 0 Then
-                                                                decFixedAmtPortion = CDec(prcSearch.FixedValue * (typLineCharge.ChargedWeight / dtWeightTotal))
+                                                                decFixedAmtPortion = CDec(prcSearch.FixedValue * (typLineCharge.ChargedWeight / If(_bUseTonnesForWeightCalculation, 1000D, 1D) / dtWeightTotal))
                                                             End If
 
                                                             Dim decMinAmtLoss As Decimal = 0
@@ -677,7 +682,7 @@ Partial Public Class clsTransportPricing_GeneralFreight
                                                                     decMinAmtLoss = CDec(dtWeightTotal * prcSearch.VariableValue + prcSearch.FixedValue - prcSearch.MinimumValue)
                                                                 End If
                                                                 If dtWeightTotal > 0 Then
-                                                                    decMinimumAmtPortion = decMinAmtLoss * (typLineCharge.ChargedWeight / dtWeightTotal)
+                                                                    decMinimumAmtPortion = decMinAmtLoss * (typLineCharge.ChargedWeight / If(_bUseTonnesForWeightCalculation, 1000D, 1D) / dtWeightTotal)
                                                                 End If
                                                             End If
 
