@@ -196,7 +196,7 @@ Partial Public Class clsTransportPricing_GeneralFreight
                     ' A break ending at or below the units already charged adds nothing, since
                     ' those units were priced on earlier lines.
                     If typQtyBreak.QtyTo - 1 > decCumulativeQtyBefore Then
-                        If typQtyBreak.QtyFrom = 0 Then
+                        If typQtyBreak.QtyFrom = 0 AndAlso decCumulativeQtyBefore = 0 Then
                             'if e.g. QtyFrom 0 QtyTo 10, the line contains all units 1, 2 ... 
                             decCumulativeQty = (typQtyBreak.QtyTo - typQtyBreak.QtyFrom) - 1
                         Else
