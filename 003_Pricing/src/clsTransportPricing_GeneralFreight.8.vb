@@ -340,9 +340,9 @@ Namespace Pricing
 
                                         Case enumConOverallPricingMethod.ByConsignmentProduct
 
-                                            ' This branch has no tonne conversion, so decQty stays
-                                            ' in the recorded weight unit even when tonnes are
-                                            ' configured.
+                                            ' The tonne conversion comes after
+                                            ' DescribeCubicConversion, so the description is given
+                                            ' the unconverted figure.
                                             If GetOverallWeightType(typConsignment, typMainPricingCode, typWorkLine.CommodityID) = enumOverallWeightCalulationType.ByCubicWeight Then
 
                                                 decQty = CDec(typWorkLine.Metrics.Cubic * decCubeConversion)
@@ -367,6 +367,10 @@ Namespace Pricing
                                                                         decCubeConversion, _
                                                                         CDec(typWorkLine.Metrics.Cubic), _
                                                                         decQty, _sCubicUOM, _typConnection)
+                                            End If
+
+                                            If _bUseTonnesForWeightCalculation Then
+                                                decQty /= 1000
                                             End If
 
                                         Case enumConOverallPricingMethod.ByConsignmentProductThenLine
@@ -565,14 +569,15 @@ Namespace Pricing
                                     Or _eOverallMethod = enumConOverallPricingMethod.ByConsignmentProductThenLine Then
 
                                         ' For the two product methods, a positive earlier quantity
-                                        ' replaces the capped figure worked out above. It does not
-                                        ' reduce the cap. The result is decQty minus the earlier
-                                        ' quantity, floored at zero. Example: decQty 30 with 20
-                                        ' already priced gives 10.
+                                        ' reduces the cap. The line is priced on no more than the
+                                        ' maximum less the earlier quantity, floored at zero.
+                                        ' Example: maximum 30 with 20 already priced caps at 10.
                                         decPreviousFixed = CType(clsTransportPricingCommon.GetPreviousProductValue(typConsignment, typWorkLine.CommodityID, lConLineNo, _
                                                                                           _typCommodityVar, clsTransportPricingCommon.eGetPreviousType.QtyAmount, _typConnection), Decimal)
                                         If decPreviousFixed > 0 Then
-                                            decCappedQty = decQty - decPreviousFixed
+                                            If decCappedQty > CDec(typPricingSearch.MaximumQty) - decPreviousFixed Then
+                                                decCappedQty = CDec(typPricingSearch.MaximumQty) - decPreviousFixed
+                                            End If
                                             If decCappedQty < 0 Then
                                                 decCappedQty = 0
                                             End If
