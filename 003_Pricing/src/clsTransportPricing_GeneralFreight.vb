@@ -269,6 +269,7 @@ Namespace Pricing
 
                     GetSenderReceiverDefault(typConsignmentCloned)
 
+                    Dim decWeightPriceOfCodes As Decimal = 0
                     For Each typPrcCode In _lstMainPricingCodes
 
 
@@ -280,7 +281,7 @@ Namespace Pricing
 
                             glConsignmentLinesCloned = New List(Of cls_TMS_ConsignmentLine)
 
-                            For Each typConsLine In glConsignmentLines
+                            For Each typConsLine In glPricingLines
 
                                 glConsignmentLinesCloned.Add(CType(typConsLine.Clone, cls_TMS_ConsignmentLine))
                                 glConsignmentLinesCloned(glConsignmentLinesCloned.Count - 1).CalcDescription.Clear()
@@ -309,6 +310,7 @@ Namespace Pricing
                                 CalculatePalletCharges(typLineChargeDetail, typConsignmentCloned, sProjectedResult, typPrcCode)
 
                                 CalculateWeightCharges(typConsignmentCloned, sProjectedResult, typLineChargeDetail, typPrcCode)
+                                decWeightPriceOfCodes += _typCalc.TotalWeightPrice
 
                             End If
 
@@ -340,6 +342,7 @@ Namespace Pricing
 
 
                     If _lstMainPricingCodes.Count > 1 Then
+                        _typCalc.TotalWeightPrice = decWeightPriceOfCodes
                         Dim decChargeQuantity As Decimal
 
                         ' Merge of per-code results: line totals are summed, the charge quantity
@@ -347,16 +350,16 @@ Namespace Pricing
                         ' that average. Example: two codes each giving quantity 10, with totals 50
                         ' and 30, produce quantity 10, total 80 and rate 8. One code failing on a
                         ' line marks both the line and the consignment as not priced.
-                        For iCount As Integer = 0 To glConsignmentLines.Count - 1
+                        For iCount As Integer = 0 To glPricingLines.Count - 1
                             Dim decQty As Decimal = 0
                             Dim dblLineTotal As Decimal = 0
                             Dim bFirstRun As Boolean = True
-                            Dim typSummaryLine As cls_TMS_ConsignmentLine = glConsignmentLines.Item(iCount)
+                            Dim typSummaryLine As cls_TMS_ConsignmentLine = glPricingLines.Item(iCount)
                             typSummaryLine.PricedOK = YesNoType.Yes
 
                             For Each lKey As Long In glPricingResults.Keys
                                 ' Results are matched by position, so each code's list must have
-                                ' the same count and order as glConsignmentLines. The cloning loop
+                                ' the same count and order as glPricingLines. The cloning loop
                                 ' above gives each code exactly that.
                                 Dim lineResult As cls_TMS_ConsignmentLine = glPricingResults(lKey).Item(iCount)
                                 decQty += lineResult.ChargeQuantity
