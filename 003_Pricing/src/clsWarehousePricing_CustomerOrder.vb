@@ -145,14 +145,14 @@ Public Class clsWarehousePricing_CustomerOrder
 
                             typLine.LineTotal = 0
                             For Each typKitComponent As cls_CustomerOrderLine In lstPriceKitComponentLines
-                                typLine._ChargeUOMType = clsCommonFunctions.GetUOMType(_typConnection, typLine.ChargingUOMID)
+                                typLine._ChargeUOMType = clsCommonFunctions.GetUOMType(_typConnection, typKitComponent.ChargingUOMID)
                                 If bTypePricing Then
                                     typPricingSearch = New cls_PricingSearch
                                 Else
                                     typCurrencyDefault = clsPrincipalDefault.GetPrincipalDefault(typCustomerOrder.PrincipalID, typCustomerOrder.WarehouseID, typKitComponent._ProductGroupID, _typConnection)
-                                    If typLine.ChargingUOMID = 0 And typCurrencyDefault.ID > 0 AndAlso typCurrencyDefault.CustOrderChargingUOM > 0 Then
-                                        typLine.ChargingUOMID = typCurrencyDefault.CustOrderChargingUOM
-                                        typLine._ChargeUOMType = clsCommonFunctions.GetUOMType(_typConnection, typLine.ChargingUOMID)
+                                    If typKitComponent.ChargingUOMID = 0 And typCurrencyDefault.ID > 0 AndAlso typCurrencyDefault.CustOrderChargingUOM > 0 Then
+                                        typKitComponent.ChargingUOMID = typCurrencyDefault.CustOrderChargingUOM
+                                        typLine._ChargeUOMType = clsCommonFunctions.GetUOMType(_typConnection, typKitComponent.ChargingUOMID)
                                     End If
                                     Select Case typLine._ChargeUOMType
                                         Case eUOMType.Volume
@@ -185,6 +185,7 @@ Public Class clsWarehousePricing_CustomerOrder
                                     typPricingSearch = typPricing.AssignValuesToPricingCode(typCustomerOrder, iCounter)
                                     typPricing.SetPricingTableID(enumPricingTableType.Product, typKitComponent.productid)
                                     typPricing.SetPricingTableID(enumPricingTableType.ProductGroup, typKitComponent._ProductGroupID)
+                                    typPricing.SetPricingTableID(enumPricingTableType.UnitOfMeasure, typKitComponent.ChargingUOMID)
                                     typPricingSearch.SearchQuantity = typLine.ChargeQuantity
                                     typPricing.AssignToPricingSearch(typPricingSearch, typCustomerOrder.OrderDate)
                                     eTrueFalseError = typPricing.SearchPricingValues(typPricingSearch)
@@ -197,9 +198,9 @@ Public Class clsWarehousePricing_CustomerOrder
                                 typLine.UnitCost = typPricingSearch.VariableValue
                                 typLine.ChargeRate = typPricingSearch.VariableValue
                                 ' Each component's charge is added onto the kit line, which is
-                                ' zeroed before the loop. The minimum check below compares the
-                                ' running total after every component, not only after the last
-                                ' one.
+                                ' zeroed before the loop. The document-wide minimum check below
+                                ' compares the running total after every component; the line's
+                                ' own minimum is applied only after the last one.
                                 typLine.LineTotal += typLine.ChargeQuantity * typPricingSearch.VariableValue
                                 ' When the minimum applies to the whole document, a line below its
                                 ' own minimum is not raised here. Only the largest minimum seen so
@@ -211,7 +212,7 @@ Public Class clsWarehousePricing_CustomerOrder
                                         decMinChargeTotal = typPricingSearch.MinimumValue
                                         iMinChargeIndex = iCounter
                                     End If
-                                ElseIf typLine.LineTotal < typPricingSearch.MinimumValue And Not _bApplyMinToWhole Then
+                                ElseIf typLine.LineTotal < typPricingSearch.MinimumValue And Not _bApplyMinToWhole AndAlso typKitComponent Is lstPriceKitComponentLines(lstPriceKitComponentLines.Count - 1) Then
                                     typLine.LineTotal = typPricingSearch.MinimumValue
                                 End If
                                 typLine.LineTotal = gcmlFunction.GetValue(_typConnection.mlpProcessor.FormatNumber(typLine.LineTotal, "Currency"))
@@ -290,11 +291,8 @@ Public Class clsWarehousePricing_CustomerOrder
                                 If eTrueFalseError <> TrueFalseErrorType.True Then
                                     ' With DO_NOT_REQUIRE_LINES_CALC set, a line with no charging
                                     ' method does not fail the order. A failed search on such a
-                                    ' line sets the result to True, even if an earlier line had
-                                    ' set it to False.
-                                    If _typCustomerOrderDefaults.GetValue_DefaultValue("DO_NOT_REQUIRE_LINES_CALC") = clsYesNoVar.Yes(_typConnection) AndAlso typLine.ChargingMethodID = 0 Then
-                                        bSuccessful = True
-                                    Else
+                                    ' line leaves the result as earlier lines set it.
+                                    If Not (_typCustomerOrderDefaults.GetValue_DefaultValue("DO_NOT_REQUIRE_LINES_CALC") = clsYesNoVar.Yes(_typConnection) AndAlso typLine.ChargingMethodID = 0) Then
                                         bSuccessful = False
                                     End If
                                 End If
@@ -436,9 +434,14 @@ Public Class clsWarehousePricing_CustomerOrder
                     decTotalExtraCharges += typExtraCharge.ChargeTotal
                     typExtraCharge = Nothing
                 Next
-                ' The fuel levy is added after decTotalExtraCharges has been summed, so it is
-                ' counted neither in TotalExtraCharges nor in the tax below.
+                ' The fuel levy is added after the other charges have been priced, and the extra
+                ' charges are summed again so it counts in TotalExtraCharges and the tax below.
+                typCustomerOrder.SubTotal = decLineTotal
                 AddFuelLevyExtraCharge(typCustomerOrder)
+                decTotalExtraCharges = 0
+                For Each typExtraCharge As cls_CustomerOrderExtraCharges In typCustomerOrder.CustomerOrderExtraCharges
+                    decTotalExtraCharges += typExtraCharge.ChargeTotal
+                Next
 
                 Dim typCustomerOrderToSet As cls_CustomerOrder = typCustomerOrder
                 decTaxTotal = (decLineTotal + decTotalExtraCharges) * (_decTaxRate / 100)
