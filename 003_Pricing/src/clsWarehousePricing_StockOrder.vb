@@ -373,6 +373,7 @@ Public Class clsWarehousePricing_StockOrder
 
                         End If
                         typNextPricing.SetPricingTableSearchSetting(enumPricingEffectiveSearchSettings)
+                        bIsFirstCharge = False
 
                         'Calc other charge line.
                     Else
@@ -392,9 +393,14 @@ Public Class clsWarehousePricing_StockOrder
 
             Next
 
-            ' The fuel levy is added after the extra charges have been summed, so its amount is
-            ' not part of TotalExtraCharges or the tax worked out below.
+            ' The fuel levy is added after the other extra charges have been priced, and the extra
+            ' charges are summed again so it counts in TotalExtraCharges and the tax worked out below.
+            typStockOrder.SubTotal = decSubTotal
             AddFuelLevyExtraCharge(typStockOrder)
+            decTotalExtraCharges = 0
+            For Each typExtraCharges As cls_StockOrderExtraCharges In typStockOrder.StockOrderExtraCharges
+                decTotalExtraCharges += typExtraCharges.ChargeTotal
+            Next
 
             With typStockOrder
                 ' Tax is a percentage worked out on the unrounded sum. For example, (100 + 20) at
