@@ -69,6 +69,7 @@ Public Class frmCustomerProductCost
                 btnSave.Visible = False
 
                 If grdProductCost.TableStyles.Count() > 0 Then
+                    grdProductCost.TableStyles.Clear()
                     SetTableStyle()
                     ResizeGrid(grdProductCost, grdProductCost.ColIndex("ProductDesc"), 100)
                 End If
@@ -151,7 +152,7 @@ Public Class frmCustomerProductCost
             ' CostPrice is the only editable column.
             SetGridCol(txtCostPrice, "CostPrice", "Customer Cost", 80, grdProductCost, HorizontalAlignment.Right, "", 1)
             txtCostPrice.Format = _typConnection.chlHandler.Language.Formats("Decimal")
-            txtCostPrice.ReadOnly = False
+            txtCostPrice.ReadOnly = _bEnquiry
             SetGridCol(txtProductCost, "ProductCost", "Product Cost", 70, grdProductCost, HorizontalAlignment.Right, "", 1)
             txtProductCost.Format = _typConnection.chlHandler.Language.Formats("Decimal")
             txtProductCost.ReadOnly = True
@@ -257,8 +258,8 @@ Public Class frmCustomerProductCost
                     End If
 
                     frmProgress.ProgressBarValue = i + 1
-                    ' Lets the progress bar repaint between statements.
-                    System.Windows.Forms.Application.DoEvents()
+                    ' Lets the progress bar repaint between statements without processing other input.
+                    frmProgress.Refresh()
                 End If
             Next
 
@@ -496,9 +497,8 @@ Public Class frmCustomerProductCost
         Try
             Dim bCantEdit As Boolean
 
-            ' Row indexes at or past the loaded count (for example a new-row line) cannot be
-            ' edited.
-            bCantEdit = (grdProductCost.CurrentRowIndex >= _lMaxRows)
+            ' In enquiry mode, and on row indexes at or past the loaded count (for example a new-row line), the cost cannot be edited.
+            bCantEdit = _bEnquiry OrElse (grdProductCost.CurrentRowIndex >= _lMaxRows)
             grdProductCost.TableStyles(0).GridColumnStyles(grdProductCost.ColIndex("CostPrice")).ReadOnly = bCantEdit
         Catch ex As Exception
             _typConnection.chlHandler.Err_Handler(System.Reflection.MethodInfo.GetCurrentMethod.Name, ex, MsgBoxStyle.Critical)
@@ -825,14 +825,14 @@ Public Class frmCustomerProductCost
             Dim typRounding As cls_Rounding
 
             If chkRounding.Checked Then
-                strAmount = decAmount.ToString()
+                strAmount = decAmount.ToString(System.Globalization.CultureInfo.InvariantCulture)
 
                 lStringLength = strAmount.Length()
                 iLastDigit = Val(strAmount.Substring(lStringLength - 1))
 
-                ' The separator is searched for as "."; decimal ToString follows the current
-                ' culture, so where a comma is written no point is found and the step stays 1.
-                iInStrRev = InStrRev(decAmount.ToString(), ".")
+                ' The separator is searched for as "."; the amount is written with the invariant
+                ' culture, so the point is found whatever the system separator is.
+                iInStrRev = InStrRev(strAmount, ".")
 
                 If iInStrRev > 0 Then
                     ' The step is one unit in the last printed place. Example: "12.347" has length
