@@ -156,14 +156,14 @@ Public Class frmEffectiveDate_Listbox
                 ' Column 0 is DateFrom because SetTableStyle adds it first. A row whose first cell
                 ' is not a date is ignored, and the dialog stays open.
                 If IsDate(.Item(.CurrentRowIndex, 0)) Then
-                    ' Selected is set just before Close so the caller can tell a real pick from
-                    ' Exit or the close box.
-                    _bSelected = True
                     ' DateFrom, DateTo and ID are found by mapping name, so they must match both
                     ' the column styles and the columns of the loaded table.
                     _dteSelectedDate = .Item(.CurrentRowIndex, .ColIndex("DateFrom"))
                     _dteSelectedEndDate = .Item(.CurrentRowIndex, .ColIndex("DateTo"))
                     _lSelectedID = .Item(.CurrentRowIndex, .ColIndex("ID"))
+                    ' Selected is set just before Close so the caller can tell a real pick from
+                    ' Exit or the close box.
+                    _bSelected = True
                     Me.Close()
                 End If
             End With
