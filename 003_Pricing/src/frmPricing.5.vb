@@ -286,6 +286,7 @@ Partial Public Class frmPricing
                 RateSearch(True)
             End If
 
+            fBrowse.Dispose()
             fBrowse = Nothing
 
         Catch ex As Exception
@@ -393,6 +394,7 @@ Partial Public Class frmPricing
                                 _typConnection.dbcConnector.RollbackTransaction()
                             End If
                             _typConnection.chlHandler.Err_Handler(Reflection.MethodBase.GetCurrentMethod.Name, ex)
+                            SavePricing = False
                         End Try
 
                         ' With no snapshot from RateSearch, the current values are cloned, so the
