@@ -54,6 +54,10 @@ Partial Public Class frmPricing : Inherits ICS_DX_Form
                 txtPricingTable_12.Focus()
             ElseIf chkRetainEffectiveDate.Checked = False Then
                 dtpEffectiveDate.Focus()
+            ElseIf chkRetainEndDate.Checked = False Then
+                dtpEndDate.Focus()
+            ElseIf chkRetainReviewDate.Checked = False Then
+                dtpReviewDate.Focus()
             ElseIf txtFixedValue.Visible Then
                 txtFixedValue.Focus()
             ElseIf txtMinimumValue.Visible Then
