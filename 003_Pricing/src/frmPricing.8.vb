@@ -37,7 +37,7 @@ Partial Public Class frmPricing
             Dim iPricingTableType As Double
             Dim typParam As ManageParameters.cls_Param
 
-            For i As Integer = 0 To 9
+            For i As Integer = 1 To 12
                 Select Case i
                     Case 1
                         iID_PricingTable = CLng(_typPricing.PricingCodeInfo.NumField1)
@@ -109,7 +109,7 @@ Partial Public Class frmPricing
 
             ' Each case must pick the same NumField and the same txtPricingTable control as in the
             ' first pass, or the filter lands on a different control.
-            For i As Integer = 0 To 9
+            For i As Integer = 1 To 12
                 Select Case i
                     Case 1
                         iID_PricingTable = CLng(_typPricing.PricingCodeInfo.NumField1)
@@ -202,7 +202,7 @@ Partial Public Class frmPricing
             Dim iPricingTableType As Double
             Dim typParam As ManageParameters.cls_Param
 
-            For i As Integer = 0 To 9
+            For i As Integer = 1 To 12
                 Select Case i
                     Case 1
                         iID_PricingTable = CLng(_typPricing.PricingCodeInfo.NumField1)
@@ -267,7 +267,7 @@ Partial Public Class frmPricing
                 End If
             Next
 
-            For i As Integer = 0 To 9
+            For i As Integer = 1 To 12
                 Select Case i
                     Case 1
                         iID_PricingTable = CLng(_typPricing.PricingCodeInfo.NumField1)
@@ -354,7 +354,7 @@ Partial Public Class frmPricing
             Dim iPricingTableType As Double
             Dim typParam As ManageParameters.cls_Param
 
-            For i As Integer = 0 To 9
+            For i As Integer = 1 To 12
                 Select Case i
                     Case 1
                         iID_PricingTable = CLng(_typPricing.PricingCodeInfo.NumField1)
@@ -420,7 +420,7 @@ Partial Public Class frmPricing
                 End If
             Next
 
-            For i As Integer = 0 To 9
+            For i As Integer = 1 To 12
                 Select Case i
                     Case 1
                         iID_PricingTable = CLng(_typPricing.PricingCodeInfo.NumField1)
