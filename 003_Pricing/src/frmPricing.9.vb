@@ -25,9 +25,9 @@ Partial Public Class frmPricing
 
         Try
 
-            ' Index i selects NumField i. Case 0 assigns nothing, so the first lookup uses
-            ' iRangeTable's initial value.
-            For i = 0 To 9
+            ' Index i selects the table at position i; positions 10 to 12 are held in NumField11 to
+            ' NumField13.
+            For i = 1 To 12
                 'get the num field that holds the range table key
                 Select Case i
                     Case 0
@@ -94,7 +94,7 @@ Partial Public Class frmPricing
 
         Try
 
-            For i = 0 To 9
+            For i = 1 To 12
                 'get the num field that holds the range table key
                 Select Case i
                     Case 0
@@ -161,7 +161,7 @@ Partial Public Class frmPricing
         Try
 
 
-            For i = 0 To 9
+            For i = 1 To 12
                 'get the num field that holds the range table key
                 Select Case i
                     Case 0
@@ -459,9 +459,9 @@ Partial Public Class frmPricing
                 'defect 11427 - if an item has no splits yet no prices then we should automatically copy the from range to the max field
                 If Val(txtMaximumQty.Text) = 0 And gdvQtyBreak.RowCount > 1 Then
                     'take the last lower range value, (range above the last)
-                    _bIsLoading = True
-
                     Dim dblLastLoweRangeValue As Double = CDbl(gdvQtyBreak.GetRowCellValue(gdvQtyBreak.RowCount - 2, "QtyFrom"))
+
+                    _bIsLoading = True
 
                     txtMaximumQty.Text = _typConnection.mlpProcessor.FormatNumber(dblLastLoweRangeValue, "Decimal")
                     _bIsLoading = False
