@@ -237,6 +237,7 @@ Public Class frmPricingMethodPriority
                 iBack = Val(_dv(i - 1).Item("Priority").ToString)
                 If CInt(Val(_dv(i).Item("Priority").ToString)) <> iBack + 1 Then
                     ' Error in Priority sequence
+                    _dv.Sort = ""
                     _typConnection.chlHandler.MLMsg_Handler("frmPricingMethodPriority_1", MsgBoxStyle.Exclamation)
 
                     Exit Function
