@@ -81,6 +81,7 @@ Public Class frmProductCost
                 End If
 
                 If grdProductCost.TableStyles.Count > 0 Then
+                    grdProductCost.TableStyles.Clear()
                     SetTableStyle()
                     gcmlFunction.ResizeGrid(grdProductCost, grdProductCost.ColIndex("ProductDesc"), 100)
                 End If
@@ -479,9 +480,9 @@ Public Class frmProductCost
                             Exit For
                         End If
                     End If
-                    ' DoEvents lets the progress bar repaint while the loop runs.
+                    ' Refresh repaints the progress bar while the loop runs, without processing other input.
                     frmProgress.ProgressBarValue += 1
-                    Application.DoEvents()
+                    frmProgress.Refresh()
                 Next
 
                 ' A full pass leaves i equal to Rows_Count, while any Exit For leaves i at the
@@ -1163,7 +1164,7 @@ Public Class frmProductCost
                 ' dblMod is one unit of the last decimal place. For example, "12.345" has length 6
                 ' and its "." at position 3, so the unit is 1 / 10^3 = 0.001. With no decimal
                 ' point the unit is 1.
-                Dim dblMod As Decimal = InStrRev(decAmount.ToString, ".")
+                Dim dblMod As Decimal = InStrRev(decAmount.ToString(System.Globalization.CultureInfo.InvariantCulture), ".")
                 If dblMod > 0 Then
                     dblMod = 1 / (10 ^ (lLength - dblMod))
                 Else
@@ -1278,6 +1279,7 @@ Public Class frmProductCost
         Try
             ' The designer sets Checked before the form is shown, and that change is ignored here.
             If Not Me.Visible Then Exit Sub
+            grdProductCost.TableStyles.Clear()
             SetTableStyle()
             gcmlFunction.ResizeGrid(grdProductCost, grdProductCost.ColIndex("ProductDesc"), 100)
         Catch ex As Exception
@@ -1427,7 +1429,7 @@ Public Class frmProductCost
                         decOrigCostPrice = gcmlFunction.GetValue(dvDataView(0).Item("OrigCostPrice").ToString, 6)
                         lReasonID = CLng(Val(dvDataView(0).Item("ReasonID")))
 
-                        strProductsUpdated += dvDataView(0).Item("ProductCode").ToString & " - " & dvDataView(0).Item("ProductDesc").ToString
+                        strProductsUpdated = dvDataView(0).Item("ProductCode").ToString & " - " & dvDataView(0).Item("ProductDesc").ToString
                         If decCurrentCostPrice <> decOrigCostPrice And lReasonID = 0 Then 'reason required but note supplied - must enter a cost reason
                             bRequiredCostReasonMessage = True
                             DBStructure.clsCommonFunctions.ShowCellError("frmProductCost_6", gdvProductCost, "ReasonDesc", dvDataView.Table.Rows.IndexOf(dvDataView(0).Row), _typConnection, {strProductsUpdated})
