@@ -414,9 +414,9 @@ Public Class frmProductGroupPriceLevels
                             Exit For
                         Else
                             frmProgress.ProgressBarValue = lIndex_Row + 1
-                            ' This lets the progress bar repaint between rows; it also processes
-                            ' other input while the save is running.
-                            Application.DoEvents()
+                            ' This lets the progress bar repaint between rows without
+                            ' processing other input while the save is running.
+                            frmProgress.Refresh()
                         End If
                     Next
                 End If
@@ -1073,7 +1073,7 @@ ExitSaveProductPriceLevel:
                 iLeastSignificantDigit = CInt(Val(decAmount.ToString.Substring(lLength - 1)))
 
                 ' Get where is the current decimal place point 
-                Dim decCurrentDecimalPlacePoint As Decimal = InStrRev(decAmount.ToString, ".")
+                Dim decCurrentDecimalPlacePoint As Decimal = InStrRev(decAmount.ToString(System.Globalization.CultureInfo.InvariantCulture), ".")
                 Dim decTwoSignificantFigures As Decimal
                 If decCurrentDecimalPlacePoint > 0 Then
                     ' The step is the place value of that last digit. For "12.34" the length is 5
