@@ -403,7 +403,10 @@ Partial Public Class frmProductPriceLevels
                 dvDataView.Item(iRow).Item("MarkUpPercent") = 0
             End If
 
-            If bWasReadOnly Then iLevel = CInt(DirectCast(grdPriceLevelSelect.DataSource, DataView).Item(grdPriceLevelSelect.CurrentRowIndex).Item("Level"))
+            If bWasReadOnly Then
+                iLevel = CInt(DirectCast(grdPriceLevelSelect.DataSource, DataView).Item(grdPriceLevelSelect.CurrentRowIndex).Item("Level"))
+                gdvPriceLevelSelect_AutoSelectDependantPrices(iLevel)
+            End If
         Catch ex As Exception
             _typConnection.chlHandler.Err_Handler(System.Reflection.MethodBase.GetCurrentMethod().Name, ex, MsgBoxStyle.Critical)
         End Try
