@@ -112,7 +112,7 @@ Partial Public Class frmProductPriceLevels
                     strSQL.AppendLine(" , ISNULL(P.LastLandedCost,0) As [LastCost] ")
                 End If
                 If bUseGSTInclusive Then
-                    strSQL.AppendLine(" , CASE WHEN ISNULL(P.LastLandedCost,0) = 0 THEN 0 ELSE (dbo.ConvertFromProductUOM(P.ID, PAU.UOMID, P.LastLandedCost)) END As [LastCost] ")
+                    strSQL.AppendLine(" , CASE WHEN ISNULL(P.LastLandedCost,0) = 0 THEN 0 ELSE (dbo.ConvertToProductUOM(P.ID, PAU.UOMID, P.LastLandedCost)) END As [LastCost] ")
                 End If
             End If
 
@@ -122,7 +122,7 @@ Partial Public Class frmProductPriceLevels
                 ' The GST-inclusive column multiplies by 1 + default tax rate / 100. For example,
                 ' a 10% rate gives 1.1, so a price of 20 becomes 22. The multiplier is baked into
                 ' the SQL text when the statement is built.
-                strSQL.AppendLine("  , CASE WHEN PPL.ProductID IS NULL THEN 0.000000 ELSE PPL.[" & _typPriceLevel(I).ID & "] * " & 1 + (DBStructure.clsTax.GetDefaultTaxRate(_typConnection) / 100) & " END AS [" & _typPriceLevel(I).ID & "_GSTInc] ")
+                strSQL.AppendLine("  , CASE WHEN PPL.ProductID IS NULL THEN 0.000000 ELSE PPL.[" & _typPriceLevel(I).ID & "] * " & (1 + (DBStructure.clsTax.GetDefaultTaxRate(_typConnection) / 100)).ToString(System.Globalization.CultureInfo.InvariantCulture) & " END AS [" & _typPriceLevel(I).ID & "_GSTInc] ")
 
             Next
 
@@ -304,8 +304,8 @@ Partial Public Class frmProductPriceLevels
                     If Not bOK Then Exit For
 
                     frmProgress.ProgressBarValue += 1
-                    ' Lets the progress bar repaint during the long loop.
-                    Application.DoEvents()
+                    ' Lets the progress bar repaint during the long loop without processing other input.
+                    frmProgress.Refresh()
                 Next
             End With
 
