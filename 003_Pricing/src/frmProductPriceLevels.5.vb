@@ -39,7 +39,7 @@ Partial Public Class frmProductPriceLevels
 
                     decOldTotal = gcmlFunction.GetValue(txtAmount.Text, 6)
 
-                    If chkApplyGridPct.Checked = True Or _
+                    If chkApplyGridPct.Checked = True OrElse _
                         _typConnection.chlHandler.MLMsg_Handler("frmProductPriceLevels_2", MsgBoxStyle.Question + MsgBoxStyle.YesNo + MsgBoxStyle.DefaultButton2) = MsgBoxResult.Yes Then
                         Application.DoEvents()
 
@@ -224,6 +224,7 @@ Partial Public Class frmProductPriceLevels
                 End If
             End With
         Catch ex As Exception
+            If TypeOf gdvPriceLevelSelect.DataSource Is DataView Then CType(gdvPriceLevelSelect.DataSource, DataView).RowFilter = ""
             Call _typConnection.chlHandler.Err_Handler(MethodInfo.GetCurrentMethod().Name, ex, MsgBoxStyle.Critical)
         End Try
 
@@ -245,7 +246,7 @@ Partial Public Class frmProductPriceLevels
                 Dim longDigits = CLng(decAmount.ToString.Length)
                 intDecimals = Val(decAmount.ToString.Substring(longDigits - 1))
 
-                Dim longDecimalPos As Decimal = InStrRev(decAmount.ToString, ".", , CompareMethod.Binary)
+                Dim longDecimalPos As Decimal = InStrRev(decAmount.ToString(System.Globalization.CultureInfo.InvariantCulture), ".", , CompareMethod.Binary)
                 Dim decSubtract As Decimal
 
                 If longDecimalPos > 0 Then
