@@ -248,7 +248,10 @@ Partial Public Class frmProductPriceLevelsListing
                 strSQLVariableWhere &= "   FROM [ProductPriceLevel] "
                 strSQLVariableWhere &= "   WHERE ProductID = " & txtProduct.ID
                 strSQLVariableWhere &= "     AND UOMID = " & txtUOM.ID
-                strSQLVariableWhere &= "     AND EffectiveDate <= " & _typConnection.dbcConnector.Date2SQL(_dteEffectiveDate)
+                ' With no date chosen yet, the current time is used, as the date picker does.
+                Dim dteFilterDate As DateTime = _dteEffectiveDate
+                If dteFilterDate = DateTime.MinValue Then dteFilterDate = Now
+                strSQLVariableWhere &= "     AND EffectiveDate <= " & _typConnection.dbcConnector.Date2SQL(dteFilterDate)
                 strSQLVariableWhere &= "   ORDER BY EffectiveDate DESC ) "
             End If
 
