@@ -140,6 +140,7 @@ Partial Public Class frmPromotionPrice
                 Else
                     .SupplyAltDiscount = 0
                     .SupplyAltDiscountPercFlag = 0
+                    .SupplyAltPrice = 0
                 End If
 
                 ' A new promotion is always saved as active. The checkbox only applies when
