@@ -133,8 +133,8 @@ Namespace Pricing
                     ' change what the grid shows, and the check sees every row whatever the grid's
                     ' own view hides.
                     dv = New DataView(dv.Table)
-                    dv.RowFilter = "ProductID > 0 OR ProductGroupID > 0" 'If any rows were previously added, warn user that rows will be lost
-                    ' Blank lines, with neither a product nor a group above zero, don't count. So
+                    dv.RowFilter = "ProductID > 0 OR ProductGroupID > 0 OR ProductStyleID > 0" 'If any rows were previously added, warn user that rows will be lost
+                    ' Blank lines, with no product, group or style above zero, don't count. So
                     ' a grid holding only its empty starting line switches without a prompt.
                     If dv.Count > 0 Then
                         ' On No, multi-line is selected again and the handler exits before any of
@@ -336,6 +336,7 @@ Namespace Pricing
                     If Not rdoSupplyAltProdGroup.Checked Then
                         Call SetRadioButtonValue(rdoSupplyAlt, True, _typConnection)
                     End If
+                    Call ChangeReadonlyAdvTextbox(txtSupplyAltProdGroup, True, _typConnection)
                     rdoSupplyAltProdGroup.AutoCheck = False
                     rdoSupplyAltProduct.AutoCheck = False
                     rdoMultiSupply.AutoCheck = False
