@@ -37,9 +37,9 @@ Partial Public Class frmPromotionPrice
                 End If
 
                 If rdoCustomer.Checked Then
-                    clsCommonFunctions.ChangeReadonlyAdvTextbox(txtCustomer, True, _typConnection)
-                Else
                     clsCommonFunctions.ChangeReadonlyAdvTextbox(txtCustomerGroup, True, _typConnection)
+                Else
+                    clsCommonFunctions.ChangeReadonlyAdvTextbox(txtCustomer, True, _typConnection)
                 End If
 
                 If rdoProductGroup.Checked Then
