@@ -373,7 +373,7 @@ Partial Public Class frmPromotionPrice
             lGroupID = dv(grdProducts.CurrentRowIndex).Item("ProductGroupID")
             lProductStyleID = dv(grdProducts.CurrentRowIndex).Item("ProductStyleID")
 
-            If lID = 0 And lGroupID = 0 Then Exit Sub 'Leave option
+            If lID = 0 And lGroupID = 0 And lProductStyleID = 0 Then Exit Sub 'Leave option
 
             _txtBrowseBox.Text = gdvProducts.GetFocusedRowCellValue("UOMCode").ToString
             _txtBrowseBox.ParamName = ""
@@ -497,7 +497,7 @@ Partial Public Class frmPromotionPrice
                     .Item("UOMCode") = DBStructure.clsParamVar.GetValue(_typConnection, "UNIT_OF_MEASURE", ReturnTypes.ID, .Item("UOMID"), ReturnTypes.Code)
 
                     If Not gdvProducts.ActiveEditor Is Nothing Then
-                        gdvProducts.CloseEditor()
+                        gdvProducts.ActiveEditor.Text = _txtBrowseBox.Code
                     End If
 
                     Me.txtProduct.Text = ""
@@ -516,7 +516,7 @@ Partial Public Class frmPromotionPrice
     End Sub
 
     ''' <summary>
-    ''' Leaving multi-supply while alternative products or groups exist needs confirmation.
+    ''' Leaving multi-supply while alternative products, groups or styles exist needs confirmation.
     ''' Answering No restores the radio and exits before any visibility change.
     ''' </summary>
     Private Sub rdoMultiSupply_CheckedChanged(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles rdoMultiSupply.CheckedChanged
@@ -534,11 +534,10 @@ Partial Public Class frmPromotionPrice
                     ' A separate view over the same table is used, so the RowFilter does not
                     ' change what the alternatives grid shows.
                     dvAlts = New DataView(dvAlts.Table)
-                    ' Only product or group rows count. Rows holding just a style neither trigger
-                    ' the question nor stop the switch.
-                    dvAlts.RowFilter = "ProductID > 0 OR ProductGroupID > 0"
+                    ' Product, group or style rows count. Any of them triggers the question.
+                    dvAlts.RowFilter = "ProductID > 0 OR ProductGroupID > 0 OR ProductStyleID > 0"
                     If dvAlts.Count > 0 Then
-                        'there's product and/or group data
+                        'there's product, group and/or style data
                         If _typConnection.chlHandler.MLMsg_Handler("frmPromotionPrice_6", MsgBoxStyle.Question Or MsgBoxStyle.YesNo) = MsgBoxResult.No Then
                             'answer is no so change back to multi-supply
                             clsCommonFunctions.SetRadioButtonValue(rdoMultiSupply, True, _typConnection)
