@@ -438,6 +438,7 @@ Public Class frmSpecialPrice
     Private Sub SearchSpecialPrice(Optional ByVal bShowBrowse As Boolean = True)
         Dim typSpecialPriceDetail As cls_SpecialPriceDetail
         Try
+            If _bIsLoading = True Then Exit Sub
 
             If (txtProduct.ID > 0 And txtUOM.ID > 0) Or bShowBrowse = True Then
 
