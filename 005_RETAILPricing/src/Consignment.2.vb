@@ -1117,15 +1117,15 @@ Public Class Consignment
                             iOnforwardingPalletRateRowIndex = iLine
 
                         Case "MIN"
-                            ' This ChargeID test runs before the row is calculated in this pass.
-                            ' iMinInvAmtLineNo is therefore set only when the MIN row already
-                            ' carried a ChargeID coming in, for example from an earlier Calculate.
-                            If .ExtraChargeLines(iLine).ChargeID > 0 Then iMinInvAmtLineNo = iLine
+                            ' The ChargeID test for the MIN row runs after the row is calculated
+                            ' below. iMinInvAmtLineNo is therefore set whenever the minimum
+                            ' invoice value was applied in this pass.
 
                     End Select
 
                     '*** Calculate extra charge line.
                     CalculateExtraChargeLine(sErrorMessage, typConsignment, iLine, typCalc)
+                    If .ExtraChargeLines(iLine)._ChargeCode = "MIN" AndAlso .ExtraChargeLines(iLine).ChargeID > 0 Then iMinInvAmtLineNo = iLine
                 Next iLine
             End With
 
