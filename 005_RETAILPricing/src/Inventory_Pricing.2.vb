@@ -90,11 +90,12 @@ Public Class Inventory_Pricing
                         Dim typ As ProductPriceDetail = New ProductPriceDetail() With {.CustomerID = typDetail.CustomerID, .PricingDate = typDetail.PricingDate,
                                                                                     .ProductID = typDetail.ProductID, .Qty = typDetail.Qty, .UOMID = typDetail.UnitOfMeasureID}
                         ' Only the message, unit price and found flag are copied from the
-                        ' price-level result. The other fields keep the values already on
-                        ' typDummyResult.
+                        ' price-level result, and the total is worked out from that unit price.
+                        ' The other fields keep the values already on typDummyResult.
                         With _typPriceLevelPricing.GetPrice(typ)
                             typDummyResult.Message = .Message
                             typDummyResult.UnitPrice = .UnitPrice
+                            typDummyResult.TotalAmount = gcmlFunction.RoundNumber(typDetail.Qty * .UnitPrice, -1)
                             typDummyResult.UnitPriceFound = .PriceFound
                         End With
 
