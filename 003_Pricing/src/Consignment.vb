@@ -48,8 +48,8 @@ Public Class Consignment
 #End Region
 
     ''' <summary>
-    ''' Each call builds a new main pricing object, which reloads the main pricing code and the
-    ''' shared pricing defaults.
+    ''' Each call builds a new main pricing object, which reloads the main pricing code and its
+    ''' pricing defaults.
     ''' </summary>
     Public Overridable Function Calculate(ByRef typConsignment As cls_TMS_Consignment) As Boolean Implements IConsignmentPricingInterface.Calculate
         Dim bReturn As Boolean = False
