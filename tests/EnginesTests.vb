@@ -125,6 +125,21 @@ Public Class EnginesTests
     End Sub
 
     <Fact>
+    Public Sub ConsignmentPricedInTonnesAddsTheFixedValueOnce()
+        Dim db As New EngineDb
+        Dim lCustomerID = db.Customer()
+        Dim lZoneID = db.Exec("INSERT INTO ChargeZone (Code, Description) VALUES ('Z1', 'Zone one')")
+        db.Preference("PRICING", "USE_TONNES_FOR_WEIGHT_CALC", clsYesNoVar.Yes(db.typConnection))
+        db.AddRate("GF", {lCustomerID, lZoneID}, #1/1/2024#, 0D, 0D, {0D, 999999D, 10D, 500D})
+        Dim typConsignment = db.Consignment(lCustomerID, lZoneID, 100D, 0D)
+
+        ' 0.1 t x 500 plus the fixed 10.
+        Assert.True(New Pricing.Consignment(db.chlHandler).Calculate(typConsignment))
+        Assert.Equal(60D, typConsignment.SubTotal)
+        db.AssertNoErrors()
+    End Sub
+
+    <Fact>
     Public Sub ConsignmentLineThatFindsNoRateCarriesItsFailureReason()
         Dim db As New EngineDb
         Dim lCustomerID = db.Customer()
@@ -160,6 +175,23 @@ Public Class EnginesTests
     End Sub
 
     <Fact>
+    Public Sub PalletLineIsRaisedToTheRatesMinimum()
+        Dim db As New EngineDb
+        Dim lCustomerID = db.Customer()
+        Dim lZoneID = db.Exec("INSERT INTO ChargeZone (Code, Description) VALUES ('Z1', 'Zone one')")
+        Dim lAltUOMID = db.Exec("INSERT INTO ProdAltUOM (ProductID, UOMID) VALUES (0, " & db.ParamID("UNIT_OF_MEASURE", "PAL_EUR") & ")")
+        db.AddRate("GF", {lCustomerID, lZoneID}, #1/1/2024#, 0D, 50D, {0D, 999999D, 0D, 10D})
+        Dim typConsignment = db.Consignment(lCustomerID, lZoneID, 100D, 0D)
+        db.Exec("INSERT INTO TMS_ConsignmentLine (ConsignmentID, LineNumber, Items, Weight, Pallets, ProdAltUOMID) VALUES (" & typConsignment.ID & ", 2, 2, 300, 2, " & lAltUOMID & ")")
+        typConsignment.ConsignmentLines = clsConsignmentLine.GetConsignmentLines(typConsignment.ID, db.typConnection, clsConsignmentLine.EnumConsignmentLineTable.TMS_ConsignmentLine, False)
+
+        ' 2 pallets x 10 is below the minimum of 50.
+        Call New Pricing.Consignment(db.chlHandler).Calculate(typConsignment)
+        Assert.Equal(50D, CDec(typConsignment.ConsignmentLines(1).LineTotal))
+        db.AssertNoErrors()
+    End Sub
+
+    <Fact>
     Public Sub ConsignmentUnderAZoneMainCodeIsPricedAsGeneralFreight()
         Dim db As New EngineDb
         Dim lCustomerID = db.Customer()
@@ -172,6 +204,29 @@ Public Class EnginesTests
         Assert.True(New Pricing.Consignment(db.chlHandler).Calculate(typConsignment))
         Assert.Equal(50D, typConsignment.SubTotal)
         Assert.Equal(DBConnector.YesNoType.Yes, typConsignment.PricedOK)
+        db.AssertNoErrors()
+    End Sub
+
+    <Fact>
+    Public Sub ConsignmentUnderSeveralMainCodesSumsTheirChargesAndKeepsTheManualLine()
+        Dim db As New EngineDb
+        Dim lCustomerID = db.Customer()
+        Dim lZoneID = db.Exec("INSERT INTO ChargeZone (Code, Description) VALUES ('Z1', 'Zone one')")
+        ' The user lists two main pricing codes, each with its rate.
+        db.Preference("PRICING", "USE_MULTIPLE_MAIN_CODES", clsYesNoVar.Yes(db.typConnection))
+        For Each sCode In {"GF", "ZONE"}
+            db.Exec("INSERT INTO Param (Param, Code, Description, NumField1) VALUES ('MAIN_PRICING_CODES', '" & sCode & "', '" & sCode & "', " & db.ParamID("PRICING_CODE", sCode) & ")")
+        Next
+        db.AddRate("GF", {lCustomerID, lZoneID}, #1/1/2024#, 0D, 0D, {0D, 999999D, 0D, 0.5D})
+        db.AddRate("ZONE", {lCustomerID, lZoneID}, #1/1/2024#, 0D, 0D, {0D, 999999D, 0D, 0.3D})
+        Dim typConsignment = db.Consignment(lCustomerID, lZoneID, 100D, 0D)
+        db.Exec("INSERT INTO TMS_ConsignmentLine (ConsignmentID, LineNumber, Items, Weight, UseManualPrice, ManualPrice) VALUES (" & typConsignment.ID & ", 2, 1, 80, 1, 20)")
+        typConsignment.ConsignmentLines = clsConsignmentLine.GetConsignmentLines(typConsignment.ID, db.typConnection, clsConsignmentLine.EnumConsignmentLineTable.TMS_ConsignmentLine, False)
+
+        ' The priced line 100 x 0.50 + 100 x 0.30, the manual line at its price.
+        Assert.True(New Pricing.Consignment(db.chlHandler).Calculate(typConsignment))
+        Assert.Equal({80D, 20D}, typConsignment.ConsignmentLines.Select(Function(ln) CDec(ln.LineTotal)))
+        Assert.Equal(100D, typConsignment.SubTotal)
         db.AssertNoErrors()
     End Sub
 
