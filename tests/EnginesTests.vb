@@ -861,9 +861,43 @@ Public Class EnginesTests
         Dim engPricing As New Pricing.Inventory_Pricing(db.typConnection)
         Assert.Equal(10D, engPricing.GetPrice(New Pricing.IMS_PricingDetail With {.CustomerID = lToID, .ProductID = lProductID, .UnitOfMeasureID = lUOMID, .PricingDate = #8/1/2025#, .Qty = 12}).UnitPrice)
 
+        ' The same rates copied again to a third customer, keeping their own date: the copy is made from them as stored.
+        Dim lThirdID = db.Exec("INSERT INTO Debtor (DebtorNo, DebtorName) VALUES ('C3', 'Customer three')")
+        Assert.True(clsCopy.CopyPricingToCustomer(lCodeID, lFromID, lThirdID, #1/1/2024#, True, Nothing, Nothing, Nothing, "Copied", True))
+        Assert.Equal(10D, engPricing.GetPrice(New Pricing.IMS_PricingDetail With {.CustomerID = lThirdID, .ProductID = lProductID, .UnitOfMeasureID = lUOMID, .PricingDate = #3/1/2025#, .Qty = 12}).UnitPrice)
+        ' A customer without rates has nothing to copy: the customer it is copied to keeps its one rate.
+        Dim lEmptyID = db.Exec("INSERT INTO Debtor (DebtorNo, DebtorName) VALUES ('C4', 'Customer four')")
+        Assert.True(clsCopy.CopyPricingToCustomer(lCodeID, lEmptyID, lThirdID, #1/1/2024#, True, #7/1/2025#, Nothing, Nothing, "Copied", True))
+        Assert.Equal(1, CInt(db.dbcConnector.GetDataTable("SELECT COUNT(*) FROM PricingHeader WHERE PricingTableID_1 = " & lThirdID).Rows(0)(0)))
+        ' A fractional amount copied where the decimal separator is a comma.
+        db.Exec("UPDATE PricingQuantityBreak SET FixedValue = 9.5 WHERE FixedValue = 10")
+        Dim cultureWas = Threading.Thread.CurrentThread.CurrentCulture
+        Threading.Thread.CurrentThread.CurrentCulture = New Globalization.CultureInfo("de-DE")
+        Try
+            Assert.True(clsCopy.CopyPricingToCustomer(lCodeID, lFromID, lEmptyID, #1/1/2024#, True, Nothing, Nothing, Nothing, "Copied", True))
+        Finally
+            Threading.Thread.CurrentThread.CurrentCulture = cultureWas
+        End Try
+        Assert.Equal(9.5D, engPricing.GetPrice(New Pricing.IMS_PricingDetail With {.CustomerID = lEmptyID, .ProductID = lProductID, .UnitOfMeasureID = lUOMID, .PricingDate = #3/1/2025#, .Qty = 12}).UnitPrice)
+
         Assert.True(clsCopy.DeletePricingForCustomer(lToID, lCodeID))
         Assert.Equal(0, CInt(db.dbcConnector.GetDataTable("SELECT COUNT(*) FROM PricingHeader WHERE PricingTableID_1 = " & lToID).Rows(0)(0)))
         Assert.Equal(1, CInt(db.dbcConnector.GetDataTable("SELECT COUNT(*) FROM PricingHeader WHERE PricingTableID_1 = " & lFromID).Rows(0)(0)))
+        db.AssertNoErrors()
+    End Sub
+
+    <Fact>
+    Public Sub CustomerPricingIsCopiedWhereTheCustomerIsNotTheCodesFirstTable()
+        Dim db As New EngineDb
+        Dim lFromID = db.Customer()
+        Dim lToID = db.Exec("INSERT INTO Debtor (DebtorNo, DebtorName) VALUES ('C2', 'Customer two')")
+        Dim lProductID = db.Product("P1")
+        Dim lCodeID = db.Exec("INSERT INTO Param (Param, Code, Description, TextField3, FlagField1, NumField1, NumField2) VALUES ('PRICING_CODE', 'PROD_CUST', 'Product customer price', '5', 1, " &
+                              db.ParamID("PRICING_TABLE", "PRODUCT") & ", " & db.ParamID("PRICING_TABLE", "CUSTOMER") & ")")
+        db.AddRate("PROD_CUST", {lProductID, lFromID}, #1/1/2024#, 0D, 0D, {0D, 999999D, 12D, 0D})
+
+        Assert.True(New Pricing.clsCopyCustomerPricing(db.typConnection).CopyPricingToCustomer(lCodeID, lFromID, lToID, #1/1/2024#, True, Nothing, Nothing, Nothing, "Copied", True))
+        Assert.Equal(1, CInt(db.dbcConnector.GetDataTable("SELECT COUNT(*) FROM PricingHeader WHERE PricingTableID_1 = " & lProductID & " AND PricingTableID_2 = " & lToID).Rows(0)(0)))
         db.AssertNoErrors()
     End Sub
 
