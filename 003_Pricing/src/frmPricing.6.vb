@@ -326,12 +326,12 @@ Partial Public Class frmPricing
                                 If IsDBNull(grdQtyBreak.Item(i, _iColFixedValue)) Then
                                     .FixedValue = 0
                                 Else
-                                    .FixedValue = Val(grdQtyBreak.Item(i, _iColFixedValue).ToString)
+                                    .FixedValue = Val(Convert.ToString(grdQtyBreak.Item(i, _iColFixedValue), System.Globalization.CultureInfo.InvariantCulture))
                                 End If
                                 If IsDBNull(grdQtyBreak.Item(i, _iColQty)) Then
                                     .ValuePerUnit = 0
                                 Else
-                                    .ValuePerUnit = Val(grdQtyBreak.Item(i, _iColValuePerUnit).ToString)
+                                    .ValuePerUnit = Val(Convert.ToString(grdQtyBreak.Item(i, _iColValuePerUnit), System.Globalization.CultureInfo.InvariantCulture))
                                 End If
                             End With
                             .QuantityBreak.Add(typQtyBreak.QtyFrom, typQtyBreak)
