@@ -435,6 +435,12 @@ Public Class RatesTests
             Assert.True(clsPricing.PricingMarkActive(s.Connection, New Hashtable From {{2L, typHeader}}, True))
             Assert.Equal(#1/1/2027#, CDate(s.Rows("SELECT EndDate FROM PricingEffectiveDate WHERE ID = 1")(0)(0)))
             Assert.Equal({"Active from 1 to 0", "Active from 0 to 1"}, s.Rows("SELECT Description FROM PricingAuditLog ORDER BY ID").Cast(Of DataRow).Select(Function(dr) dr(0).ToString))
+            ' Two periods in a row made inactive at once: the period before them runs on over both.
+            s.EnterRate("mnuPricing_Entry", "GF", {"ACME", "SYD"}, #7/1/2027#, "50", "", New Decimal() {0, 14, 2.5D})
+            Dim typThird = clsPricing.GetPricingHeader(1, s.Connection)
+            typThird.PricingEffectiveDate.EffectiveDate = #7/1/2027#
+            Assert.True(clsPricing.PricingMarkActive(s.Connection, New Hashtable From {{2L, typHeader}, {3L, typThird}}, False))
+            Assert.Equal(Now.Year + 100, CDate(s.Rows("SELECT EndDate FROM PricingEffectiveDate WHERE ID = 1")(0)(0)).Year)
             Assert.Empty(s.chlHandler.ErrorLog)
         End Using
     End Sub
