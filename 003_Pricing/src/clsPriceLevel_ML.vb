@@ -157,7 +157,7 @@ Public Class clsPriceLevel_ML
 
     ''' <summary>
     ''' An Empty_Error result is reported through Err_Handler and yields False, the same value as
-    ''' Empty_No.
+    ''' Empty_Yes, an ID with no row for the language.
     ''' </summary>
     Friend Shared Function IsExist_PriceLevel_ML(ByVal lPriceLevelID As Long, _
                                                 ByVal iLanguageID As Integer, _
@@ -184,10 +184,10 @@ Public Class clsPriceLevel_ML
                     bReturn = False
 
                 Case DBConnector.clsConnector.Enum_DatasetEmpty.Empty_Yes
-                    bReturn = True
+                    bReturn = False
 
                 Case DBConnector.clsConnector.Enum_DatasetEmpty.Empty_No
-                    bReturn = False
+                    bReturn = True
 
             End Select
         Catch ex As Exception
