@@ -263,20 +263,20 @@ Public Class clsProductCost
                 ' concatenated straight into the SQL, so a reorder silently swaps columns.
                 strSQL &= " " & .ProductID
                 strSQL &= " ," & typConnection.dbcConnector.Date2SQL(.EffectiveDate.Date)
-                strSQL &= " ," & .CostPrice
+                strSQL &= " ," & .CostPrice.ToString(System.Globalization.CultureInfo.InvariantCulture)
                 ' LastUpdated comes from the database server clock and UserID from the handler's
                 ' current user. The object's own LastUpdated and UserID are never written.
                 strSQL &= " ,getdate() "
                 strSQL &= " ," & typConnection.chlHandler.UserID
-                strSQL &= ", " & .LabourCost
-                strSQL &= ", " & .OverheadCost
-                strSQL &= ", " & .MaterialCost
-                strSQL &= ", " & .ExternalProcCost
-                strSQL &= ", " & .PackagingCost
+                strSQL &= ", " & .LabourCost.ToString(System.Globalization.CultureInfo.InvariantCulture)
+                strSQL &= ", " & .OverheadCost.ToString(System.Globalization.CultureInfo.InvariantCulture)
+                strSQL &= ", " & .MaterialCost.ToString(System.Globalization.CultureInfo.InvariantCulture)
+                strSQL &= ", " & .ExternalProcCost.ToString(System.Globalization.CultureInfo.InvariantCulture)
+                strSQL &= ", " & .PackagingCost.ToString(System.Globalization.CultureInfo.InvariantCulture)
                 strSQL &= ", " & .ProvisionalFlag
                 strSQL &= ", " & .ReferenceTypeID
                 strSQL &= ", " & .ReferenceID
-                strSQL &= ", " & .FloorCost
+                strSQL &= ", " & .FloorCost.ToString(System.Globalization.CultureInfo.InvariantCulture)
                 strSQL &= ", " & .ReasonID
                 strSQL &= " ) " & vbNewLine
 
@@ -370,18 +370,18 @@ Public Class clsProductCost
                 ' WHERE clause below. Changing either needs a delete and insert.
                 strSQL &= " UPDATE [ProductCost] "
                 strSQL &= " SET "
-                strSQL &= "  [CostPrice] = " & .CostPrice
+                strSQL &= "  [CostPrice] = " & .CostPrice.ToString(System.Globalization.CultureInfo.InvariantCulture)
                 strSQL &= ", [LastUpdated] = getdate() "
                 strSQL &= ", [UserID] = " & typConnection.chlHandler.UserID
-                strSQL &= ", [LabourCost] = " & .LabourCost
-                strSQL &= ", [OverheadCost] = " & .OverheadCost
-                strSQL &= ", [MaterialCost] = " & .MaterialCost
-                strSQL &= ", [ExternalProcCost] = " & .ExternalProcCost
-                strSQL &= ", [PackagingCost] = " & .PackagingCost
+                strSQL &= ", [LabourCost] = " & .LabourCost.ToString(System.Globalization.CultureInfo.InvariantCulture)
+                strSQL &= ", [OverheadCost] = " & .OverheadCost.ToString(System.Globalization.CultureInfo.InvariantCulture)
+                strSQL &= ", [MaterialCost] = " & .MaterialCost.ToString(System.Globalization.CultureInfo.InvariantCulture)
+                strSQL &= ", [ExternalProcCost] = " & .ExternalProcCost.ToString(System.Globalization.CultureInfo.InvariantCulture)
+                strSQL &= ", [PackagingCost] = " & .PackagingCost.ToString(System.Globalization.CultureInfo.InvariantCulture)
                 strSQL &= ", [ProvisionalFlag] = " & .ProvisionalFlag
                 strSQL &= ", [ReferenceTypeID] = " & .ReferenceTypeID
                 strSQL &= ", [ReferenceID] = " & .ReferenceID
-                strSQL &= ", [FloorCost] = " & .FloorCost
+                strSQL &= ", [FloorCost] = " & .FloorCost.ToString(System.Globalization.CultureInfo.InvariantCulture)
                 strSQL &= ", [ReasonID] = " & .ReasonID
                 strSQL &= " WHERE "
                 strSQL &= "  ProductID = " & .ProductID
