@@ -160,16 +160,16 @@ Public Class clsCustomerProductCost
                 strInsertSQL &= "  " & .CustomerID
                 strInsertSQL &= ", " & .ProductID
                 strInsertSQL &= " ," & typConnection.dbcConnector.Date2SQL(.EffectiveDate.Date)
-                strInsertSQL &= ", " & .CostPrice
+                strInsertSQL &= ", " & .CostPrice.ToString(System.Globalization.CultureInfo.InvariantCulture)
                 ' LastUpdated always takes the database server's clock; any value already held in
                 ' the object is ignored.
                 strInsertSQL &= ", getdate() "
                 strInsertSQL &= ", " & typConnection.chlHandler.UserID
-                strInsertSQL &= ", " & .LabourCost
-                strInsertSQL &= ", " & .OverheadCost
-                strInsertSQL &= ", " & .MaterialCost
-                strInsertSQL &= ", " & .ExternalProcCost
-                strInsertSQL &= ", " & .PackagingCost
+                strInsertSQL &= ", " & .LabourCost.ToString(System.Globalization.CultureInfo.InvariantCulture)
+                strInsertSQL &= ", " & .OverheadCost.ToString(System.Globalization.CultureInfo.InvariantCulture)
+                strInsertSQL &= ", " & .MaterialCost.ToString(System.Globalization.CultureInfo.InvariantCulture)
+                strInsertSQL &= ", " & .ExternalProcCost.ToString(System.Globalization.CultureInfo.InvariantCulture)
+                strInsertSQL &= ", " & .PackagingCost.ToString(System.Globalization.CultureInfo.InvariantCulture)
 
                 strInsertSQL &= " ) " & vbNewLine
 
@@ -194,14 +194,14 @@ Public Class clsCustomerProductCost
                 strUpdateSQL = " UPDATE [CustomerProductCost] "
                 strUpdateSQL &= " SET "
                 'No need to update [EffectiveDate] because it has been joined on the where clause.
-                strUpdateSQL &= "  [CostPrice] = " & .CostPrice
+                strUpdateSQL &= "  [CostPrice] = " & .CostPrice.ToString(System.Globalization.CultureInfo.InvariantCulture)
                 strUpdateSQL &= ", [LastUpdated] = getdate() "
                 strUpdateSQL &= ", [UserID] = " & typConnection.chlHandler.UserID
-                strUpdateSQL &= ", [LabourCost] = " & .LabourCost
-                strUpdateSQL &= ", [OverheadCost] = " & .OverheadCost
-                strUpdateSQL &= ", [MaterialCost] = " & .MaterialCost
-                strUpdateSQL &= ", [ExternalProcCost] = " & .ExternalProcCost
-                strUpdateSQL &= ", [PackagingCost] = " & .PackagingCost
+                strUpdateSQL &= ", [LabourCost] = " & .LabourCost.ToString(System.Globalization.CultureInfo.InvariantCulture)
+                strUpdateSQL &= ", [OverheadCost] = " & .OverheadCost.ToString(System.Globalization.CultureInfo.InvariantCulture)
+                strUpdateSQL &= ", [MaterialCost] = " & .MaterialCost.ToString(System.Globalization.CultureInfo.InvariantCulture)
+                strUpdateSQL &= ", [ExternalProcCost] = " & .ExternalProcCost.ToString(System.Globalization.CultureInfo.InvariantCulture)
+                strUpdateSQL &= ", [PackagingCost] = " & .PackagingCost.ToString(System.Globalization.CultureInfo.InvariantCulture)
                 ' Rows are matched on customer, product and effective day rather than on ID, so an
                 ' effective date can never be moved by an update; a new date gives a new row.
                 strUpdateSQL &= " WHERE "
