@@ -317,6 +317,12 @@ Public Class EnginesTests
         Assert.Equal(10D, fnPrice(lProductID, 12D).UnitPrice)
         ' The special price ranks above the customer's contract price.
         Assert.Equal(17.5D, fnPrice(lSpecialID, 2D).UnitPrice)
+        ' A price without a customer takes the price for all customers, not the customer's own.
+        db.Exec("INSERT INTO SpecialPrice (ProductID, UOMID, CustomerID, Price, StartDate, EndDate, Active) VALUES (" & lSpecialID & ", " & lUOMID & ", 0, 19, '2025-01-01', '2025-12-31', 1)")
+        Assert.Equal(19D, engPricing.GetPrice(New Pricing.IMS_PricingDetail With {.ProductID = lSpecialID, .UnitOfMeasureID = lUOMID, .PricingDate = #6/1/2025#, .Qty = 2D}).UnitPrice)
+        ' A parent's fixed pricing date (before the special prices began) prices the customer's line.
+        Dim lParentID = db.Exec("INSERT INTO Debtor (DebtorNo, DebtorName, FixedPricingDate) VALUES ('P', 'Parent', '2024-06-01')")
+        Assert.Equal(20D, engPricing.GetPrice(New Pricing.IMS_PricingDetail With {.CustomerID = lCustomerID, .ParentID = lParentID, .ProductID = lSpecialID, .UnitOfMeasureID = lUOMID, .PricingDate = #6/1/2025#, .Qty = 2D}).UnitPrice)
         db.AssertNoErrors()
     End Sub
 
@@ -460,6 +466,10 @@ Public Class EnginesTests
         Assert.Equal(40D, typJune.UnitPrice)
         Assert.Equal(50D, typJune.ListPrice)
         Assert.Equal(60D, engPricing.GetListPrice(New Pricing.ProductPriceDetail With {.ProductID = lProductID, .UOMID = lUOMID, .PricingDate = #8/1/2025#, .Qty = 1}).UnitPrice)
+        ' The trade level changed on a later date than the list level: both latest prices still come back together.
+        db.Exec("INSERT INTO ProductPriceLevel (ProductID, UOMID, EffectiveDate, PriceLevelID, Price) VALUES (" & lProductID & ", " & lUOMID & ", '2025-03-01', " & lTradeID & ", 35)")
+        Dim typMarch = engPricing.GetPrice(New Pricing.ProductPriceDetail With {.CustomerID = lCustomerID, .ProductID = lProductID, .UOMID = lUOMID, .PricingDate = #6/1/2025#, .Qty = 1})
+        Assert.Equal({35D, 50D}, {typMarch.UnitPrice, typMarch.ListPrice})
         db.AssertNoErrors()
     End Sub
 

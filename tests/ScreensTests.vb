@@ -187,6 +187,19 @@ Public Class ScreensTests
     End Sub
 
     <Fact>
+    Public Sub ProductPriceLevelsChangedOnDifferentDatesShowAndSaveOnOneRow()
+        Using s = NewSession()
+            s.Exec("INSERT INTO ProductPriceLevel (ProductID, UOMID, EffectiveDate, PriceLevelID, Price) VALUES (1, " & EA(s) & ", '2024-01-01', 1, 20), (1, " & EA(s) & ", '2025-01-01', 2, 18)")
+            Dim frmLevels = s.frmMainWindow.GetMenuForm("mnuProductPriceLevels", True)
+            RatesSession.Lookup(frmLevels, "txtProduct", "P1")
+            AnsweringYes(s, Sub() RatesSession.Ctl(frmLevels, "btnSave").PerformClick())
+            ' LIST last changed in 2024 and TRADE in 2025: both prices are saved again as they stand.
+            Assert.Equal({"1|20", "2|18"}, Cells(s, "SELECT PriceLevelID, Price FROM ProductPriceLevel WHERE DATEDIFF(DAY, GETDATE(), EffectiveDate) = 0 AND UOMID = " & EA(s) & " ORDER BY PriceLevelID"))
+            Assert.Empty(s.chlHandler.ErrorLog)
+        End Using
+    End Sub
+
+    <Fact>
     Public Sub ProductPriceLevelsFillWithNoLevelTickedAsksForOne()
         Using s = NewSession()
             Dim frmLevels = s.frmMainWindow.GetMenuForm("mnuProductPriceLevels", True)
