@@ -244,6 +244,7 @@ Namespace Pricing
 					iNext = CInt(Val(typDataView(iRow)("DiscountLevel").ToString()))
 
 					If Not iNext = (iCurrent + 1) Then
+						typDataView.Sort = ""
 						_typConnection.chlHandler.MLMsg_Handler("frmPriceLevel_1", MsgBoxStyle.Exclamation)
 						Exit Function
 					End If
