@@ -317,7 +317,7 @@ Partial Public Class frmPromotionPrice
                     .Item("ProductStyleCode") = _txtBrowseBox.Code
                     .Item("ProductStyleDesc") = _txtBrowseBox.Description
 
-                    If gdvDiscountProducts.ActiveEditor Is Nothing = False Then gdvDiscountProducts.CloseEditor()
+                    If gdvDiscountProducts.ActiveEditor Is Nothing = False Then gdvDiscountProducts.ActiveEditor.Text = _txtBrowseBox.Code
                     Me.txtSupplyAltProdGroup.Text = ""
                     Me.txtSupplyAltProduct.Text = ""
                     Me.txtSupplyAltProductStyle.Text = ""
