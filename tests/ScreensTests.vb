@@ -122,6 +122,29 @@ Public Class ScreensTests
     End Sub
 
     <Fact>
+    Public Sub SpecialPriceInAnotherUnitThanTheSalesUnitIsEditedInPlace()
+        Using s = NewSession()
+            ' ACME's March price of P1 per KG (P1 sells in EA), and BOLT's one-day prices of P1 today per EA and per KG.
+            s.Exec("INSERT INTO SpecialPrice (ProductID, UOMID, CustomerID, Price, StartDate, EndDate, Active, UserID) SELECT 1, ID, 1, 7, '2026-03-01', '2026-03-31', 1, 1 FROM Param WHERE Param = 'UNIT_OF_MEASURE' AND Code = 'KG'")
+            For Each sUnit In {"EA", "KG"}
+                s.Exec("INSERT INTO SpecialPrice (ProductID, UOMID, CustomerID, Price, StartDate, EndDate, Active, UserID) SELECT 1, ID, 2, 9, '" & Today.ToString("yyyy-MM-dd") & "', '" & Today.ToString("yyyy-MM-dd") & "', 1, 1 FROM Param WHERE Param = 'UNIT_OF_MEASURE' AND Code = '" & sUnit & "'")
+            Next
+            Dim frmListing = s.frmMainWindow.GetMenuForm("mnuspecialprice_listbox", True)
+            Dim grdListing As DataGridView = RatesSession.Ctl(frmListing, "dgListing")
+            RatesSession.Lookup(frmListing, "txtCustomer", "ACME")
+            RatesSession.ClickCell(grdListing, 0, "Price")
+            RatesSession.ClickMenu(grdListing, "mnuspecialprice_edit")
+            Dim frmEdit = s.OpenForm("frmSpecialPrice_Edit")
+            Assert.Equal({"P1", "KG", "ACME"}, {RatesSession.Ctl(frmEdit, "txtProduct").Text, RatesSession.Ctl(frmEdit, "txtUOM").Text, RatesSession.Ctl(frmEdit, "txtCustomer").Text})
+            RatesSession.Ctl(frmEdit, "txtPrice").Text = "8"
+            RatesSession.Ctl(frmEdit, "btnSave").PerformClick()
+            ' ACME's KG price is changed in place; BOLT's prices are untouched.
+            Assert.Equal({"KG|1|8", "EA|2|9", "KG|2|9"}, Cells(s, "SELECT U.Code, CustomerID, Price FROM SpecialPrice SP INNER JOIN Param U ON U.ID = SP.UOMID ORDER BY SP.ID"))
+            Assert.Empty(s.chlHandler.ErrorLog)
+        End Using
+    End Sub
+
+    <Fact>
     Public Sub ProductCostsSaveTypedAndFilledCostsAndTheListingShowsThem()
         Using s = NewSession()
             Dim frmCost = s.frmMainWindow.GetMenuForm("mnuProductCost", True)
@@ -385,6 +408,10 @@ Public Class ScreensTests
     Public Sub CustomerProductCostsAreTypedOrCopiedFromTheProductCosts()
         Using s = NewSession()
             s.Exec("INSERT INTO ProductCost (ProductID, EffectiveDate, CostPrice) VALUES (1, '2026-01-01', 8)")
+            ' The rounding rules: a last digit below 5 down to 0, from 5 up to 9.
+            For iDigit = 0 To 9
+                s.Exec("INSERT INTO Rounding (Digit, DirectionID, NearestValue) SELECT " & iDigit & ", ID, " & If(iDigit < 5, "0", "9") & " FROM Param WHERE Param = 'ROUNDING_DIRECTION' AND Code = '" & If(iDigit < 5, "DOWN", "UP") & "'")
+            Next
             Dim frmCost = s.frmMainWindow.GetMenuForm("mnuCustomerProductCost", True)
             Dim grdCost As DataGridView = RatesSession.Ctl(frmCost, "grdProductCost")
             RatesSession.Lookup(frmCost, "txtCustomer", "ACME")
@@ -399,6 +426,18 @@ Public Class ScreensTests
             TypeCell(grdCost, 1, "CostPrice", "7")
             AnsweringYes(s, Sub() RatesSession.Ctl(frmCost, "btnSave").PerformClick())
             Assert.Equal({"1|1|8|1", "1|2|7|1"}, Cells(s, "SELECT CustomerID, ProductID, CostPrice, UserID FROM CustomerProductCost ORDER BY ProductID"))
+            ' Filled under a culture that writes a decimal comma, 8 and 7 + 10 % round on their last decimal digit, up to 9.
+            Dim ciUser = Threading.Thread.CurrentThread.CurrentCulture
+            Try
+                Threading.Thread.CurrentThread.CurrentCulture = New Globalization.CultureInfo("de-DE")
+                RatesSession.Ctl(frmCost, "rdoPercents").Checked = True
+                RatesSession.Ctl(frmCost, "txtAmount").Text = "10"
+                RatesSession.Ctl(frmCost, "chkRounding").Checked = True
+                AnsweringYes(s, Sub() RatesSession.Ctl(frmCost, "btnFillPrice").PerformClick())
+            Finally
+                Threading.Thread.CurrentThread.CurrentCulture = ciUser
+            End Try
+            Assert.Equal({8.9D, 7.9D}, CType(grdCost.DataSource, DataView).Cast(Of DataRowView).Select(Function(drv) CDec(drv("CostPrice"))).ToArray)
             Assert.Empty(s.chlHandler.ErrorLog)
         End Using
     End Sub
