@@ -1018,13 +1018,12 @@ Public Class Consignment
 					Select Case typConsignment.ExtraChargeLines(lLine)._ChargeCode
 						Case "FL" : iFuelLevyLineNo = lLine
 						Case "OPL" : iOnforwardingPalletRateRowIndex = lLine
-						Case "MIN"
-							' Only an active MIN row is recorded, so that fuel levy can leave
-							' SubTotal out of its base.
-							If .ExtraChargeLines(lLine).ChargeID > 0 Then iMinInvValueRowIndex = lLine
 					End Select
 
 					CalculateExtraChargeLine(sErrorMessage, typConsignment, lLine, typCalc)
+					' Only a MIN row still active once priced is recorded, so that fuel levy can
+					' leave SubTotal out of its base.
+					If .ExtraChargeLines(lLine)._ChargeCode = "MIN" AndAlso .ExtraChargeLines(lLine).ChargeID > 0 Then iMinInvValueRowIndex = lLine
 				Next lLine
 				Call GetTotalExtraCharges(typConsignment, decTotalOtherExtraCharges, decTotalOtherExtraCharges_Override, decTotalExtraCharges, decTotalOnforwarding_ExclOnforwardingMin, decDGAmount)
 				'MIN Amount Has Excluded For Calculating Fuel Levy

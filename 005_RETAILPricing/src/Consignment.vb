@@ -1050,16 +1050,16 @@ Public Class Consignment
                 'Stops as soon as it gets to the second extra charge line but gets fuel levy
                 For iCount As Integer = 0 To .ExtraChargeLines.Length - 1
                     ' No Exit For, so the last matching FL, OPL or MIN row wins. The MIN index is
-                    ' taken from ChargeID as it stands before that row is repriced below.
+                    ' taken from ChargeID after that row is repriced below, so it is set whenever
+                    ' the minimum invoice value was applied in this pass.
                     Select Case typConsignment.ExtraChargeLines(iCount)._ChargeCode
                         Case "FL"
                             iFuelLevyLineNo = iCount
                         Case "OPL"
                             iOnforwardingPalletRateRowIndex = iCount
-                        Case "MIN"
-                            If typConsignment.ExtraChargeLines(iCount).ChargeID > 0 Then iMinInvAmtLineNo = iCount
                     End Select
                     CalculateExtraChargeLine(sErrorMessage, typConsignment, iCount, typCalc)
+                    If typConsignment.ExtraChargeLines(iCount)._ChargeCode = "MIN" AndAlso typConsignment.ExtraChargeLines(iCount).ChargeID > 0 Then iMinInvAmtLineNo = iCount
                 Next
 
                 ' The MIN row is skipped in these totals. Fuel levy and the OCM, OCUB and OFR
