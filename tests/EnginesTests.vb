@@ -258,6 +258,24 @@ Public Class EnginesTests
         Assert.Equal(20D, typOrder.SubTotal)
         Assert.Equal(2D, typOrder.Tax)
         Assert.Equal(22D, typOrder.TotalAmount)
+
+        ' A kit of 2 picked on two components charged per unit: 2 x 1.50 each, though the kit line is charged per line.
+        db.Preference("PRICING", "PRICE_KIT_PICKS_ON_COMPONENT_LINE", db.ParamID("YES_NO", "YES"))
+        Dim typKitOrder As New cls_CustomerOrder With {.OrderDate = #6/1/2025#, .CustomerID = lCustomerID, .WarehouseID = lWarehouseID}
+        Dim typKit As New cls_CustomerOrderLine With {.ProductID = 3, .QtyOrdered = 2, .ChargingUOMID = db.ParamID("UNIT_OF_MEASURE", "LINE"), ._IsKitProduct = True, ._IsKitPick = True}
+        For Each sComponent In {"C1", "C2"}
+            typKit.BatchDetailLines.Add(New cls_CustomerOrderBatchDetail With {.ProductID = db.Product(sComponent), .ChargingUOMID = db.ParamID("UNIT_OF_MEASURE", "EA")})
+        Next
+        typKitOrder.CustomerOrderLines.Add(typKit)
+        Assert.True(New Pricing.CustomerOrder(db.typConnection).Calculate(typKitOrder))
+        Assert.Equal(6D, typKitOrder.CustomerOrderLines(0).LineTotal)
+
+        ' A fuel levy of 10% on the subtotal of 10 x 1.50 counts in the extra charges, the tax and the total.
+        WarehouseFuelLevy(db, lCustomerID, "APPLY_WMS_FUEL_LEVY_TO_CUSTOMERORDER_SUBTOTAL")
+        Dim typLevyOrder As New cls_CustomerOrder With {.OrderDate = #6/1/2025#, .CustomerID = lCustomerID, .WarehouseID = lWarehouseID}
+        typLevyOrder.CustomerOrderLines.Add(New cls_CustomerOrderLine With {.ProductID = 1, .QtyOrdered = 10})
+        Assert.True(New Pricing.CustomerOrder(db.typConnection).Calculate(typLevyOrder))
+        Assert.Equal({15D, 1.5D, 1.65D, 18.15D}, {typLevyOrder.SubTotal, typLevyOrder.TotalExtraCharges, typLevyOrder.Tax, typLevyOrder.TotalAmount})
         db.AssertNoErrors()
     End Sub
 
@@ -276,6 +294,13 @@ Public Class EnginesTests
         Assert.Equal(14D, typOrder.StockOrderLines(0).LineTotal)
         Assert.Equal(14D, typOrder.SubTotal)
         Assert.Equal(15.4D, typOrder.TotalAmount)
+
+        ' Priced again for 10 with a fuel levy of 10% on the new subtotal, counted in the extra charges, the tax and the total.
+        WarehouseFuelLevy(db, lCustomerID, "APPLY_WMS_FUEL_LEVY_TO_STOCKORDER_SUBTOTAL")
+        typOrder.StockOrderLines(0).QtyOrdered = 10
+        Assert.True(New Pricing.StockOrder(db.typConnection).Calculate(typOrder))
+        Assert.Equal({"FUEL 2"}, typOrder.StockOrderExtraCharges.Select(Function(ec) ec._ChargeCode & " " & ec.ChargeTotal.ToString("0.##")))
+        Assert.Equal({20D, 2D, 2.2D, 24.2D}, {typOrder.SubTotal, typOrder.TotalExtraCharges, typOrder.Tax, typOrder.TotalAmount})
         db.AssertNoErrors()
     End Sub
 
@@ -498,6 +523,14 @@ Public Class EnginesTests
         Assert.Equal(100D, CDec(typSundry.MaterialCost))
         Assert.Equal(200D, CDec(typSundry.CostPrice))
         db.AssertNoErrors()
+    End Sub
+
+    ''' <summary>The user's warehouse fuel levy: 10% for the customer (pricing code WMS_FL, charge FUEL), its base taking the order's subtotal under sSubtotalKey.</summary>
+    Private Sub WarehouseFuelLevy(ByVal db As EngineDb, ByVal lCustomerID As Long, ByVal sSubtotalKey As String)
+        db.Preference("PRICING", "WMS_FUEL_LEVY_PRICING", db.Exec("INSERT INTO Param (Param, Code, Description, TextField3, NumField1) VALUES ('PRICING_CODE', 'WMS_FL', 'Warehouse fuel levy', '3', " & db.ParamID("PRICING_TABLE", "CUSTOMER") & ")"))
+        db.AddRate("WMS_FL", {lCustomerID}, #1/1/2024#, 10D, 0D)
+        db.Preference("PRICING", "FUEL_LEVY_CHARGE", db.Exec("INSERT INTO Param (Param, Code, Description) VALUES ('SERVICE_CODE', 'FUEL', 'Fuel levy')"))
+        db.Preference("PRICING", sSubtotalKey, db.ParamID("YES_NO", "YES"))
     End Sub
 
     ''' <summary>A consignment of 100 kg / 0.2 m3 from SYD to MEL in zone Z1, with line-haul, area-to-area and cubic rates.</summary>
