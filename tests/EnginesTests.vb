@@ -125,6 +125,21 @@ Public Class EnginesTests
     End Sub
 
     <Fact>
+    Public Sub ConsignmentPricedInTonnesAddsTheFixedValueOnce()
+        Dim db As New EngineDb
+        Dim lCustomerID = db.Customer()
+        Dim lZoneID = db.Exec("INSERT INTO ChargeZone (Code, Description) VALUES ('Z1', 'Zone one')")
+        db.Preference("PRICING", "USE_TONNES_FOR_WEIGHT_CALC", clsYesNoVar.Yes(db.typConnection))
+        db.AddRate("GF", {lCustomerID, lZoneID}, #1/1/2024#, 0D, 0D, {0D, 999999D, 10D, 500D})
+        Dim typConsignment = db.Consignment(lCustomerID, lZoneID, 100D, 0D)
+
+        ' 0.1 t x 500 plus the fixed 10.
+        Assert.True(New Pricing.Consignment(db.chlHandler).Calculate(typConsignment))
+        Assert.Equal(60D, typConsignment.SubTotal)
+        db.AssertNoErrors()
+    End Sub
+
+    <Fact>
     Public Sub ConsignmentLineThatFindsNoRateCarriesItsFailureReason()
         Dim db As New EngineDb
         Dim lCustomerID = db.Customer()
@@ -160,6 +175,23 @@ Public Class EnginesTests
     End Sub
 
     <Fact>
+    Public Sub PalletLineIsRaisedToTheRatesMinimum()
+        Dim db As New EngineDb
+        Dim lCustomerID = db.Customer()
+        Dim lZoneID = db.Exec("INSERT INTO ChargeZone (Code, Description) VALUES ('Z1', 'Zone one')")
+        Dim lAltUOMID = db.Exec("INSERT INTO ProdAltUOM (ProductID, UOMID) VALUES (0, " & db.ParamID("UNIT_OF_MEASURE", "PAL_EUR") & ")")
+        db.AddRate("GF", {lCustomerID, lZoneID}, #1/1/2024#, 0D, 50D, {0D, 999999D, 0D, 10D})
+        Dim typConsignment = db.Consignment(lCustomerID, lZoneID, 100D, 0D)
+        db.Exec("INSERT INTO TMS_ConsignmentLine (ConsignmentID, LineNumber, Items, Weight, Pallets, ProdAltUOMID) VALUES (" & typConsignment.ID & ", 2, 2, 300, 2, " & lAltUOMID & ")")
+        typConsignment.ConsignmentLines = clsConsignmentLine.GetConsignmentLines(typConsignment.ID, db.typConnection, clsConsignmentLine.EnumConsignmentLineTable.TMS_ConsignmentLine, False)
+
+        ' 2 pallets x 10 is below the minimum of 50.
+        Call New Pricing.Consignment(db.chlHandler).Calculate(typConsignment)
+        Assert.Equal(50D, CDec(typConsignment.ConsignmentLines(1).LineTotal))
+        db.AssertNoErrors()
+    End Sub
+
+    <Fact>
     Public Sub ConsignmentUnderAZoneMainCodeIsPricedAsGeneralFreight()
         Dim db As New EngineDb
         Dim lCustomerID = db.Customer()
@@ -172,6 +204,29 @@ Public Class EnginesTests
         Assert.True(New Pricing.Consignment(db.chlHandler).Calculate(typConsignment))
         Assert.Equal(50D, typConsignment.SubTotal)
         Assert.Equal(DBConnector.YesNoType.Yes, typConsignment.PricedOK)
+        db.AssertNoErrors()
+    End Sub
+
+    <Fact>
+    Public Sub ConsignmentUnderSeveralMainCodesSumsTheirChargesAndKeepsTheManualLine()
+        Dim db As New EngineDb
+        Dim lCustomerID = db.Customer()
+        Dim lZoneID = db.Exec("INSERT INTO ChargeZone (Code, Description) VALUES ('Z1', 'Zone one')")
+        ' The user lists two main pricing codes, each with its rate.
+        db.Preference("PRICING", "USE_MULTIPLE_MAIN_CODES", clsYesNoVar.Yes(db.typConnection))
+        For Each sCode In {"GF", "ZONE"}
+            db.Exec("INSERT INTO Param (Param, Code, Description, NumField1) VALUES ('MAIN_PRICING_CODES', '" & sCode & "', '" & sCode & "', " & db.ParamID("PRICING_CODE", sCode) & ")")
+        Next
+        db.AddRate("GF", {lCustomerID, lZoneID}, #1/1/2024#, 0D, 0D, {0D, 999999D, 0D, 0.5D})
+        db.AddRate("ZONE", {lCustomerID, lZoneID}, #1/1/2024#, 0D, 0D, {0D, 999999D, 0D, 0.3D})
+        Dim typConsignment = db.Consignment(lCustomerID, lZoneID, 100D, 0D)
+        db.Exec("INSERT INTO TMS_ConsignmentLine (ConsignmentID, LineNumber, Items, Weight, UseManualPrice, ManualPrice) VALUES (" & typConsignment.ID & ", 2, 1, 80, 1, 20)")
+        typConsignment.ConsignmentLines = clsConsignmentLine.GetConsignmentLines(typConsignment.ID, db.typConnection, clsConsignmentLine.EnumConsignmentLineTable.TMS_ConsignmentLine, False)
+
+        ' The priced line 100 x 0.50 + 100 x 0.30, the manual line at its price.
+        Assert.True(New Pricing.Consignment(db.chlHandler).Calculate(typConsignment))
+        Assert.Equal({80D, 20D}, typConsignment.ConsignmentLines.Select(Function(ln) CDec(ln.LineTotal)))
+        Assert.Equal(100D, typConsignment.SubTotal)
         db.AssertNoErrors()
     End Sub
 
@@ -203,6 +258,24 @@ Public Class EnginesTests
         Assert.Equal(20D, typOrder.SubTotal)
         Assert.Equal(2D, typOrder.Tax)
         Assert.Equal(22D, typOrder.TotalAmount)
+
+        ' A kit of 2 picked on two components charged per unit: 2 x 1.50 each, though the kit line is charged per line.
+        db.Preference("PRICING", "PRICE_KIT_PICKS_ON_COMPONENT_LINE", db.ParamID("YES_NO", "YES"))
+        Dim typKitOrder As New cls_CustomerOrder With {.OrderDate = #6/1/2025#, .CustomerID = lCustomerID, .WarehouseID = lWarehouseID}
+        Dim typKit As New cls_CustomerOrderLine With {.ProductID = 3, .QtyOrdered = 2, .ChargingUOMID = db.ParamID("UNIT_OF_MEASURE", "LINE"), ._IsKitProduct = True, ._IsKitPick = True}
+        For Each sComponent In {"C1", "C2"}
+            typKit.BatchDetailLines.Add(New cls_CustomerOrderBatchDetail With {.ProductID = db.Product(sComponent), .ChargingUOMID = db.ParamID("UNIT_OF_MEASURE", "EA")})
+        Next
+        typKitOrder.CustomerOrderLines.Add(typKit)
+        Assert.True(New Pricing.CustomerOrder(db.typConnection).Calculate(typKitOrder))
+        Assert.Equal(6D, typKitOrder.CustomerOrderLines(0).LineTotal)
+
+        ' A fuel levy of 10% on the subtotal of 10 x 1.50 counts in the extra charges, the tax and the total.
+        WarehouseFuelLevy(db, lCustomerID, "APPLY_WMS_FUEL_LEVY_TO_CUSTOMERORDER_SUBTOTAL")
+        Dim typLevyOrder As New cls_CustomerOrder With {.OrderDate = #6/1/2025#, .CustomerID = lCustomerID, .WarehouseID = lWarehouseID}
+        typLevyOrder.CustomerOrderLines.Add(New cls_CustomerOrderLine With {.ProductID = 1, .QtyOrdered = 10})
+        Assert.True(New Pricing.CustomerOrder(db.typConnection).Calculate(typLevyOrder))
+        Assert.Equal({15D, 1.5D, 1.65D, 18.15D}, {typLevyOrder.SubTotal, typLevyOrder.TotalExtraCharges, typLevyOrder.Tax, typLevyOrder.TotalAmount})
         db.AssertNoErrors()
     End Sub
 
@@ -221,6 +294,13 @@ Public Class EnginesTests
         Assert.Equal(14D, typOrder.StockOrderLines(0).LineTotal)
         Assert.Equal(14D, typOrder.SubTotal)
         Assert.Equal(15.4D, typOrder.TotalAmount)
+
+        ' Priced again for 10 with a fuel levy of 10% on the new subtotal, counted in the extra charges, the tax and the total.
+        WarehouseFuelLevy(db, lCustomerID, "APPLY_WMS_FUEL_LEVY_TO_STOCKORDER_SUBTOTAL")
+        typOrder.StockOrderLines(0).QtyOrdered = 10
+        Assert.True(New Pricing.StockOrder(db.typConnection).Calculate(typOrder))
+        Assert.Equal({"FUEL 2"}, typOrder.StockOrderExtraCharges.Select(Function(ec) ec._ChargeCode & " " & ec.ChargeTotal.ToString("0.##")))
+        Assert.Equal({20D, 2D, 2.2D, 24.2D}, {typOrder.SubTotal, typOrder.TotalExtraCharges, typOrder.Tax, typOrder.TotalAmount})
         db.AssertNoErrors()
     End Sub
 
@@ -262,6 +342,12 @@ Public Class EnginesTests
         Assert.Equal(10D, fnPrice(lProductID, 12D).UnitPrice)
         ' The special price ranks above the customer's contract price.
         Assert.Equal(17.5D, fnPrice(lSpecialID, 2D).UnitPrice)
+        ' A price without a customer takes the price for all customers, not the customer's own.
+        db.Exec("INSERT INTO SpecialPrice (ProductID, UOMID, CustomerID, Price, StartDate, EndDate, Active) VALUES (" & lSpecialID & ", " & lUOMID & ", 0, 19, '2025-01-01', '2025-12-31', 1)")
+        Assert.Equal(19D, engPricing.GetPrice(New Pricing.IMS_PricingDetail With {.ProductID = lSpecialID, .UnitOfMeasureID = lUOMID, .PricingDate = #6/1/2025#, .Qty = 2D}).UnitPrice)
+        ' A parent's fixed pricing date (before the special prices began) prices the customer's line.
+        Dim lParentID = db.Exec("INSERT INTO Debtor (DebtorNo, DebtorName, FixedPricingDate) VALUES ('P', 'Parent', '2024-06-01')")
+        Assert.Equal(20D, engPricing.GetPrice(New Pricing.IMS_PricingDetail With {.CustomerID = lCustomerID, .ParentID = lParentID, .ProductID = lSpecialID, .UnitOfMeasureID = lUOMID, .PricingDate = #6/1/2025#, .Qty = 2D}).UnitPrice)
         db.AssertNoErrors()
     End Sub
 
@@ -405,6 +491,10 @@ Public Class EnginesTests
         Assert.Equal(40D, typJune.UnitPrice)
         Assert.Equal(50D, typJune.ListPrice)
         Assert.Equal(60D, engPricing.GetListPrice(New Pricing.ProductPriceDetail With {.ProductID = lProductID, .UOMID = lUOMID, .PricingDate = #8/1/2025#, .Qty = 1}).UnitPrice)
+        ' The trade level changed on a later date than the list level: both latest prices still come back together.
+        db.Exec("INSERT INTO ProductPriceLevel (ProductID, UOMID, EffectiveDate, PriceLevelID, Price) VALUES (" & lProductID & ", " & lUOMID & ", '2025-03-01', " & lTradeID & ", 35)")
+        Dim typMarch = engPricing.GetPrice(New Pricing.ProductPriceDetail With {.CustomerID = lCustomerID, .ProductID = lProductID, .UOMID = lUOMID, .PricingDate = #6/1/2025#, .Qty = 1})
+        Assert.Equal({35D, 50D}, {typMarch.UnitPrice, typMarch.ListPrice})
         db.AssertNoErrors()
     End Sub
 
@@ -433,6 +523,14 @@ Public Class EnginesTests
         Assert.Equal(100D, CDec(typSundry.MaterialCost))
         Assert.Equal(200D, CDec(typSundry.CostPrice))
         db.AssertNoErrors()
+    End Sub
+
+    ''' <summary>The user's warehouse fuel levy: 10% for the customer (pricing code WMS_FL, charge FUEL), its base taking the order's subtotal under sSubtotalKey.</summary>
+    Private Sub WarehouseFuelLevy(ByVal db As EngineDb, ByVal lCustomerID As Long, ByVal sSubtotalKey As String)
+        db.Preference("PRICING", "WMS_FUEL_LEVY_PRICING", db.Exec("INSERT INTO Param (Param, Code, Description, TextField3, NumField1) VALUES ('PRICING_CODE', 'WMS_FL', 'Warehouse fuel levy', '3', " & db.ParamID("PRICING_TABLE", "CUSTOMER") & ")"))
+        db.AddRate("WMS_FL", {lCustomerID}, #1/1/2024#, 10D, 0D)
+        db.Preference("PRICING", "FUEL_LEVY_CHARGE", db.Exec("INSERT INTO Param (Param, Code, Description) VALUES ('SERVICE_CODE', 'FUEL', 'Fuel levy')"))
+        db.Preference("PRICING", sSubtotalKey, db.ParamID("YES_NO", "YES"))
     End Sub
 
     ''' <summary>A consignment of 100 kg / 0.2 m3 from SYD to MEL in zone Z1, with line-haul, area-to-area and cubic rates.</summary>
@@ -806,9 +904,43 @@ Public Class EnginesTests
         Dim engPricing As New Pricing.Inventory_Pricing(db.typConnection)
         Assert.Equal(10D, engPricing.GetPrice(New Pricing.IMS_PricingDetail With {.CustomerID = lToID, .ProductID = lProductID, .UnitOfMeasureID = lUOMID, .PricingDate = #8/1/2025#, .Qty = 12}).UnitPrice)
 
+        ' The same rates copied again to a third customer, keeping their own date: the copy is made from them as stored.
+        Dim lThirdID = db.Exec("INSERT INTO Debtor (DebtorNo, DebtorName) VALUES ('C3', 'Customer three')")
+        Assert.True(clsCopy.CopyPricingToCustomer(lCodeID, lFromID, lThirdID, #1/1/2024#, True, Nothing, Nothing, Nothing, "Copied", True))
+        Assert.Equal(10D, engPricing.GetPrice(New Pricing.IMS_PricingDetail With {.CustomerID = lThirdID, .ProductID = lProductID, .UnitOfMeasureID = lUOMID, .PricingDate = #3/1/2025#, .Qty = 12}).UnitPrice)
+        ' A customer without rates has nothing to copy: the customer it is copied to keeps its one rate.
+        Dim lEmptyID = db.Exec("INSERT INTO Debtor (DebtorNo, DebtorName) VALUES ('C4', 'Customer four')")
+        Assert.True(clsCopy.CopyPricingToCustomer(lCodeID, lEmptyID, lThirdID, #1/1/2024#, True, #7/1/2025#, Nothing, Nothing, "Copied", True))
+        Assert.Equal(1, CInt(db.dbcConnector.GetDataTable("SELECT COUNT(*) FROM PricingHeader WHERE PricingTableID_1 = " & lThirdID).Rows(0)(0)))
+        ' A fractional amount copied where the decimal separator is a comma.
+        db.Exec("UPDATE PricingQuantityBreak SET FixedValue = 9.5 WHERE FixedValue = 10")
+        Dim cultureWas = Threading.Thread.CurrentThread.CurrentCulture
+        Threading.Thread.CurrentThread.CurrentCulture = New Globalization.CultureInfo("de-DE")
+        Try
+            Assert.True(clsCopy.CopyPricingToCustomer(lCodeID, lFromID, lEmptyID, #1/1/2024#, True, Nothing, Nothing, Nothing, "Copied", True))
+        Finally
+            Threading.Thread.CurrentThread.CurrentCulture = cultureWas
+        End Try
+        Assert.Equal(9.5D, engPricing.GetPrice(New Pricing.IMS_PricingDetail With {.CustomerID = lEmptyID, .ProductID = lProductID, .UnitOfMeasureID = lUOMID, .PricingDate = #3/1/2025#, .Qty = 12}).UnitPrice)
+
         Assert.True(clsCopy.DeletePricingForCustomer(lToID, lCodeID))
         Assert.Equal(0, CInt(db.dbcConnector.GetDataTable("SELECT COUNT(*) FROM PricingHeader WHERE PricingTableID_1 = " & lToID).Rows(0)(0)))
         Assert.Equal(1, CInt(db.dbcConnector.GetDataTable("SELECT COUNT(*) FROM PricingHeader WHERE PricingTableID_1 = " & lFromID).Rows(0)(0)))
+        db.AssertNoErrors()
+    End Sub
+
+    <Fact>
+    Public Sub CustomerPricingIsCopiedWhereTheCustomerIsNotTheCodesFirstTable()
+        Dim db As New EngineDb
+        Dim lFromID = db.Customer()
+        Dim lToID = db.Exec("INSERT INTO Debtor (DebtorNo, DebtorName) VALUES ('C2', 'Customer two')")
+        Dim lProductID = db.Product("P1")
+        Dim lCodeID = db.Exec("INSERT INTO Param (Param, Code, Description, TextField3, FlagField1, NumField1, NumField2) VALUES ('PRICING_CODE', 'PROD_CUST', 'Product customer price', '5', 1, " &
+                              db.ParamID("PRICING_TABLE", "PRODUCT") & ", " & db.ParamID("PRICING_TABLE", "CUSTOMER") & ")")
+        db.AddRate("PROD_CUST", {lProductID, lFromID}, #1/1/2024#, 0D, 0D, {0D, 999999D, 12D, 0D})
+
+        Assert.True(New Pricing.clsCopyCustomerPricing(db.typConnection).CopyPricingToCustomer(lCodeID, lFromID, lToID, #1/1/2024#, True, Nothing, Nothing, Nothing, "Copied", True))
+        Assert.Equal(1, CInt(db.dbcConnector.GetDataTable("SELECT COUNT(*) FROM PricingHeader WHERE PricingTableID_1 = " & lProductID & " AND PricingTableID_2 = " & lToID).Rows(0)(0)))
         db.AssertNoErrors()
     End Sub
 
