@@ -185,9 +185,10 @@ Public Class EnginesTests
         db.Exec("INSERT INTO TMS_ConsignmentLine (ConsignmentID, LineNumber, Items, Weight, Pallets, ProdAltUOMID) VALUES (" & typConsignment.ID & ", 2, 2, 300, 2, " & lAltUOMID & ")")
         typConsignment.ConsignmentLines = clsConsignmentLine.GetConsignmentLines(typConsignment.ID, db.typConnection, clsConsignmentLine.EnumConsignmentLineTable.TMS_ConsignmentLine, False)
 
-        ' 2 pallets x 10 is below the minimum of 50.
-        Call New Pricing.Consignment(db.chlHandler).Calculate(typConsignment)
+        ' 2 pallets x 10 is below the minimum of 50; the consignment is the 100 kg line at 10 a kg and the pallet line.
+        Assert.True(New Pricing.Consignment(db.chlHandler).Calculate(typConsignment))
         Assert.Equal(50D, CDec(typConsignment.ConsignmentLines(1).LineTotal))
+        Assert.Equal(1050D, typConsignment.SubTotal)
         db.AssertNoErrors()
     End Sub
 

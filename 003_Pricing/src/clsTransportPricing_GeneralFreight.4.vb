@@ -549,6 +549,7 @@ Implements IConsignmentPricingInterface
                 End If
 
                 typLine.LineTotal = decPrice
+                _typCalc.TotalPalletCharges += decPrice
                 typLine.PricedOK = DBConnector.YesNoType.Yes
 
                 thisCommodityDetail.ChargedAsPallet = True

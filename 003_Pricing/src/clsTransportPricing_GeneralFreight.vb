@@ -270,6 +270,7 @@ Namespace Pricing
                     GetSenderReceiverDefault(typConsignmentCloned)
 
                     Dim decWeightPriceOfCodes As Decimal = 0
+                    Dim decPalletChargesOfCodes As Decimal = 0
                     For Each typPrcCode In _lstMainPricingCodes
 
 
@@ -308,6 +309,7 @@ Namespace Pricing
                                 CalculateProductCharges(typLineChargeDetail, typConsignmentCloned, sProjectedResult, typPrcCode)
 
                                 CalculatePalletCharges(typLineChargeDetail, typConsignmentCloned, sProjectedResult, typPrcCode)
+                                decPalletChargesOfCodes += _typCalc.TotalPalletCharges
 
                                 CalculateWeightCharges(typConsignmentCloned, sProjectedResult, typLineChargeDetail, typPrcCode)
                                 decWeightPriceOfCodes += _typCalc.TotalWeightPrice
@@ -343,6 +345,7 @@ Namespace Pricing
 
                     If _lstMainPricingCodes.Count > 1 Then
                         _typCalc.TotalWeightPrice = decWeightPriceOfCodes
+                        _typCalc.TotalPalletCharges = decPalletChargesOfCodes
                         Dim decChargeQuantity As Decimal
 
                         ' Merge of per-code results: line totals are summed, the charge quantity
