@@ -3,7 +3,7 @@ Namespace Pricing
 ''' <summary>
 ''' Kind of criteria table a pricing code line uses. The value is the NumField1 of the
 ''' PRICING_TABLE_TYPE_ENUM parameter row (PRICING_TABLE rows point at it); None (0) is no table. The numbers the
-''' code compares as literals are kept: frmPricing.8 (1, 18, 19, 39, 42), DynamicSupplierSalesPrice (2, 21, 31, 32, 49).
+''' code compares as literals are kept: frmPricing.TableFilters (1, 18, 19, 39, 42), DynamicSupplierSalesPrice (2, 21, 31, 32, 49).
 ''' </summary>
 Public Enum enumPricingTableType
     None = 0
