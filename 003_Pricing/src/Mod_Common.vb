@@ -26,8 +26,8 @@ Public Class clsExportClass
 			Dim strmFile As Stream
 			' Strips bracketed one- or two-digit counters from the name, so "Prices (2)" or
 			' "Prices (12)" both become "Prices ".
-			Dim simRExpect As System.Text.RegularExpressions.Regex = New Text.RegularExpressions.Regex("(\(\d\))", System.Text.RegularExpressions.RegexOptions.ExplicitCapture)
-			Dim doubleRExpect As System.Text.RegularExpressions.Regex = New System.Text.RegularExpressions.Regex("(\(\d\d\))", System.Text.RegularExpressions.RegexOptions.ExplicitCapture)
+			Dim rgxOneDigitCounter As System.Text.RegularExpressions.Regex = New Text.RegularExpressions.Regex("(\(\d\))", System.Text.RegularExpressions.RegexOptions.ExplicitCapture)
+			Dim rgxTwoDigitCounter As System.Text.RegularExpressions.Regex = New System.Text.RegularExpressions.Regex("(\(\d\d\))", System.Text.RegularExpressions.RegexOptions.ExplicitCapture)
 
 			If dgrGrid.TableStyles.Count() = 0 Then
 				MessageBox.Show("Export only supported on grid using the DataGridTableStyles.")
@@ -40,8 +40,8 @@ Public Class clsExportClass
 			End If
 
 			'Clean file name of invalid characters.
-			frmFileName = simRExpect.Replace(frmFileName, "")
-			frmFileName = doubleRExpect.Replace(frmFileName, "")
+			frmFileName = rgxOneDigitCounter.Replace(frmFileName, "")
+			frmFileName = rgxTwoDigitCounter.Replace(frmFileName, "")
 
 			frmFileName = Replace(frmFileName, "\", "")
 			frmFileName = Replace(frmFileName, "/", "")

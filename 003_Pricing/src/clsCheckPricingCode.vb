@@ -270,7 +270,7 @@ Public Class clsCheckPricingCode
     Public Function GetAlignmentProblemsDataset() As DataTable
         ' Returns table with rows with pricing tables which don't match with the pricing code 
 
-        Dim dteReturn As DataTable = Nothing
+        Dim dtbReturn As DataTable = Nothing
 
         Try
             Dim sSQL As String = ""
@@ -283,13 +283,13 @@ Public Class clsCheckPricingCode
             sSQL &= GetSQL_UnmatchedCriteria() & vbNewLine
             sSQL &= " ORDER BY PCODE.Code, PH.ID " & vbNewLine
 
-            dteReturn = _typConnection.dbcConnector.GetDataTable(sSQL)
+            dtbReturn = _typConnection.dbcConnector.GetDataTable(sSQL)
 
         Catch ex As Exception
             Call _typConnection.chlHandler.Err_Handler(Reflection.MethodBase.GetCurrentMethod.Name, ex, vbCritical)
         End Try
 
-        Return dteReturn
+        Return dtbReturn
     End Function
 
     ''' <summary>

@@ -241,7 +241,7 @@ Public Class clsGetPromoPrice
             Dim bolContinue As Boolean = True
             Dim lstLinesFound As New List(Of cls_GetPromoPriceLine)
             Dim lstAffectedProducts As New List(Of cls_GetPromoPriceLine)
-            Dim bTotalDiscount As Decimal
+            Dim decBestTotalDiscount As Decimal
 
             Dim typConnVar As clsConnectionVars = clsCommonFunctions.InitialiseConnectionVar(chlHandler, chlHandler.DatabaseObject, chlHandler.MultiLingualObject, prmParameters)
 
@@ -266,7 +266,7 @@ Public Class clsGetPromoPrice
             End Select
 
             'Convert the datarecords into cls_PromotionPrice objects
-            Dim iRow As DataRow
+            Dim drPromotion As DataRow
             Dim datThisPromo As cls_PromotionPrice
             Dim lstPromos As New List(Of cls_PromotionPrice)
             Dim lstUsedPromos As New List(Of cls_PromotionPrice)
@@ -279,8 +279,8 @@ Public Class clsGetPromoPrice
             Dim decTotalDisc As Decimal
             Dim bPromoFound As Boolean
 
-            For Each iRow In rsResults.Tables(0).Rows
-                datThisPromo = clsPromotionPrice.Populate_PromotionPrice(iRow, typConnVar)
+            For Each drPromotion In rsResults.Tables(0).Rows
+                datThisPromo = clsPromotionPrice.Populate_PromotionPrice(drPromotion, typConnVar)
 
                 ' Product lists are loaded once here and reused across all rounds.
                 If datThisPromo.MultipleProductsFlag = YesNoType.Yes Then
@@ -315,11 +315,11 @@ Public Class clsGetPromoPrice
                             iPromo._IsValid = True
                             ' A candidate replaces the best only with a strictly larger discount,
                             ' so on a tie the promotion read first stays.
-                            If resultsCheapest Is Nothing OrElse decTotalDisc > bTotalDiscount Then
+                            If resultsCheapest Is Nothing OrElse decTotalDisc > decBestTotalDiscount Then
                                 'The promo and lines is CHEAPER than the previous PromoResults  
                                 resultsCheapest = tmpResults
                                 lstLinesOfCheapestPromo = tmpLinesFound
-                                bTotalDiscount = decTotalDisc
+                                decBestTotalDiscount = decTotalDisc
                                 cheapestPromo = iPromo
                             End If
                             ' ProcessPromoPrice marks the lines it uses as processed. They are

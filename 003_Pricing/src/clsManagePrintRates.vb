@@ -1485,30 +1485,30 @@ Public Class clsManagePrintRates
                 ' TextField1 labels the fallback value and TextField2 the primary one.
                 Dim blnMinValueFlag As Boolean = (grdCode.PricingCode.prmPricingCode.FlagField1 = 1)
                 Dim sDescription As String
-                Dim devColimentype As New DevExpress.XtraGrid.Columns.GridColumn
+                Dim colValue As New DevExpress.XtraGrid.Columns.GridColumn
                 Dim sCodeDesc As String = ""
                 If blnMinValueFlag Then
-                    devColimentype.FieldName = "ValuePerUnit"
-                    If cvView.GetRowCellValue(0, devColimentype) = 0 Then
-                        devColimentype.FieldName = "FixedValue"
-                        sTemp = cvView.GetRowCellDisplayText(0, devColimentype)
+                    colValue.FieldName = "ValuePerUnit"
+                    If cvView.GetRowCellValue(0, colValue) = 0 Then
+                        colValue.FieldName = "FixedValue"
+                        sTemp = cvView.GetRowCellDisplayText(0, colValue)
                         sTemp = System.Web.HttpUtility.HtmlEncode(sTemp)
                         sDescription = grdCode.PricingCode.prmPricingCode.TextField1
                     Else
-                        sTemp = cvView.GetRowCellDisplayText(0, devColimentype)
+                        sTemp = cvView.GetRowCellDisplayText(0, colValue)
                         sTemp = System.Web.HttpUtility.HtmlEncode(sTemp)
                         sDescription = grdCode.PricingCode.prmPricingCode.TextField2
                     End If
 
                 Else
-                    devColimentype.FieldName = "FixedValue"
-                    If cvView.GetRowCellValue(0, devColimentype) = 0 Then
-                        devColimentype.FieldName = "MinimumValue"
-                        sTemp = cvView.GetRowCellDisplayText(0, devColimentype)
+                    colValue.FieldName = "FixedValue"
+                    If cvView.GetRowCellValue(0, colValue) = 0 Then
+                        colValue.FieldName = "MinimumValue"
+                        sTemp = cvView.GetRowCellDisplayText(0, colValue)
                         sTemp = System.Web.HttpUtility.HtmlEncode(sTemp)
                         sDescription = grdCode.PricingCode.prmPricingCode.TextField1
                     Else
-                        sTemp = cvView.GetRowCellDisplayText(0, devColimentype)
+                        sTemp = cvView.GetRowCellDisplayText(0, colValue)
                         sTemp = System.Web.HttpUtility.HtmlEncode(sTemp)
                         sDescription = grdCode.PricingCode.prmPricingCode.TextField2
                     End If

@@ -409,15 +409,15 @@ Public Class clsPricingAuditLog
             ' This maps the view's row handle to the underlying DataTable row, so sorting and
             ' filtering do not change which record opens. The result is negative for group rows or
             ' when no row is focused.
-            Dim lndx As Integer = gvAuditLogView.GetDataSourceRowIndex(gvAuditLogView.FocusedRowHandle)
+            Dim iDataSourceRow As Integer = gvAuditLogView.GetDataSourceRowIndex(gvAuditLogView.FocusedRowHandle)
 
-            If lndx >= 0 Then
+            If iDataSourceRow >= 0 Then
                 Dim typPricingAuditLogClass As New cls_PricingAuditLog
                 Dim frmPricingAuditLogDialogue As New frmPricingAuditLogDialogue(_typConnection)
 
                 ' Populate_PricingAuditLog reads Tables(0). The view's table must therefore be the
                 ' first table in its DataSet, or the wrong row is read.
-                typPricingAuditLogClass = Populate_PricingAuditLog(srcAuditLogSource.Table.DataSet, _typConnection, lndx)
+                typPricingAuditLogClass = Populate_PricingAuditLog(srcAuditLogSource.Table.DataSet, _typConnection, iDataSourceRow)
 
                 frmPricingAuditLogDialogue.PricingAuditLog = typPricingAuditLogClass
 

@@ -77,7 +77,7 @@ Public Class clsTransportPricing_ValueAddedCost
     Public Overloads Function Calculate(ByRef typConsignment As cls_TMS_Consignment) As Boolean Implements IConsignmentPricingInterface.Calculate
         Dim sCustomerPricingMethod As String = ""
         Dim typSearch As cls_PricingSearch
-        Dim eAddSquareKilos As enumValueAddCalcType
+        Dim eValueAddCalcType As enumValueAddCalcType
         Dim typConCost As cls_TMS_ConsignmentCost, dQuoteCharge As Decimal = 0
         Dim ynPricedOK As YesNoType = YesNoType.No
         Dim typcalc As New cls_TMSPricingCalculationVariables
@@ -124,14 +124,14 @@ Public Class clsTransportPricing_ValueAddedCost
             If _typMainPrcCode.SearchPricingValues(typSearch, True, True, False) <> TrueFalseErrorType.True Then
                 ' When the search fails, percentage is still used with whatever VariableValue the
                 ' search holds. The failure text is kept in sErrorMessage for the status bar.
-                eAddSquareKilos = enumValueAddCalcType.AddPercentage
+                eValueAddCalcType = enumValueAddCalcType.AddPercentage
 
                 clsTransportPricingCommon.SetConsignmentSearchFailedMessages(_typConnection, _typMainPrcCode, typConsignment, typSearch, sErrorMessage)
             Else
                 ' A zero value-adding type from the pricing table is treated as a percentage.
-                eAddSquareKilos = CType(_typMainPrcCode.GetFeedBackEnum(enumPricingTableType.ValueAddingType), enumValueAddCalcType)
-                If eAddSquareKilos = 0 Then
-                    eAddSquareKilos = enumValueAddCalcType.AddPercentage
+                eValueAddCalcType = CType(_typMainPrcCode.GetFeedBackEnum(enumPricingTableType.ValueAddingType), enumValueAddCalcType)
+                If eValueAddCalcType = 0 Then
+                    eValueAddCalcType = enumValueAddCalcType.AddPercentage
                 End If
             End If
 
@@ -153,7 +153,7 @@ Public Class clsTransportPricing_ValueAddedCost
                 ' ***********************
                 ' Calculate sales charges
                 ' ***********************
-                Select Case eAddSquareKilos
+                Select Case eValueAddCalcType
                     Case enumValueAddCalcType.AddPercentage
                         ' Percentage mark-up on total cost. Example: VariableValue 15 and cost 200
                         ' give 230.
@@ -178,7 +178,7 @@ Public Class clsTransportPricing_ValueAddedCost
                     typConsignment.ConsignmentCalcDescription.AppendLine(String.Format(", Subcontractor: {0:n2}", typConCost.SubContractorCost))
                     typConsignment.ConsignmentCalcDescription.Append(String.Format("Total Costs: {0:n2}", typConCost.TotalCost))
 
-                    Select Case eAddSquareKilos
+                    Select Case eValueAddCalcType
                         Case enumValueAddCalcType.AddPercentage
                             typConsignment.ConsignmentCalcDescription.AppendLine(String.Format(" with value adding of {0}%.", clsCommonFunctions.WholeOrFormat(typSearch.VariableValue, "Decimal", _typConnection)))
 

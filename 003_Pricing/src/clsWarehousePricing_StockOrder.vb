@@ -531,24 +531,24 @@ Public Class clsWarehousePricing_StockOrder
 
             If typPricingCode.SearchPricingValues(typPS, True, True, False) = TrueFalseErrorType.[True] Then
 
-                Dim typFLOC As New cls_StockOrderExtraCharges
+                Dim typFuelLevyCharge As New cls_StockOrderExtraCharges
                 Dim typParam As cls_Param = clsParamVar.GetClass(_typConnection, "SERVICE_CODE", ReturnTypes.ID, _lFuelLevyChargeID, False)
-                typFLOC.ChargeID = _lFuelLevyChargeID
+                typFuelLevyCharge.ChargeID = _lFuelLevyChargeID
                 ' The rate found is a percentage of the base, and ChargeRate holds the resulting
                 ' amount at a quantity of 1. For example, a base of 200 at 5 gives 10.
-                typFLOC.ChargeRate = typPS.SearchQuantity * (typPS.VariableValue / 100)
-                typFLOC.ChargeTotal = gcmlFunction.RoundNumber(typPS.SearchQuantity * (typPS.VariableValue / 100), -1)
-                typFLOC._ChargeCode = typParam.Code
-                typFLOC._ChargeDesc = typParam.Description
-                typFLOC.ChargeQuantity = 1D
+                typFuelLevyCharge.ChargeRate = typPS.SearchQuantity * (typPS.VariableValue / 100)
+                typFuelLevyCharge.ChargeTotal = gcmlFunction.RoundNumber(typPS.SearchQuantity * (typPS.VariableValue / 100), -1)
+                typFuelLevyCharge._ChargeCode = typParam.Code
+                typFuelLevyCharge._ChargeDesc = typParam.Description
+                typFuelLevyCharge.ChargeQuantity = 1D
                 'Clear any existing Fuel Levy lines.
-                lstReturn.RemoveAll(Function(typExtraCharge) typExtraCharge.ChargeID = typFLOC.ChargeID And typExtraCharge.ManualOverride = YesNoType.No)
+                lstReturn.RemoveAll(Function(typExtraCharge) typExtraCharge.ChargeID = typFuelLevyCharge.ChargeID And typExtraCharge.ManualOverride = YesNoType.No)
                 'Add FLOC 
-                If typFLOC.ChargeTotal > 0 Then
+                If typFuelLevyCharge.ChargeTotal > 0 Then
                     ' A manually overridden levy line takes precedence, so no automatic levy line
                     ' is added next to it.
-                    If (From z In lstReturn Where z.ChargeID = typFLOC.ChargeID And z.ManualOverride = YesNoType.Yes).Count = 0 Then
-                        lstReturn.Add(typFLOC)
+                    If (From z In lstReturn Where z.ChargeID = typFuelLevyCharge.ChargeID And z.ManualOverride = YesNoType.Yes).Count = 0 Then
+                        lstReturn.Add(typFuelLevyCharge)
                     End If
 
                 End If

@@ -821,7 +821,7 @@ Public Class frmCustomerProductCost
             Dim lStringLength As Long
             Dim iLastDigit As Integer = 0
             Dim iInStrRev As Integer
-            Dim lPowerFactor As Decimal
+            Dim decStep As Decimal
             Dim typRounding As cls_Rounding
 
             If chkRounding.Checked Then
@@ -837,9 +837,9 @@ Public Class frmCustomerProductCost
                 If iInStrRev > 0 Then
                     ' The step is one unit in the last printed place. Example: "12.347" has length
                     ' 6 and the point at position 3, so the step is 1 / 10^3 = 0.001.
-                    lPowerFactor = 1 / (10 ^ (lStringLength - iInStrRev))
+                    decStep = 1 / (10 ^ (lStringLength - iInStrRev))
                 Else
-                    lPowerFactor = 1
+                    decStep = 1
                 End If
 
                 ' This throws when the table has fewer than 10 entries; the catch then leaves the
@@ -850,18 +850,18 @@ Public Class frmCustomerProductCost
                         ' A digit equal to the target still moves up a full step. Example: 12.345
                         ' with Up to 5 gives 12.355.
                         If typRounding.NearestValue <= iLastDigit Then
-                            GetCustomisedRoundingResult = decAmount + ((10 + (typRounding.NearestValue - iLastDigit)) * lPowerFactor)
+                            GetCustomisedRoundingResult = decAmount + ((10 + (typRounding.NearestValue - iLastDigit)) * decStep)
                         ElseIf typRounding.NearestValue > iLastDigit Then
-                            GetCustomisedRoundingResult = decAmount + ((typRounding.NearestValue - iLastDigit) * lPowerFactor)
+                            GetCustomisedRoundingResult = decAmount + ((typRounding.NearestValue - iLastDigit) * decStep)
                         End If
 
                     Case _typRoundingDirectionVar._lRoundingDirectionID_Down
                         ' A digit equal to the target still moves down a full step. Example:
                         ' 12.345 with Down to 5 gives 12.335.
                         If typRounding.NearestValue >= iLastDigit Then
-                            GetCustomisedRoundingResult = decAmount - ((10 - (typRounding.NearestValue - iLastDigit)) * lPowerFactor)
+                            GetCustomisedRoundingResult = decAmount - ((10 - (typRounding.NearestValue - iLastDigit)) * decStep)
                         ElseIf typRounding.NearestValue < iLastDigit Then
-                            GetCustomisedRoundingResult = decAmount + ((typRounding.NearestValue - iLastDigit) * lPowerFactor)
+                            GetCustomisedRoundingResult = decAmount + ((typRounding.NearestValue - iLastDigit) * decStep)
                         End If
 
                 End Select

@@ -203,7 +203,7 @@ Public Class frmEffectiveDate_Listbox
             Dim DateTo As New ICSGrid.DataGridNoActiveCellColumn_SelectRow
             Dim QtyBreak As New ICSGrid.DataGridNoActiveCellColumn_SelectRow
             Dim UnitValue As New ICSGrid.DataGridNoActiveCellColumn_SelectRow
-            Dim intNotActive As New ICSGrid.DataGridBoolSelectFullRow
+            Dim colActive As New ICSGrid.DataGridBoolSelectFullRow
             Dim lngID As New ICSGrid.DataGridNoActiveCellColumn_SelectRow
 
             ' The mapping names here must match the column names in the data returned by
@@ -213,13 +213,13 @@ Public Class frmEffectiveDate_Listbox
             Call gcmlFunction.SetGridCol(QtyBreak, "QtyBreak", "Qty Break", 90, HorizontalAlignment.Center, "", 1)
             Call gcmlFunction.SetGridCol(UnitValue, "UnitValue", "Value", 90, HorizontalAlignment.Right, "", 1)
             UnitValue.Format = _typConnection.chlHandler.Language.Formats("DecimalTwo")
-            Call gcmlFunction.SetGridCol(intNotActive, "Active", "Active", 45, HorizontalAlignment.Center, "", 1)
+            Call gcmlFunction.SetGridCol(colActive, "Active", "Active", 45, HorizontalAlignment.Center, "", 1)
             ' Nulls in Active are shown as 0, which is not active, and the stored 0 and 1 map to
             ' unchecked and checked.
-            intNotActive.AllowNull = False
-            intNotActive.NullValue = 0
-            intNotActive.FalseValue = 0
-            intNotActive.TrueValue = 1
+            colActive.AllowNull = False
+            colActive.NullValue = 0
+            colActive.FalseValue = 0
+            colActive.TrueValue = 1
             ' A width of 0 hides ID, but its column stays in the style so SelectPricing can still
             ' read it.
             Call gcmlFunction.SetGridCol(lngID, "ID", "", 0, HorizontalAlignment.Left, "", 1)
@@ -236,7 +236,7 @@ Public Class frmEffectiveDate_Listbox
                 .GridColumnStyles.Add(QtyBreak)
                 .GridColumnStyles.Add(UnitValue)
 
-                .GridColumnStyles.Add(intNotActive)
+                .GridColumnStyles.Add(colActive)
                 .GridColumnStyles.Add(lngID)
 
             End With

@@ -311,17 +311,17 @@ Public Class frmProductCost
     ''' </summary>
     Private Sub SaveProductCosts()
         Dim lProductID As Long
-        Dim strOrigCostPrice As Decimal
-        Dim strProductPrice As Decimal
-        Dim strOrigFloorCost As Decimal
-        Dim strFloorCost As Decimal
+        Dim decOrigCostPrice As Decimal
+        Dim decCostPrice As Decimal
+        Dim decOrigFloorCost As Decimal
+        Dim decFloorCost As Decimal
         Dim strSQL As String
         Dim strEffectiveDate As String
         Dim i As Integer
         Dim bSucsessfullSave As Boolean
         Dim typProductCost As New cls_ProductCost
         Dim dvProdDataView As DataView
-        Dim decProductCost As DBStructure.cls_UpdateProductCost = New DBStructure.cls_UpdateProductCost()
+        Dim typUpdateProductCost As DBStructure.cls_UpdateProductCost = New DBStructure.cls_UpdateProductCost()
         Dim lstProductInfo As List(Of Long)
         Dim bMakeProvisional As Boolean
         Dim bRequiredCostReasonMessage As Boolean
@@ -363,8 +363,8 @@ Public Class frmProductCost
             ' UpdateProductCosts later.
             If DBStructure.clsModulesInstalled.IsModuleInst(enumICSModules.SalesOrd, _typConnection, False) Or DBStructure.clsModulesInstalled.IsModuleInst(enumICSModules.Manufacturing, _typConnection, False) Then
                 If IsUpdateNeeded(lstProductInfo) Then
-                    decProductCost = DBStructure.clsUpdateProductCosts.GetProductsToUpdate(lstProductInfo, DBStructure.eUpdateDocumentType.ProductCost, False, dtEffectiveDate, _typConnection)
-                    If decProductCost.CancelSave Then Exit Sub
+                    typUpdateProductCost = DBStructure.clsUpdateProductCosts.GetProductsToUpdate(lstProductInfo, DBStructure.eUpdateDocumentType.ProductCost, False, dtEffectiveDate, _typConnection)
+                    If typUpdateProductCost.CancelSave Then Exit Sub
                 End If
             End If
 
@@ -390,11 +390,11 @@ Public Class frmProductCost
                 ' read from both. The view keeps filtering and grouping off for this reason.
                 For i = 0 To .Rows_Count - 1
                     lProductID = CType(Val(.Item(i, .ColIndex("ProductID"))), Long)
-                    strProductPrice = gcmlFunction.GetValue(.Item(i, .ColIndex("CostPrice")).ToString(), 6)
-                    strOrigCostPrice = gcmlFunction.GetValue(.Item(i, .ColIndex("OrigCostPrice")).ToString(), 6)
+                    decCostPrice = gcmlFunction.GetValue(.Item(i, .ColIndex("CostPrice")).ToString(), 6)
+                    decOrigCostPrice = gcmlFunction.GetValue(.Item(i, .ColIndex("OrigCostPrice")).ToString(), 6)
 
-                    strFloorCost = gcmlFunction.GetValue(.Item(i, .ColIndex("FloorCost")).ToString(), 6)
-                    strOrigFloorCost = gcmlFunction.GetValue(.Item(i, .ColIndex("OrigFloorCost")).ToString(), 6)
+                    decFloorCost = gcmlFunction.GetValue(.Item(i, .ColIndex("FloorCost")).ToString(), 6)
+                    decOrigFloorCost = gcmlFunction.GetValue(.Item(i, .ColIndex("OrigFloorCost")).ToString(), 6)
 
                     ' When the preference is off, every saved row gets ReasonID 0.
                     If DBStructure.clsClientPreferences.GetClientPrefDefaultID("SHOW_COST_REASON", _typConnection) = DBStructure.clsYesNoVar.Yes(_typConnection) Then
@@ -404,9 +404,9 @@ Public Class frmProductCost
                     ' Only rows whose cost or floor cost differs from the loaded value are
                     ' written, compared at 6 decimals. Rows with neither change still advance the
                     ' progress bar.
-                    If strOrigCostPrice <> strProductPrice Or strOrigFloorCost <> strFloorCost Then
+                    If decOrigCostPrice <> decCostPrice Or decOrigFloorCost <> decFloorCost Then
                         typProductCost.ProductID = lProductID
-                        typProductCost.CostPrice = strProductPrice
+                        typProductCost.CostPrice = decCostPrice
                         typProductCost.EffectiveDate = strEffectiveDate
                         typProductCost.LabourCost = gcmlFunction.GetValue(.Item(i, .ColIndex("LabourCost")).ToString(), 6)
                         typProductCost.OverheadCost = gcmlFunction.GetValue(.Item(i, .ColIndex("OverheadCost")).ToString(), 6)
@@ -471,8 +471,8 @@ Public Class frmProductCost
                         typStockRevalProduct.ProductID = lProductID
                         typStockRevalProduct.UpdatedDate = Now()
                         typStockRevalProduct.UpdatedBy = _typConnection.chlHandler.UserID
-                        typStockRevalProduct.NewCostPrice = strProductPrice
-                        typStockRevalProduct.PrevCostPrice = strOrigCostPrice
+                        typStockRevalProduct.NewCostPrice = decCostPrice
+                        typStockRevalProduct.PrevCostPrice = decOrigCostPrice
 
                         bInserted = DBStructure.clsWMS_StockRevaluation.InsertStockRevaluationForAllWarehouses(typStockRevalProduct, _typConnection)
 
@@ -495,7 +495,7 @@ Public Class frmProductCost
                 If bSucsessfullSave Then
                     ' Document cost updates run only after every row has succeeded, and inside the
                     ' same transaction.
-                    bSucsessfullSave = DBStructure.clsUpdateProductCosts.UpdateProductCosts(decProductCost, _typConnection)
+                    bSucsessfullSave = DBStructure.clsUpdateProductCosts.UpdateProductCosts(typUpdateProductCost, _typConnection)
                 End If
 
                 If bSucsessfullSave Then
