@@ -766,7 +766,7 @@ Public Class Transport_Costing
                     ' The surcharge's own entry is left out of the base so that it never adds a
                     ' surcharge on itself when an overridden surcharge is kept from the previous
                     ' run.
-                    If (typManifestExtraCost._PricingCodeID <> _lShippingFuelSurchargeID) And (typManifestExtraCost._ApplyFuelLevy = 1) Then
+                    If (typManifestExtraCost._PricingCodeID <> _lShippingFuelSurchargeID) And (typManifestExtraCost._ApplyFuelLevy = YesNoType.Yes) Then
                         GetTotalForFuelLevySurcharge += typManifestExtraCost.Total
                     End If
                 Next

@@ -480,7 +480,7 @@ Partial Public Class clsNewPricingCodeVariables
 
             ' Filled only while still zero. The pricing code's NumField10 holds the ID of its
             ' internal pricing code parameter, whose NumField1 is the enum value.
-            If eInternalPricingEnum = 0 Then
+            If eInternalPricingEnum = enumInternalPricingCode.Undefined Then
                 Dim prmInternalPricing As New ManageParameters.cls_Param
                 prmInternalPricing = DBStructure.clsParamVar.GetClass(_typConnection, "INTERNAL_PRICING_CODE", CLng(prmPricingCode.NumField10), False)
                 If prmInternalPricing.ID > 0 Then

@@ -207,7 +207,7 @@ Partial Public Class clsNewPricingCodeVariables
 
 			' No flags at all means the standard layout: criteria columns, amount columns and the
 			' combined "Qty From" description.
-			If (eGridOptions = 0) Then
+			If (eGridOptions = eGridContents.Default) Then
 				eGridOptions = eGridOptions Or eGridContents.IncludeCriteria
 				eGridOptions = eGridOptions Or eGridContents.IncludeAmounts
 				eGridOptions = eGridOptions Or eGridContents.UseCombinedQtyFrom

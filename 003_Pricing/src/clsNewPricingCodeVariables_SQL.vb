@@ -21,7 +21,7 @@ Namespace Pricing
                 Dim sVbNewLine As String = vbNewLine & vbTab
 
                 'Add default flags if missing
-                If eGridOptions = 0 Then
+                If eGridOptions = eGridContents.Default Then
                     ' Zero means no flags were set. The defaults apply only to this call because
                     ' the parameter is ByVal.
                     eGridOptions = eGridContents.IncludeAmounts Or eGridContents.IncludeCriteria 'Default grid options if non supplied

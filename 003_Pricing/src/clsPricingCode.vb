@@ -247,9 +247,9 @@ Public Class clsPricingCode
         Try
             If lPricingCodeID < 1 Then Return eReturn
             ' 1. Define the PricingCodeTypeParamID
-            Dim lPricingCodeTypeParamID As Long = Val(DBStructure.clsParamVar.GetValue(typConnection, "PRICING_CODE", CType(6, ManageParameters.ReturnTypes), lPricingCodeID, ManageParameters.ReturnTypes.NumField10))
+            Dim lPricingCodeTypeParamID As Long = Val(DBStructure.clsParamVar.GetValue(typConnection, "PRICING_CODE", ManageParameters.ReturnTypes.ID, lPricingCodeID, ManageParameters.ReturnTypes.NumField10))
             ' 2. Get the Internal Code from PricingCodeTypeParamID
-            eReturn = Val(DBStructure.clsParamVar.GetValue(typConnection, "INTERNAL_PRICING_CODE", CType(6, ManageParameters.ReturnTypes), lPricingCodeTypeParamID, ManageParameters.ReturnTypes.NumField1))
+            eReturn = Val(DBStructure.clsParamVar.GetValue(typConnection, "INTERNAL_PRICING_CODE", ManageParameters.ReturnTypes.ID, lPricingCodeTypeParamID, ManageParameters.ReturnTypes.NumField1))
         Catch AnyExc As Exception
             'Handle Exception
             typConnection.chlHandler.Err_Handler(System.Reflection.MethodBase.GetCurrentMethod().Name.ToString, AnyExc, Microsoft.VisualBasic.MsgBoxStyle.Critical)

@@ -162,7 +162,7 @@ Public Class clsTransportCosting_LowestOfMany
 
             ' Auto-selection is turned off only when the preference equals the No value. Any other
             ' value leaves it on.
-            If Val(_typCostingClientPref.GetValue("CON_AUTOSELECT_SUBCONTRACTOR", CType(1, DBStructure.clsDefaultValueVar.EnumReturnValue))) = DBStructure.clsYesNoVar.GetValue(Me._typConnection, DBConnector.YesNoType.No, CType(6, ManageParameters.ReturnTypes)) Then
+            If Val(_typCostingClientPref.GetValue("CON_AUTOSELECT_SUBCONTRACTOR", DBStructure.clsDefaultValueVar.EnumReturnValue.ID)) = DBStructure.clsYesNoVar.GetValue(Me._typConnection, DBConnector.YesNoType.No, ManageParameters.ReturnTypes.ID) Then
                 bCarrierAllocationPermitted = False
             End If
 
@@ -321,7 +321,7 @@ Public Class clsTransportCosting_LowestOfMany
             dteEffectiveDate = typSalesOrder.DateEntered
             typFinalSearch.SearchQuantity = 1
 
-            Call typPricingCodeVariables.AssignToPricingSearch(typFinalSearch, dteEffectiveDate, CType(0, enumPricingTableType))
+            Call typPricingCodeVariables.AssignToPricingSearch(typFinalSearch, dteEffectiveDate, enumPricingTableType.None)
 
             ' All tables are left out, then TransportMode is put back with zero accepted as a
             ' match. The blanket setting must come first or it would override the per-table one.
@@ -384,7 +384,7 @@ Public Class clsTransportCosting_LowestOfMany
             lCarrierCostingCodeID = Me._lPieceRatePricingCodeID   'default value is the code selected by the user
             ' A preference of zero or below keeps the user's code. A resulting code of zero or below
             ' returns Error_Found before any search is made.
-            Dim lPreferenceCodeID As Long = CLng(Val(_typCostingClientPref.GetValue("CON_CHEAPEST_CARRIER_COST", CType(1, DBStructure.clsDefaultValueVar.EnumReturnValue))))
+            Dim lPreferenceCodeID As Long = CLng(Val(_typCostingClientPref.GetValue("CON_CHEAPEST_CARRIER_COST", DBStructure.clsDefaultValueVar.EnumReturnValue.ID)))
             If lPreferenceCodeID > 0 Then lCarrierCostingCodeID = lPreferenceCodeID
             If lCarrierCostingCodeID <= 0 Then
                 terrOperationComplete = DBConnector.TrueFalseErrorType.Error
@@ -424,7 +424,7 @@ Public Class clsTransportCosting_LowestOfMany
             dteEffectiveDate = typConsignment.DateEntered
             typFinalSearch.SearchQuantity = 1
 
-            Call typPricingCodeVariables.AssignToPricingSearch(typFinalSearch, dteEffectiveDate, CType(0, enumPricingTableType))
+            Call typPricingCodeVariables.AssignToPricingSearch(typFinalSearch, dteEffectiveDate, enumPricingTableType.None)
 
             ' The blanket setting comes first. The per-table omissions after it leave contractor,
             ' zone and product out, so every contractor on a matching row is returned.

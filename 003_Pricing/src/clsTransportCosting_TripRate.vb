@@ -43,7 +43,7 @@ Public Class clsTransportCosting_TripRate
             typPricingCodeVariables.SetPricingTableID(enumPricingTableType.TransportContractor, typManifest.SubcontractorID)
             typPricingCodeVariables.SetPricingTableID(enumPricingTableType.RouteCode, typManifest.RouteCodeID)
 
-            Call typPricingCodeVariables.AssignToPricingSearch(typFinalSearch, effectiveDate, CType(0, enumPricingTableType))
+            Call typPricingCodeVariables.AssignToPricingSearch(typFinalSearch, effectiveDate, enumPricingTableType.None)
             ' Replaces the quantity of 1 used while assigning, so the search is made against the
             ' manifest weight.
             typFinalSearch.SearchQuantity = decLineWeight

@@ -130,7 +130,7 @@ Public Class clsTransportPricing_ValueAddedCost
             Else
                 ' A zero value-adding type from the pricing table is treated as a percentage.
                 eValueAddCalcType = CType(_typMainPrcCode.GetFeedBackEnum(enumPricingTableType.ValueAddingType), enumValueAddCalcType)
-                If eValueAddCalcType = 0 Then
+                If eValueAddCalcType = enumValueAddCalcType.Undefined Then
                     eValueAddCalcType = enumValueAddCalcType.AddPercentage
                 End If
             End If

@@ -322,7 +322,7 @@ Public Class clsWarehouseCosting_CustomerOrder
                     eReturn = TrueFalseErrorType.True
                     eCalcMethod = CType(typPricingSubCon.GetFeedBackEnum(enumPricingTableType.CalculationMethod), ePricingCalculationMethod)
                     ' A zero calculation method is treated as item-based, here and at 320.
-                    If eCalcMethod = 0 Then eCalcMethod = ePricingCalculationMethod.ItemBased
+                    If eCalcMethod = ePricingCalculationMethod.Undefined Then eCalcMethod = ePricingCalculationMethod.ItemBased
                     bRateSetOnPricing = (eCalcMethod = ePricingCalculationMethod.WeightBased)
                     If bRateSetOnPricing Then
                         Exit For
@@ -378,7 +378,7 @@ Public Class clsWarehouseCosting_CustomerOrder
                         typExtraCharge.ChargeRate = CType(typPricingSearch.VariableValue, Decimal)
 
                         eCalcMethod = CType(typPricingSubCon.GetFeedBackEnum(enumPricingTableType.CalculationMethod), ePricingCalculationMethod)
-                        If eCalcMethod = 0 Then eCalcMethod = ePricingCalculationMethod.ItemBased
+                        If eCalcMethod = ePricingCalculationMethod.Undefined Then eCalcMethod = ePricingCalculationMethod.ItemBased
 
                         If eCalcMethod = ePricingCalculationMethod.WeightBased Then
                             ' Weight-based cost is fixed plus rate × total weight. Example: 10 +

@@ -408,7 +408,7 @@ Partial Public Class frmPricing
 
             'default range type is count
 
-            If iMaxType = 0 Then Exit Sub
+            If iMaxType = clsPricingEffectiveDate.enumMaximumValueType.Infinite Then Exit Sub
 
             ' With two rows the target is handle 1. With more rows it is Rows_Count - 2, for
             ' example handle 3 of 5. Fewer than two rows are left alone.

@@ -21,7 +21,7 @@ Partial Public Class frmPricing
             ' Maximum quantity shows when FlagField5 is 0, and also whenever the effective date
             ' already holds a maximum quantity type, so an existing value is never hidden.
             Dim bMaximumQtyVisible As Boolean = _typPricing.PricingCodeInfo.FlagField5 = 0
-            If _typPricing.Pricing.PricingEffectiveDate.MaximumQtyTypeEnum <> 0 Then bMaximumQtyVisible = True
+            If _typPricing.Pricing.PricingEffectiveDate.MaximumQtyTypeEnum <> clsPricingEffectiveDate.enumMaximumValueType.Infinite Then bMaximumQtyVisible = True
 
             With _typPricing.PricingCodeInfo
 

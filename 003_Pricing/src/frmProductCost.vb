@@ -791,7 +791,7 @@ Public Class frmProductCost
             ' The stored precision is clamped to the combo's range of items 0 to 6. A negative
             ' value becomes 3 and anything above 6 becomes 6. The index equals the number of
             ' decimals.
-            Dim lDecimalMaxLength As Integer = CType(Val(_typDefaultValueVar.GetValue("COST_PRECISION_RESULT", CType(1, DBStructure.clsDefaultValueVar.EnumReturnValue))), Integer)
+            Dim lDecimalMaxLength As Integer = CType(Val(_typDefaultValueVar.GetValue("COST_PRECISION_RESULT", DBStructure.clsDefaultValueVar.EnumReturnValue.ID)), Integer)
             Select Case lDecimalMaxLength
                 Case Is < 0
                     lDecimalMaxLength = 3
@@ -973,8 +973,8 @@ Public Class frmProductCost
             ' In maintenance mode, make items are hidden unless UPDATE_MAKE_ITEMS is set to a
             ' value other than 0 or No.
             If Not bEnquiry Then 'in maintenance mode if there is no setting so that make items products can be updates - only show products that can be updated.
-                Dim lProdTypID As Long = CType(Val(_typDefaultValueVar.GetValue("UPDATE_MAKE_ITEMS", CType(1, DBStructure.clsDefaultValueVar.EnumReturnValue))), Long)
-                If lProdTypID = 0L Or lProdTypID = DBStructure.clsYesNoVar.GetValue(_typConnection, DBConnector.YesNoType.No, CType(6, ManageParameters.ReturnTypes)) Then
+                Dim lProdTypID As Long = CType(Val(_typDefaultValueVar.GetValue("UPDATE_MAKE_ITEMS", DBStructure.clsDefaultValueVar.EnumReturnValue.ID)), Long)
+                If lProdTypID = 0L Or lProdTypID = DBStructure.clsYesNoVar.GetValue(_typConnection, DBConnector.YesNoType.No, ManageParameters.ReturnTypes.ID) Then
                     strSQL += " AND Product.MakeItem = " & YesNoType.No
                 End If
             End If

@@ -176,8 +176,7 @@ Partial Public Class frmPromotionPrice
                 txtSalesQty.Text = _typConnection.mlpProcessor.FormatNumber(.Qty, txtSalesQty.Tag)
                 txtSalesUOM.ID = .UOMID
                 _typConnection.prmParameters.SearchParamID("UNIT_OF_MEASURE", SearchParam_Types.ID, txtSalesUOM, txtSalesUOM.ID)
-                ' The flag is compared with the literal 1, not with YesNoType.
-                chkLimitRepeats.Checked = IIf(.LimitRepeatFlag = 1, True, False)
+                chkLimitRepeats.Checked = (.LimitRepeatFlag = YesNoType.Yes)
                 If chkLimitRepeats.Checked Then
                     txtRepeatLimit.Text = _typConnection.mlpProcessor.FormatNumber(.MaxRepeats, txtRepeatLimit.Tag)
                 Else

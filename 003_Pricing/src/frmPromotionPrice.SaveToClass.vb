@@ -125,7 +125,7 @@ Partial Public Class frmPromotionPrice
                         'Price Per Sales Order UOM
                         .SupplyAltPrice = Convert.ToDouble(gcmlFunction.GetValue(txtSupplyAltPrice.Text, senDBDataTypes.DB_Dbl))
                         .SupplyAltDiscount = 0
-                        .SupplyAltDiscountPercFlag = 0
+                        .SupplyAltDiscountPercFlag = YesNoType.No
                     Else
                         'Discount at %
                         .SupplyAltDiscount = Convert.ToDouble(gcmlFunction.GetValue(txtDiscountPer.Text, senDBDataTypes.DB_Dbl))
@@ -139,7 +139,7 @@ Partial Public Class frmPromotionPrice
                     End If
                 Else
                     .SupplyAltDiscount = 0
-                    .SupplyAltDiscountPercFlag = 0
+                    .SupplyAltDiscountPercFlag = YesNoType.No
                     .SupplyAltPrice = 0
                 End If
 

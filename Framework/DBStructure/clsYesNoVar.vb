@@ -7,7 +7,7 @@ Namespace DBStructure
 
         ''' <summary>The ID of the YES_NO row for "Yes".</summary>
         Public Shared Function Yes(ByVal typConnection As clsConnectionVars) As Long
-            Return clsParamVar.GetID(typConnection, csParam, 1)
+            Return clsParamVar.GetID(typConnection, csParam, DBConnector.YesNoType.Yes)
         End Function
 
         ''' <summary>A column (default: the ID) of the YES_NO row for a YesNoType value: a number, or text for a text column.</summary>

@@ -326,9 +326,9 @@ Namespace ICSGrid
             View.Columns.Clear()
             For Each gciInfo As TB_GridColumnInfoType In GridColumnInfo.OrderBy(Function(gci) gci.Position)
                 Dim colGrid As New GridColumn With {.FieldName = gciInfo.DBFieldName, .Caption = gciInfo.HeaderText, .Width = gciInfo.ColWidth}
-                colGrid.OptionsColumn.ReadOnly = (gciInfo.ReadonlyFlag <> 0)
+                colGrid.OptionsColumn.ReadOnly = (gciInfo.ReadonlyFlag <> DBConnector.YesNoType.No)
                 colGrid.OptionsColumn.AllowEdit = Not colGrid.OptionsColumn.ReadOnly
-                colGrid.OptionsColumn.FixedWidth = (gciInfo.FixedWidth <> 0)
+                colGrid.OptionsColumn.FixedWidth = (gciInfo.FixedWidth <> DBConnector.YesNoType.No)
                 colGrid.AppearanceCell.TextOptions.HAlignment = ToHorzAlignment(gciInfo.Alignment)
                 colGrid.AppearanceCell.Options.UseTextOptions = True
                 If gciInfo.Format <> "" Then
