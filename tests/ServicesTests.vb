@@ -212,7 +212,6 @@ Public Class ServicesTests
     <Fact>
     Public Sub MainPricingAndCostingAreReadFromThePreferences()
         Dim db As New EngineDb
-        Dim tc = db.typConnection
         ' The user prices consignments by their value-added costs, costs them by the cheapest carrier and compares the carriers by CON_COST.
         Dim lPricingID = db.ParamID("PRICING_CODE", "VALUE_ADD")
         Dim lCostingID = db.ParamID("PRICING_CODE", "CON_CHEAPEST")
@@ -220,13 +219,13 @@ Public Class ServicesTests
         db.Preference("PRICING", "MAIN_CONSIGNMENT_PRICING", lPricingID)
         db.Preference("COSTING", "MAIN_CONSIGNMENT_COSTING", lCostingID)
         db.Preference("COSTING", "CON_CHEAPEST_CARRIER_COST", lCarrierID)
-        Assert.Equal(lPricingID, Pricing.clsTransportPricingInfo.GetMainPricingCode(tc))
-        Assert.False(Pricing.clsTransportPricingInfo.DoesMainPricingCalculateEachLine(tc))
-        Assert.True(Pricing.clsTransportPricingInfo.DoesMainPricingRequireCosting(tc))
-        Assert.Equal(lCostingID, Pricing.clsTransportPricingInfo.GetMainCostingCode(tc))
-        Dim eCheapest = Pricing.clsTransportPricingInfo.GetCheapestOfManyMatchingContext(Pricing.clsTransportPricingInfo.enumMainCostingContext.Consignment, tc)
-        Assert.Equal(lCarrierID, Pricing.clsTransportPricingInfo.GetMainCostingCode(eCheapest, tc))
-        Assert.True(Pricing.clsTransportPricingInfo.DoesMainCostingDisplayMutlipleCarriers(tc))
+        Assert.Equal(lPricingID, Pricing.clsTransportPricingInfo.GetMainPricingCode(db.typConnection))
+        Assert.False(Pricing.clsTransportPricingInfo.DoesMainPricingCalculateEachLine(db.typConnection))
+        Assert.True(Pricing.clsTransportPricingInfo.DoesMainPricingRequireCosting(db.typConnection))
+        Assert.Equal(lCostingID, Pricing.clsTransportPricingInfo.GetMainCostingCode(db.typConnection))
+        Dim eCheapest = Pricing.clsTransportPricingInfo.GetCheapestOfManyMatchingContext(Pricing.clsTransportPricingInfo.enumMainCostingContext.Consignment, db.typConnection)
+        Assert.Equal(lCarrierID, Pricing.clsTransportPricingInfo.GetMainCostingCode(eCheapest, db.typConnection))
+        Assert.True(Pricing.clsTransportPricingInfo.DoesMainCostingDisplayMutlipleCarriers(db.typConnection))
         db.AssertNoErrors()
     End Sub
 

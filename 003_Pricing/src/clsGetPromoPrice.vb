@@ -36,8 +36,6 @@ Public Class clsGetPromoPrice
         ' reported through PricedOK on the result.
         Try
 
-            Dim blnValid As Boolean = False
-
             Dim lstAffectedProducts As New List(Of cls_GetPromoPriceLine)
 
             Dim typConnVar As clsConnectionVars = clsCommonFunctions.InitialiseConnectionVar(chlHandler, chlHandler.DatabaseObject, chlHandler.MultiLingualObject, prmParameters)
@@ -237,8 +235,6 @@ Public Class clsGetPromoPrice
         ' lines are never queued for removal.
         Try
 
-            Dim blnValid As Boolean = False
-            Dim bolContinue As Boolean = True
             Dim lstLinesFound As New List(Of cls_GetPromoPriceLine)
             Dim lstAffectedProducts As New List(Of cls_GetPromoPriceLine)
             Dim decBestTotalDiscount As Decimal
@@ -1168,7 +1164,6 @@ Public Class clsGetPromoPrice
                 Dim lstAltLinesFound As List(Of cls_GetPromoPriceLine)
                 ' Only ProductMix reaches this point: the qualifying lines earn a quantity of an
                 ' alternate product at a reduced price.
-                Dim decLineQty As Decimal
                 lstAltLinesFound = New List(Of cls_GetPromoPriceLine)
                 ' Find all promotional lines which qualify for discounting
                 If typPromoPrice.AllProductsFlag = YesNoType.Yes Then

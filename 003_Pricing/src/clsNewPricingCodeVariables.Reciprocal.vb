@@ -378,12 +378,6 @@ Partial Public Class clsNewPricingCodeVariables
                                                             Optional ByVal bDoNotMatchThisPricingCode As Boolean = True) As String
         Dim sResult As String = ""
         Try
-            Dim bApply As Boolean = True
-            Dim sEnforceCodeLength As String = ""
-            Dim sEnforceCodeLengthComparison As String = ""
-            Dim sDescriminator As String = ""
-            Dim lHeaderTableValues(9) As Long
-
             ' Returns a WHERE clause for a query that has [PricingHeader] and the alias PCODE in
             ' scope.
             sResult = " WHERE "

@@ -1470,7 +1470,6 @@ Namespace Pricing
             Dim sSQLString As String = ""
             Try
                 Dim typPriceHeader As cls_PricingHeader = typPricing.Pricing
-                Dim sBaseTemp As String = ""
 
                 'Need to check if a value for this pricing already exists
                 'If it exists then ask the user whether to continue.
@@ -1533,7 +1532,6 @@ Namespace Pricing
             Dim sSQLString As String = ""
             Try
                 Dim typPriceHeader As cls_PricingHeader = typPricing.Pricing
-                Dim sBaseTemp As String = ""
 
                 'Need to check if a value for this pricing already exists
                 'If it exists then ask the user whether to continue.

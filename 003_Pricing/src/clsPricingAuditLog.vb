@@ -370,7 +370,6 @@ Public Class clsPricingAuditLog
     ''' Filters the grid to one pricing header and sets its visibility.
     ''' </summary>
     Public Shared Sub RefreshGridData(ByVal typConnection As clsConnectionVars, ByRef grdAuditList As ICSGrid.XtraDBGrid, ByVal lPricingHeaderID As Long, ByVal bHideIfNoData As Boolean)
-        Dim i As Integer = 0
         Try
 
             ' Replaces the %OuterWhere% placeholder in the grid's query. The header ID is numeric,

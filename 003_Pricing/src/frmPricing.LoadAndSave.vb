@@ -446,7 +446,6 @@ Partial Public Class frmPricing
     Private Function ValidateEntry() As Boolean
 
         ValidateEntry = False
-        Dim clsList As New List(Of Long)
 
         Try
             ' Pricing Code Information

@@ -41,7 +41,6 @@ Partial Public Class frmPromotionPrice
             Dim iColumnToolTipCol As Integer = 0
             Dim iColumnToolTipRow As Integer = 0
             Dim sToolTipMessage As String = ""
-            Dim e1 As New System.Drawing.Point(e.X, e.Y)
 
             Dim bookmark As DevExpress.XtraGrid.Views.Grid.GridView = CType(Me.gdvProducts, DevExpress.XtraGrid.Views.Grid.GridView)
             Dim hi As DevExpress.XtraGrid.Views.Grid.ViewInfo.GridHitInfo
@@ -49,7 +48,6 @@ Partial Public Class frmPromotionPrice
 
             Dim bShowTooltip As Boolean = False
             Dim bMakeShowCall, bMakeHideCall As Boolean
-            Dim bTooltipListCheck As Boolean = False
 
             With grdProducts
 

@@ -12,7 +12,7 @@ Namespace DBStructure
         Public Shared Function GetConsignment(ByVal lConsignmentID As Long, ByVal typConnection As clsConnectionVars, Optional ByVal bLoadDetails As Boolean = True) As cls_TMS_Consignment
             Dim typConsignment As New cls_TMS_Consignment
             Try
-                Dim dstData As DataSet = clsDocumentFunctions.GetData("SELECT * FROM [TMS_Consignment] WHERE [ID] = @p0", typConnection, "GetConsignment", CLng(lConsignmentID))
+                Dim dstData As DataSet = clsDocumentFunctions.GetData("SELECT * FROM [TMS_Consignment] WHERE [ID] = @p0", typConnection, "GetConsignment", lConsignmentID)
                 If clsDocumentFunctions.FirstRow(dstData) Is Nothing Then
                     typConsignment._typConnection = typConnection
                     Return typConsignment
@@ -109,7 +109,7 @@ Namespace DBStructure
         ''' <summary>The cost calculation method of the subcontractor (TMS_Subcontractor.CostCalculationMethodPID).</summary>
         Public Shared Sub PopulateSubcontractorCalcMethod(ByVal typConsignment As cls_TMS_Consignment, ByVal lSubcontractorID As Long, ByVal typConnection As clsConnectionVars)
             Try
-                Dim drRow As DataRow = clsDocumentFunctions.FirstRow(clsDocumentFunctions.GetData("SELECT CostCalculationMethodPID FROM [TMS_Subcontractor] WHERE [ID] = @p0", typConnection, "PopulateSubcontractorCalcMethod", CLng(lSubcontractorID)))
+                Dim drRow As DataRow = clsDocumentFunctions.FirstRow(clsDocumentFunctions.GetData("SELECT CostCalculationMethodPID FROM [TMS_Subcontractor] WHERE [ID] = @p0", typConnection, "PopulateSubcontractorCalcMethod", lSubcontractorID))
                 typConsignment._CostCalculationMethodPID = If(drRow Is Nothing, 0, CLng(Val(Str(drRow(0)))))
             Catch ex As Exception
                 typConnection.chlHandler.Err_Handler(Reflection.MethodBase.GetCurrentMethod.Name, ex, MsgBoxStyle.Critical)
@@ -127,7 +127,7 @@ Namespace DBStructure
                     " INNER JOIN [TMS_SubcontractorZoneLine] SZL ON SZL.PostCodeID = PC.ID " &
                     " INNER JOIN [TMS_SubcontractorZone] SZ ON SZ.ID = SZL.SubcontractorZoneID " &
                     " WHERE A.ID = @p0 AND SZ.SubcontractorID = @p1 AND SZ.Active = 1"
-                Dim drRow As DataRow = clsDocumentFunctions.FirstRow(clsDocumentFunctions.GetData(sSQL, typConnection, "PopulateSubcontractorZone", CLng(Val(Str(oReceiverAddressID))), CLng(lSubcontractorID)))
+                Dim drRow As DataRow = clsDocumentFunctions.FirstRow(clsDocumentFunctions.GetData(sSQL, typConnection, "PopulateSubcontractorZone", CLng(Val(Str(oReceiverAddressID))), lSubcontractorID))
                 typConsignment._SubcontractorZoneID = If(drRow Is Nothing, 0, CLng(Val(Str(drRow(0)))))
             Catch ex As Exception
                 typConnection.chlHandler.Err_Handler(Reflection.MethodBase.GetCurrentMethod.Name, ex, MsgBoxStyle.Critical)
@@ -141,7 +141,7 @@ Namespace DBStructure
         Public Shared Function GetDeliveryDate(ByVal typConsignment As cls_TMS_Consignment, ByVal typConnection As clsConnectionVars, ByVal dteFrom As Date) As Date
             Dim dteStart As Date = If(dteFrom = Date.MinValue, typConsignment.PickupDate, dteFrom)
             Try
-                Dim drRow As DataRow = clsDocumentFunctions.FirstRow(clsDocumentFunctions.GetData("SELECT TransitDays FROM [ChargeZone] WHERE [ID] = @p0", typConnection, "GetDeliveryDate", CLng(typConsignment.ChargeZoneID)))
+                Dim drRow As DataRow = clsDocumentFunctions.FirstRow(clsDocumentFunctions.GetData("SELECT TransitDays FROM [ChargeZone] WHERE [ID] = @p0", typConnection, "GetDeliveryDate", typConsignment.ChargeZoneID))
                 If drRow IsNot Nothing Then dteStart = dteStart.AddDays(Val(Str(drRow(0))))
             Catch ex As Exception
                 typConnection.chlHandler.Err_Handler(Reflection.MethodBase.GetCurrentMethod.Name, ex, MsgBoxStyle.Critical)
@@ -152,15 +152,15 @@ Namespace DBStructure
         ''' <summary>Transport mode code and settings (Param), charge zone code and charge type pricing code.</summary>
         Private Shared Sub PopulateCodes(ByVal typConsignment As cls_TMS_Consignment, ByVal typConnection As clsConnectionVars)
             With typConsignment
-                Dim drRow As DataRow = clsDocumentFunctions.FirstRow(clsDocumentFunctions.GetData("SELECT Code, NumField1, FlagField1 FROM [Param] WHERE [ID] = @p0", typConnection, "PopulateCodes", CLng(.TransportModeID)))
+                Dim drRow As DataRow = clsDocumentFunctions.FirstRow(clsDocumentFunctions.GetData("SELECT Code, NumField1, FlagField1 FROM [Param] WHERE [ID] = @p0", typConnection, "PopulateCodes", .TransportModeID))
                 If drRow IsNot Nothing Then
                     ._TransportModeCode = Str(drRow("Code"))
                     ._TransportMode_ExtraChargeID = CLng(Val(Str(drRow("NumField1"))))
                     ._TransportMode_IgnoreLinesForPricing = (Val(Str(drRow("FlagField1"))) = YesNoType.Yes)
                 End If
-                drRow = clsDocumentFunctions.FirstRow(clsDocumentFunctions.GetData("SELECT NumField1 FROM [Param] WHERE [ID] = @p0", typConnection, "PopulateCodes", CLng(.ChargeTypeID)))
+                drRow = clsDocumentFunctions.FirstRow(clsDocumentFunctions.GetData("SELECT NumField1 FROM [Param] WHERE [ID] = @p0", typConnection, "PopulateCodes", .ChargeTypeID))
                 If drRow IsNot Nothing Then ._ChargeTypePricingCodeID = CLng(Val(Str(drRow(0))))
-                drRow = clsDocumentFunctions.FirstRow(clsDocumentFunctions.GetData("SELECT Code FROM [ChargeZone] WHERE [ID] = @p0", typConnection, "PopulateCodes", CLng(.ChargeZoneID)))
+                drRow = clsDocumentFunctions.FirstRow(clsDocumentFunctions.GetData("SELECT Code FROM [ChargeZone] WHERE [ID] = @p0", typConnection, "PopulateCodes", .ChargeZoneID))
                 If drRow IsNot Nothing Then ._ChargeZoneCode = Str(drRow(0))
             End With
         End Sub
@@ -171,7 +171,7 @@ Namespace DBStructure
                 " DZ.Code AS ZoneCode, DZ.Description AS ZoneDesc, D.Code AS DepotCode, D.Name AS DepotName " &
                 " FROM [PickupDeliveryArea] PDA LEFT JOIN [Param] DZ ON DZ.ID = PDA.DeliveryZoneID " &
                 " LEFT JOIN [TMS_Depot] D ON D.ID = PDA.DepotID WHERE PDA.ID = @p0"
-            Return clsDocumentFunctions.FirstRow(clsDocumentFunctions.GetData(sSQL, typConnection, "GetAreaRow", CLng(lAreaID)))
+            Return clsDocumentFunctions.FirstRow(clsDocumentFunctions.GetData(sSQL, typConnection, "GetAreaRow", lAreaID))
         End Function
 
         Private Shared Function Str(ByVal oValue As Object) As String
@@ -206,7 +206,7 @@ Namespace DBStructure
             Try
                 Dim sSQL As String = "SELECT L.*, P.Code AS _CommodityCode, P.Description AS _CommodityDescription FROM [" & GetTableName(eTable) & "] L " &
                     " LEFT JOIN [Param] P ON P.ID = L.CommodityID WHERE L." & If(bIsQuote, "QuoteID", "ConsignmentID") & " = @p0 ORDER BY L.LineNumber, L.ID"
-                Dim dstData As DataSet = clsDocumentFunctions.GetData(sSQL, typConnection, "GetConsignmentLines", CLng(lConsignmentID))
+                Dim dstData As DataSet = clsDocumentFunctions.GetData(sSQL, typConnection, "GetConsignmentLines", lConsignmentID)
                 If dstData Is Nothing Then Return lstLines.ToArray
                 For Each drRow As DataRow In dstData.Tables(0).Rows
                     Dim typLine As New cls_TMS_ConsignmentLine
@@ -246,7 +246,7 @@ Namespace DBStructure
                 Dim sTable As String = If(eTable = EnumConsignmentExtraChargesTable.Original, "TMS_ConsignmentExtraChargesOriginal", "TMS_ConsignmentExtraCharges")
                 Dim sSQL As String = "SELECT X.*, EC.Code AS _ChargeCode, EC.ApplyFuelLevy AS _ApplyFuelLevy FROM [" & sTable & "] X " &
                     " LEFT JOIN [ExtraCharge] EC ON EC.ID = X.ChargeID WHERE X." & If(bIsQuote, "QuoteID", "ConsignmentID") & " = @p0 ORDER BY X.ID"
-                Dim dstData As DataSet = clsDocumentFunctions.GetData(sSQL, typConnection, "GetConsignmentExtraCharges", CLng(typConsignment.ID))
+                Dim dstData As DataSet = clsDocumentFunctions.GetData(sSQL, typConnection, "GetConsignmentExtraCharges", typConsignment.ID)
                 If dstData IsNot Nothing Then lstCharges = clsDocumentFunctions.PopulateList(Of cls_TMS_ConsignmentExtraCharges)(dstData)
             Catch ex As Exception
                 typConnection.chlHandler.Err_Handler(Reflection.MethodBase.GetCurrentMethod.Name, ex, MsgBoxStyle.Critical)
@@ -280,7 +280,7 @@ Namespace DBStructure
             Dim typCost As New cls_TMS_ConsignmentCost
             Try
                 Dim sSQL As String = "SELECT * FROM [TMS_ConsignmentCost] WHERE " & If(bIsQuote, "QuoteID", "ConsignmentID") & " = @p0 ORDER BY ID"
-                Dim drRow As DataRow = clsDocumentFunctions.FirstRow(clsDocumentFunctions.GetData(sSQL, typConnection, "GetTMS_ConsignmentCost", CLng(lID)))
+                Dim drRow As DataRow = clsDocumentFunctions.FirstRow(clsDocumentFunctions.GetData(sSQL, typConnection, "GetTMS_ConsignmentCost", lID))
                 If drRow IsNot Nothing Then
                     clsDocumentFunctions.PopulateFromRow(typCost, drRow)
                 ElseIf bIsQuote Then

@@ -289,7 +289,7 @@ Namespace DBStructure
             Try
                 Dim sSQL As String = "SELECT S.*, S.CommodityID AS _CommodityID, P.Code AS _CommodityCode FROM [CustomerOrderShipmentDetail] S " &
                     " LEFT JOIN [Param] P ON P.ID = S.CommodityID WHERE S.CustomerOrderID = @p0 ORDER BY S.ID"
-                Dim dstData As DataSet = clsDocumentFunctions.GetData(sSQL, typConnection, "GetOrderShipmentDetails", CLng(typCustomerOrder.ID))
+                Dim dstData As DataSet = clsDocumentFunctions.GetData(sSQL, typConnection, "GetOrderShipmentDetails", typCustomerOrder.ID)
                 typCustomerOrder.CustomerOrderShipmentDetails = clsDocumentFunctions.PopulateList(Of cls_CustomerOrderShipmentDetail)(dstData)
             Catch ex As Exception
                 typConnection.chlHandler.Err_Handler(Reflection.MethodBase.GetCurrentMethod.Name, ex, MsgBoxStyle.Critical)

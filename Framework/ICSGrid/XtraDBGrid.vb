@@ -540,7 +540,7 @@ Namespace ICSGrid
             For Each itmMenu As ToolStripItem In _mnuGrid.Items
                 Dim sKey As String = CStr(itmMenu.Tag)
                 itmMenu.Enabled = bHasRow AndAlso (sKey = "" OrElse _chlHandler Is Nothing OrElse _chlHandler.SecurityObject Is Nothing OrElse
-                                                   CBool(_chlHandler.SecurityObject.Permission(sKey)))
+                                                   _chlHandler.SecurityObject.Permission(sKey))
             Next
             e.Cancel = Not _mnuGrid.Items.Cast(Of ToolStripItem).Any(Function(itm) itm.Available)
         End Sub
