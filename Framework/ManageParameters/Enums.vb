@@ -1,7 +1,6 @@
 Namespace ManageParameters
     ''' <summary>
     ''' A column of the Param table: the column a row is found by, or the one returned.
-    ''' (ID is 6: callers write CType(6, ReturnTypes) for a look-up by ID.)
     ''' </summary>
     Public Enum ReturnTypes
         Code = 1

@@ -1,5 +1,4 @@
-' Stand-in for DevExpress.XtraGrid.Views and .Columns (commercial WinForms suite, not to be had here):
-' the grid view over a GridControl (a DataGridView), its columns, options, events and hit information.
+' Stand-in for DevExpress.XtraGrid.Columns and DevExpress.Utils' display format (commercial WinForms suite, not to be had here): a grid column with its options and format, and a view's column collection.
 Imports System.ComponentModel
 Imports DevExpress.Utils
 Imports DevExpress.XtraEditors.Repository
