@@ -92,6 +92,17 @@ Public Class EngineDb
     Public Sub AssertNoErrors()
         Assert.Empty(chlHandler.ErrorLog)
     End Sub
+
+    ''' <summary>Runs actAction as on a system that writes a decimal comma (de-DE), then puts the culture back.</summary>
+    Public Shared Sub UnderDecimalComma(ByVal actAction As Action)
+        Dim ciSystem = Threading.Thread.CurrentThread.CurrentCulture
+        Threading.Thread.CurrentThread.CurrentCulture = New Globalization.CultureInfo("de-DE")
+        Try
+            actAction()
+        Finally
+            Threading.Thread.CurrentThread.CurrentCulture = ciSystem
+        End Try
+    End Sub
 End Class
 
 ''' <summary>The pricing engines and customer variants, called as other modules of the ERP call them.</summary>
@@ -915,13 +926,7 @@ Public Class EnginesTests
         Assert.Equal(1, CInt(db.dbcConnector.GetDataTable("SELECT COUNT(*) FROM PricingHeader WHERE PricingTableID_1 = " & lThirdID).Rows(0)(0)))
         ' A fractional amount copied where the decimal separator is a comma.
         db.Exec("UPDATE PricingQuantityBreak SET FixedValue = 9.5 WHERE FixedValue = 10")
-        Dim cultureWas = Threading.Thread.CurrentThread.CurrentCulture
-        Threading.Thread.CurrentThread.CurrentCulture = New Globalization.CultureInfo("de-DE")
-        Try
-            Assert.True(clsCopy.CopyPricingToCustomer(lCodeID, lFromID, lEmptyID, #1/1/2024#, True, Nothing, Nothing, Nothing, "Copied", True))
-        Finally
-            Threading.Thread.CurrentThread.CurrentCulture = cultureWas
-        End Try
+        EngineDb.UnderDecimalComma(Sub() Assert.True(clsCopy.CopyPricingToCustomer(lCodeID, lFromID, lEmptyID, #1/1/2024#, True, Nothing, Nothing, Nothing, "Copied", True)))
         Assert.Equal(9.5D, engPricing.GetPrice(New Pricing.IMS_PricingDetail With {.CustomerID = lEmptyID, .ProductID = lProductID, .UnitOfMeasureID = lUOMID, .PricingDate = #3/1/2025#, .Qty = 12}).UnitPrice)
 
         Assert.True(clsCopy.DeletePricingForCustomer(lToID, lCodeID))

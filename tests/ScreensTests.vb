@@ -427,16 +427,12 @@ Public Class ScreensTests
             AnsweringYes(s, Sub() RatesSession.Ctl(frmCost, "btnSave").PerformClick())
             Assert.Equal({"1|1|8|1", "1|2|7|1"}, Cells(s, "SELECT CustomerID, ProductID, CostPrice, UserID FROM CustomerProductCost ORDER BY ProductID"))
             ' Filled under a culture that writes a decimal comma, 8 and 7 + 10 % round on their last decimal digit, up to 9.
-            Dim ciUser = Threading.Thread.CurrentThread.CurrentCulture
-            Try
-                Threading.Thread.CurrentThread.CurrentCulture = New Globalization.CultureInfo("de-DE")
-                RatesSession.Ctl(frmCost, "rdoPercents").Checked = True
-                RatesSession.Ctl(frmCost, "txtAmount").Text = "10"
-                RatesSession.Ctl(frmCost, "chkRounding").Checked = True
-                AnsweringYes(s, Sub() RatesSession.Ctl(frmCost, "btnFillPrice").PerformClick())
-            Finally
-                Threading.Thread.CurrentThread.CurrentCulture = ciUser
-            End Try
+            EngineDb.UnderDecimalComma(Sub()
+                                           RatesSession.Ctl(frmCost, "rdoPercents").Checked = True
+                                           RatesSession.Ctl(frmCost, "txtAmount").Text = "10"
+                                           RatesSession.Ctl(frmCost, "chkRounding").Checked = True
+                                           AnsweringYes(s, Sub() RatesSession.Ctl(frmCost, "btnFillPrice").PerformClick())
+                                       End Sub)
             Assert.Equal({8.9D, 7.9D}, CType(grdCost.DataSource, DataView).Cast(Of DataRowView).Select(Function(drv) CDec(drv("CostPrice"))).ToArray)
             Assert.Empty(s.chlHandler.ErrorLog)
         End Using

@@ -144,13 +144,7 @@ Public Class ServicesTests
         Assert.Equal({"1|0.55", "1|0.44", "3|0.45", "3|0.34"}, Rates(db, "PricingQuantityBreak", "PricingEffectiveDateID, ValuePerUnit"))
         Assert.Equal(3, db.dbcConnector.GetDataTable("SELECT ID FROM PricingAuditLog").Rows.Count)
         ' Where the decimal separator is a comma, a fractional amount is applied as it is.
-        Dim cltSaved = System.Threading.Thread.CurrentThread.CurrentCulture
-        System.Threading.Thread.CurrentThread.CurrentCulture = New System.Globalization.CultureInfo("de-DE")
-        Try
-            fnRun(#7/1/2025#, 4, Pricing.enumEffectiveDateUpdateMethod.IncreaseBy, enumPricingUpdateTargets.MinimumValue, 2.5D, ePercentageAmountType.Amount, False)
-        Finally
-            System.Threading.Thread.CurrentThread.CurrentCulture = cltSaved
-        End Try
+        EngineDb.UnderDecimalComma(Sub() fnRun(#7/1/2025#, 4, Pricing.enumEffectiveDateUpdateMethod.IncreaseBy, enumPricingUpdateTargets.MinimumValue, 2.5D, ePercentageAmountType.Amount, False))
         Assert.Equal(22.5D, CDec(db.dbcConnector.GetDataTable("SELECT MinimumValue FROM PricingEffectiveDate WHERE ID = 4").Rows(0)(0)))
         db.AssertNoErrors()
     End Sub
