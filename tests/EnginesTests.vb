@@ -86,6 +86,10 @@ Public Class EngineDb
     ''' <summary>A customer variant picked as the ERP picks it: its assembly loaded from the program folder, the class created by name.</summary>
     Public Function LoadVariant(ByVal sAssembly As String, ByVal sClass As String, ByVal oArgument As Object) As Object
         Dim asmVariant = Reflection.Assembly.LoadFrom(IO.Path.Combine(AppDomain.CurrentDomain.BaseDirectory, sAssembly & ".dll"))
+        ' As a program started on this database: the variant's shared costing object is made anew on its first use.
+        For Each fiCosting In asmVariant.GetTypes.SelectMany(Function(t) t.GetFields(Reflection.BindingFlags.Static Or Reflection.BindingFlags.NonPublic)).Where(Function(fi) fi.FieldType Is GetType(Pricing.Transport_Costing))
+            fiCosting.SetValue(Nothing, Nothing)
+        Next
         Return asmVariant.CreateInstance(sClass, False, Reflection.BindingFlags.Default, Nothing, New Object() {oArgument}, Nothing, Nothing)
     End Function
 
@@ -243,6 +247,18 @@ Public Class EnginesTests
     End Sub
 
     <Fact>
+    Public Sub FuelDeliveryExtraChargeLinesCountInTheExtraChargesAndTheTotal()
+        Dim db As New EngineDb
+        ' A line that takes fuel levy and one that does not, beside the consignment's 100.00.
+        Dim typConsignment As New cls_TMS_Consignment With {.SubTotal = 100D, .ExtraChargeLines = {
+            New cls_TMS_ConsignmentExtraCharges With {.ChargeID = db.Exec("INSERT INTO ExtraCharge (Code, Description) VALUES ('DEL', 'Delivery')"), .Quantity = 2, .Rate = 12.5D, .Total = 25D, ._ApplyFuelLevy = DBConnector.YesNoType.Yes},
+            New cls_TMS_ConsignmentExtraCharges With {.ChargeID = db.Exec("INSERT INTO ExtraCharge (Code, Description) VALUES ('WAIT', 'Waiting')"), .Quantity = 1, .Rate = 5D, .Total = 5D}}}
+        Pricing.clsTransportPricing_FuelDelivery.CalcAndDescribeExtraCharges(typConsignment, New Pricing.cls_FD_CalcVariables, New List(Of Pricing.clsNewPricingCodeVariables), "", db.typConnection)
+        Assert.Equal({30D, 130D}, {typConsignment.ExtraCharges, typConsignment.Total})
+        db.AssertNoErrors()
+    End Sub
+
+    <Fact>
     Public Sub CubicIsConvertedToWeightByTheCustomersRate()
         Dim db As New EngineDb
         Dim lCustomerID = db.Customer()
@@ -281,6 +297,13 @@ Public Class EnginesTests
         typKitOrder.CustomerOrderLines.Add(typKit)
         Assert.True(New Pricing.CustomerOrder(db.typConnection).Calculate(typKitOrder))
         Assert.Equal(6D, typKitOrder.CustomerOrderLines(0).LineTotal)
+        ' A component charged by volume takes its own unit's volume: 2 x 2.5 m3 at 1.50, above the minimum of 5.00.
+        Dim lVolumeID = db.ParamID("UNIT_OF_MEASURE", "M3")
+        Dim lComponentID = db.Product("C3")
+        typKit.BatchDetailLines = New List(Of cls_CustomerOrderBatchDetail) From {New cls_CustomerOrderBatchDetail With {.ProductID = lComponentID, .ChargingUOMID = lVolumeID,
+            .ProductUOMID = db.Exec("INSERT INTO ProdAltUOM (ProductID, UOMID, Volume) VALUES (" & lComponentID & ", " & lVolumeID & ", 2.5)")}}
+        Assert.True(New Pricing.CustomerOrder(db.typConnection).Calculate(typKitOrder))
+        Assert.Equal(7.5D, typKitOrder.CustomerOrderLines(0).LineTotal)
 
         ' A fuel levy of 10% on the subtotal of 10 x 1.50 counts in the extra charges, the tax and the total.
         WarehouseFuelLevy(db, lCustomerID, "APPLY_WMS_FUEL_LEVY_TO_CUSTOMERORDER_SUBTOTAL")
@@ -630,6 +653,30 @@ Public Class EnginesTests
         Dim typLarge = db.Consignment(lCustomerID, lZoneID, 200D, 0D)
         Assert.True(engPricing.Calculate(typLarge))
         Assert.Equal(85D, typLarge.SubTotal)
+        db.AssertNoErrors()
+    End Sub
+
+    <Theory>
+    <InlineData("DalneLix", "DalneLix.Consignment")>
+    <InlineData("RETAILPricing", "RETAIL_Pricing.Consignment")>
+    Public Sub VariantCostsEachForwardingLegOnItsOwnAreasCubicWeight(ByVal sAssembly As String, ByVal sClass As String)
+        Dim db As New EngineDb
+        Dim lCustomerID, lZoneID, lFromID, lToID As Long
+        TransportRates(db, lCustomerID, lZoneID, lFromID, lToID)
+        ' Only the sender's area converts forwarded cubic: 0.6 m3 x 250 = 150 kg there, none at the receiver's.
+        db.AddRate("OCUB", {lCustomerID, lFromID}, #1/1/2024#, 250D, 0D)
+        Dim lPreforwarderID = db.Exec("INSERT INTO TMS_Subcontractor (CreditorID) VALUES (0)")
+        Dim lOnforwarderID = db.Exec("INSERT INTO TMS_Subcontractor (CreditorID) VALUES (0)")
+        db.AddRate("ONF_COST", {lOnforwarderID, 0, 0, lToID, db.ParamID("UNIT_OF_MEASURE", "KG")}, #1/1/2024#, 0D, 0D, {0D, 999999D, 0D, 1D})
+        db.AddRate("ONF_COST", {lPreforwarderID, 0, 0, lFromID, db.ParamID("UNIT_OF_MEASURE", "KG")}, #1/1/2024#, 0D, 0D, {0D, 999999D, 0D, 2D})
+        Dim engPricing As Pricing.Consignment = db.LoadVariant(sAssembly, sClass, db.chlHandler)
+
+        Dim typConsignment = db.Consignment(lCustomerID, lZoneID, 100D, 0.6D, lFromID, lToID)
+        typConsignment.Forwarding_PreforwarderID = lPreforwarderID
+        typConsignment.Forwarding_OnforwarderID = lOnforwarderID
+        Assert.True(engPricing.Calculate(typConsignment))
+        ' Onforwarding on the 100 kg actual weight at 1.00, preforwarding on the sender's 150 kg at 2.00.
+        Assert.Equal({100D, 300D}, {typConsignment.ConsignmentCosts.OnforwardCost, typConsignment.ConsignmentCosts.PreForwardCost})
         db.AssertNoErrors()
     End Sub
 

@@ -322,8 +322,11 @@ Public Class ServicesTests
         ' Pallets 10 + 4 x 2.50, cartons 6 x 1.00; the minimum 50 tops up the 26 by 24; fuel 10% of the 26 line haul.
         Assert.Equal({"WMS_FREIGHT_COST 20", "WMS_FREIGHT_COST 6", "WMS_FREIGHT_COST_MIN 24", "WMS_FREIGHT_COST_FUEL_LEVY 2.6"},
                      typOrder.CustomerOrderExtraCharges.Select(Function(ec) ec._ChargeCode & " " & CDec(ec.ChargeTotal).ToString("0.##")))
-        ' Tax is on the charges beside the line haul.
-        Assert.Equal({26.6D, 2.66D, 29.26D}, {CDec(typOrder.TotalExtraCharges), CDec(typOrder.Tax), CDec(typOrder.TotalAmount)})
+        ' The line haul is the subtotal, the other charges the extra charges; tax is on both.
+        Assert.Equal({26D, 26.6D, 5.26D, 57.86D}, {CDec(typOrder.SubTotal), CDec(typOrder.TotalExtraCharges), CDec(typOrder.Tax), CDec(typOrder.TotalAmount)})
+        ' A carrier without a rate for the order fails the costing.
+        typOrder.SubcontractorID = db.Exec("INSERT INTO TMS_Subcontractor (CreditorID, CostCalculationMethodPID) VALUES (0, " & db.ParamID("SUBCON_COST_CALC_METHOD", "SUBCON_ZONE") & ")")
+        Assert.False(New Pricing.CustomerOrderCosting(db.typConnection).Calculate(typOrder))
         db.AssertNoErrors()
     End Sub
 

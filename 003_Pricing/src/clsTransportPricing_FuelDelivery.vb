@@ -987,7 +987,7 @@ Public Class clsTransportPricing_FuelDelivery
 							With .Tables(0).Rows(iConsCounter)
 
 								lConsignmentID = .Item("CN_ID")
-								lConsignmentLineID = .Item("CNL_ID")
+								lConsignmentLineID = Val(.Item("CNL_ID").ToString)
 								' Line columns may be null because of the LEFT JOIN. Val of an
 								' empty string gives 0, which then hits the zero-reading check.
 								sPrintNumber = Val(.Item("Consignment_Number").ToString)
@@ -1254,6 +1254,7 @@ Public Class clsTransportPricing_FuelDelivery
 						' shown as an override, and Total is kept.
 						lLineCalcD = (.ExtraChargeLines(lLineCounter).Quantity * .ExtraChargeLines(lLineCounter).Rate)
 
+						lExtraCharges = lExtraCharges + .ExtraChargeLines(lLineCounter).Total
 						If .ExtraChargeLines(lLineCounter)._ApplyFuelLevy = YesNoType.Yes Then
 							lExtraChargesForAllowedLevy = lExtraChargesForAllowedLevy + .ExtraChargeLines(lLineCounter).Total
 						End If

@@ -146,7 +146,7 @@ Partial Public Class clsTransportPricing_GeneralFreight
 
                                         'Add the commodity transport to the order. This transport gets replaced when an rowIndex > 0 is met
                                         typCommodityDetail._ChargeableLineIndex = iLineCount
-                                        typLineChargeDetail._CommodityDetail(iLineCount) = typCommodityDetail
+                                        typLineChargeDetail._CommodityDetail(iLineCount) = typCommodityDetail.Clone
                                         ' Total weight takes the greater of cubic weight and dead
                                         ' weight. A conversion unit of 250 with 0.5 cubic gives
                                         ' 125; against a dead weight of 100, 125 is added.

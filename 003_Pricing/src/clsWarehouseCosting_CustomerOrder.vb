@@ -90,13 +90,14 @@ Public Class clsWarehouseCosting_CustomerOrder
                 bSuccess = True
                 Return bSuccess
             End If
-            ' The pricing code must load for costing to run. Its values are not used further here.
+            ' The pricing code must load for costing to run. Its charge-type service codes are added
+            ' to the order as auto lines.
             Dim typPricing = clsPricingCode.GetPricingCodeVars(_lPricingCodeID, _typConnection.chlHandler, _typConnection.prmParameters, False)
             If typPricing Is Nothing Then Return bSuccess
+            AddAutoServiceChargesSubcontractor(typCustomerOrder, typPricing)
 
-            ' Nothing becomes a zero temporary for the ByRef decimals. CBool is True whenever the
-            ' returned enum's underlying value is non-zero.
-            Return CBool(CalculateCarrierCost(typCustomerOrder, Nothing, Nothing, Nothing))
+            ' Nothing becomes a zero temporary for the ByRef decimals. Only True is success.
+            Return CalculateCarrierCost(typCustomerOrder, Nothing, Nothing, Nothing) = TrueFalseErrorType.True
 
         Catch ex As Exception
             _typConnection.chlHandler.Err_Handler(System.Reflection.MethodBase.GetCurrentMethod().Name, ex, MsgBoxStyle.Critical)
@@ -231,10 +232,11 @@ Public Class clsWarehouseCosting_CustomerOrder
             typCustomerOrder._SubcontractorZoneID = DBStructure.clsTMS_SubcontractorZone.GetSubcontractorZone(typCustomerOrder.SubcontractorID, typCustomerOrder.DestinationAddress.Suburb, typCustomerOrder.DestinationAddress.Postcode, _typConnection).ID
 
             If Not typCustomerOrder Is Nothing Then
-                ' Only lines with ManualOverride = Yes are carried over. Every auto line
-                ' (linehaul, basic, minimum, fuel, value-add, total) is dropped here and must be
-                ' rebuilt below, or it disappears from the order when the array is written back.
-                _typCustomerOrderExtraCharges = typCustomerOrder.CustomerOrderExtraCharges.Where(Function(f) f.ManualOverride = YesNoType.Yes).ToList
+                ' Only lines with ManualOverride = Yes and the charge-type service lines added by
+                ' Calculate are carried over. Every other auto line (linehaul, basic, minimum, fuel,
+                ' value-add, total) is dropped here and must be rebuilt below, or it disappears from
+                ' the order when the array is written back.
+                _typCustomerOrderExtraCharges = typCustomerOrder.CustomerOrderExtraCharges.Where(Function(f) f.ManualOverride = YesNoType.Yes OrElse f.AutoPopulatedByContext = DBStructure.enumWMSExtraChargePopulatedByContext.AutoPopulatedChargeType).ToList
 
                 typPricingSearch = typPricingSubCon.AssignValuesToPricingCode(typCustomerOrder, 0)
                 typPricingSearchSubCon = typPricingBasic.AssignValuesToPricingCode(typCustomerOrder, 0)
@@ -670,16 +672,17 @@ Public Class clsWarehouseCosting_CustomerOrder
             Dim decTotal As Decimal = 0
             For Each typExtraCharge In _typCustomerOrderExtraCharges
                 ' The type is re-read from Column5 of the service code, replacing the NumField2
-                ' value set earlier. Linehaul lines are left out of TotalExtraCharges.
+                ' value set earlier. Linehaul lines make the SubTotal, the others TotalExtraCharges.
                 typExtraCharge._ServiceCodeTypeID = CType(Val(clsParamVar.GetValue(_typConnection, "SERVICE_CODE", ReturnTypes.ID, typExtraCharge.ChargeID, ReturnTypes.NumField3, False, False)), Int64)
                 If typExtraCharge._ServiceCodeTypeID = lServiceCodeLinehaul Then
+                    decSubTotal = decSubTotal + typExtraCharge.ChargeTotal
                 Else
                     decTotalExtraCharges = decTotalExtraCharges + typExtraCharge.ChargeTotal
                 End If
             Next
             With typCustomerOrder
-                ' decSubTotal is always zero here, so tax is on extra charges only. Example: 100
-                ' at 10%, tax 10, total 110.
+                ' Tax is on the linehaul and the extra charges. Example: 100 + 20 at 10%, tax 12,
+                ' total 132.
                 decTax = (decSubTotal + decTotalExtraCharges) * (_decTaxRate / 100)
                 decTotal = decSubTotal + decTotalExtraCharges + decTax
 

@@ -129,6 +129,7 @@ Public Class clsWarehousePricing_CustomerOrder
                             typKitLine.ProductID = typKitComponent.ProductID
                             typKitLine._ProductGroupID = typKitPick.ProductGroupID
                             typKitLine.ChargingUOMID = typKitComponent.ChargingUOMID
+                            typKitLine.ProductUOMID = typKitComponent.ProductUOMID
                             lstPriceKitComponentLines.Add(typKitLine)
                         Next
                     Else

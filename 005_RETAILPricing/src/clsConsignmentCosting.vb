@@ -15,7 +15,7 @@ Public Class clsConsignmentCosting
 
     ''' <summary>
     ''' Writes OnforwardCost and PreForwardCost into the consignment's ConsignmentCosts. A cost
-    ''' flagged as overridden is left exactly as it was.
+    ''' flagged as overridden is left exactly as it was. False only when an exception was handled.
     ''' </summary>
     Public Shared Function GetOnforwardingCost(ByRef typConsignment As DBStructure.cls_TMS_Consignment, _
                                                ByVal decTotalWeight As Decimal, _
@@ -42,11 +42,11 @@ Public Class clsConsignmentCosting
                     ' The charge uses the greater of actual and cubic weight, and a zero cubic
                     ' weight means actual weight. For example, 120 actual and 150 cubic searches
                     ' on 150.
-                    If decCubicWeight_Preforwarding = 0.0 Then
+                    If decCubicWeight_Onforwarding = 0.0 Then
                         .SearchQuantity = decTotalWeight
                     Else
-                        If decCubicWeight_Preforwarding > decTotalWeight Then
-                            .SearchQuantity = decCubicWeight_Preforwarding
+                        If decCubicWeight_Onforwarding > decTotalWeight Then
+                            .SearchQuantity = decCubicWeight_Onforwarding
                         Else
                             .SearchQuantity = decTotalWeight
                         End If
@@ -85,7 +85,7 @@ Public Class clsConsignmentCosting
                     .PricingTableID_4 = typConsignment.SenderAreaID
                     .PricingTableID_5 = DBStructure.clsUnitOfMeasure_Cached.GetClass(DBStructure.eUOMType.Weight, typConnection).ID
 
-                    If decCubicWeight_Onforwarding = 0.0 Then
+                    If decCubicWeight_Preforwarding = 0.0 Then
                         .SearchQuantity = decTotalWeight
                     Else
                         If decCubicWeight_Preforwarding > decTotalWeight Then
@@ -109,6 +109,7 @@ Public Class clsConsignmentCosting
                     End If
                 End With
             End If
+            Return True
         Catch ex As Exception
             ' Failures are reported through the connection's handler. Any cost already written
             ' before the failure stays set.

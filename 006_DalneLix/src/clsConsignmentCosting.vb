@@ -20,7 +20,8 @@ Class clsConsignmentCosting
 
     ''' <summary>
     ''' Fills OnforwardCost and PreForwardCost on the passed consignment, skipping each one flagged
-    ''' as overridden. A failed rate lookup sets that cost to 0, and exceptions go to the handler.
+    ''' as overridden. A failed rate lookup sets that cost to 0, and exceptions go to the handler and
+    ''' return False.
     ''' </summary>
     Friend Shared Function GetOnforwardingCost(ByRef typConsignment As DBStructure.cls_TMS_Consignment,
                                                ByVal decTotalWeight As Decimal,
@@ -49,10 +50,10 @@ Class clsConsignmentCosting
                     ' The chargeable quantity is the larger of actual and cubic weight, and a zero
                     ' cubic weight means actual weight is used. For example, 120 kg actual and 150
                     ' kg cubic gives 150.
-                    If decCubicWeight_Preforwarding = 0 Then
+                    If decCubicWeight_Onforwarding = 0 Then
                         .SearchQuantity = decTotalWeight
-                    ElseIf decCubicWeight_Preforwarding > decTotalWeight Then
-                        .SearchQuantity = decCubicWeight_Preforwarding
+                    ElseIf decCubicWeight_Onforwarding > decTotalWeight Then
+                        .SearchQuantity = decCubicWeight_Onforwarding
                     Else
                         .SearchQuantity = decTotalWeight
                     End If
@@ -92,7 +93,7 @@ Class clsConsignmentCosting
                     .PricingTableID_5 = DBStructure.clsUnitOfMeasure_Cached.
                         GetClass(DBStructure.eUOMType.Weight, typConnection).ID
 
-                    If decCubicWeight_Onforwarding = 0 Then
+                    If decCubicWeight_Preforwarding = 0 Then
                         .SearchQuantity = decTotalWeight
                     ElseIf decCubicWeight_Preforwarding > decTotalWeight Then
                         .SearchQuantity = decCubicWeight_Preforwarding
@@ -115,6 +116,7 @@ Class clsConsignmentCosting
                     End If
                 End With
             End If
+            blnReturn = True
         Catch ex As Exception
             typConnection.chlHandler.Err_Handler(MethodBase.GetCurrentMethod.Name, ex, MsgBoxStyle.Critical)
         End Try

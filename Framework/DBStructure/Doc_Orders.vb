@@ -246,6 +246,7 @@ Namespace DBStructure
         Public CustomerOrderLineID As Long
         Public ProductID As Long
         Public ChargingUOMID As Long
+        Public ProductUOMID As Long
         Public Qty As Decimal
     End Class
 
