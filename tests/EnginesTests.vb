@@ -297,13 +297,16 @@ Public Class EnginesTests
         typKitOrder.CustomerOrderLines.Add(typKit)
         Assert.True(New Pricing.CustomerOrder(db.typConnection).Calculate(typKitOrder))
         Assert.Equal(6D, typKitOrder.CustomerOrderLines(0).LineTotal)
-        ' A component charged by volume takes its own unit's volume: 2 x 2.5 m3 at 1.50, above the minimum of 5.00.
+        ' Components charged by volume each take their own unit's volume: 2 x 2.5 m3 and 2 x 1 m3 at 1.50.
         Dim lVolumeID = db.ParamID("UNIT_OF_MEASURE", "M3")
-        Dim lComponentID = db.Product("C3")
-        typKit.BatchDetailLines = New List(Of cls_CustomerOrderBatchDetail) From {New cls_CustomerOrderBatchDetail With {.ProductID = lComponentID, .ChargingUOMID = lVolumeID,
-            .ProductUOMID = db.Exec("INSERT INTO ProdAltUOM (ProductID, UOMID, Volume) VALUES (" & lComponentID & ", " & lVolumeID & ", 2.5)")}}
+        typKit.BatchDetailLines.Clear()
+        For Each oComponent In {({"C3", "2.5"}), ({"C4", "1"})}
+            Dim lComponentID = db.Product(oComponent(0))
+            typKit.BatchDetailLines.Add(New cls_CustomerOrderBatchDetail With {.ProductID = lComponentID, .ChargingUOMID = lVolumeID,
+                .ProductUOMID = db.Exec("INSERT INTO ProdAltUOM (ProductID, UOMID, Volume) VALUES (" & lComponentID & ", " & lVolumeID & ", " & oComponent(1) & ")")})
+        Next
         Assert.True(New Pricing.CustomerOrder(db.typConnection).Calculate(typKitOrder))
-        Assert.Equal(7.5D, typKitOrder.CustomerOrderLines(0).LineTotal)
+        Assert.Equal(10.5D, typKitOrder.CustomerOrderLines(0).LineTotal)
 
         ' A fuel levy of 10% on the subtotal of 10 x 1.50 counts in the extra charges, the tax and the total.
         WarehouseFuelLevy(db, lCustomerID, "APPLY_WMS_FUEL_LEVY_TO_CUSTOMERORDER_SUBTOTAL")

@@ -145,7 +145,11 @@ Public Class clsWarehousePricing_CustomerOrder
                             'If bTypePricing is set to True we are going to assume that the kit line conversion rules have been applied. Only the component pick's are being used to price with Charge Type pricing.
 
                             typLine.LineTotal = 0
+                            ' Each component starts from the kit line's own charge quantity, so a
+                            ' volume worked out for one component is not taken for the next.
+                            Dim decKitChargeQuantity As Decimal = typLine.ChargeQuantity
                             For Each typKitComponent As cls_CustomerOrderLine In lstPriceKitComponentLines
+                                typLine.ChargeQuantity = decKitChargeQuantity
                                 typLine._ChargeUOMType = clsCommonFunctions.GetUOMType(_typConnection, typKitComponent.ChargingUOMID)
                                 If bTypePricing Then
                                     typPricingSearch = New cls_PricingSearch
